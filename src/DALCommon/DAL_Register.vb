@@ -1,0 +1,64 @@
+Imports TTDataAccess.FRW.TTDataAccess
+
+Namespace DALCommon
+    ''' <summary>
+    ''' A register table keyed by one column, written from the first table of a screen's XML. Its Approve
+    ''' column is "N" for a new entry, "Y" once approved and "R" once rejected.
+    ''' </summary>
+    Public Class DAL_Register
+
+        Protected ReadOnly objCon As New DAComCon
+        Protected ReadOnly objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Private ReadOnly strTable As String
+        Private ReadOnly strKeyCol As String
+
+        Public Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
+            strTable = strTableName
+            strKeyCol = strKeyColumn
+        End Sub
+
+        ''' <summary>"-1" when the first table's rows are added, "0" when the key is taken already.</summary>
+        Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String) As String()
+            Try
+                objCon.FnInsertTable(strUnqID, strTable, objTDll.FnXMLToDS(strXml).Tables(0))
+                Return FnResult("-1")
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+                Return FnResult("0")
+            End Try
+        End Function
+
+        ''' <summary>"-1" when the entry of the key is changed to the first table's row, "0" when there is no such entry.</summary>
+        Protected Function FnModify(ByVal strUnqID As String, ByVal strKey As String, ByVal strXml As String) As String()
+            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
+            dt.Rows(0)(strKeyCol) = strKey
+            Return FnResult(If(objCon.FnUpdateTable(strUnqID, strTable, dt, strKeyCol) > 0, "-1", "0"))
+        End Function
+
+        ''' <summary>"-1" with the entry of the key (table "Table"), "0" when there is none.</summary>
+        Protected Function FnSelect(ByVal strUnqID As String, ByVal strKey As String) As String()
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strTable & " WHERE " & strKeyCol & " = @Key", "@Key", strKey)
+            If ds.Tables(0).Rows.Count = 0 Then Return FnResult("0")
+            Return New String() {"-1", ds.GetXml(), ""}
+        End Function
+
+        ''' <summary>"-1" when an entry of the key exists, else "0".</summary>
+        Protected Function FnExists(ByVal strUnqID As String, ByVal strKey As String) As String
+            Return FnSelect(strUnqID, strKey)(0)
+        End Function
+
+        ''' <summary>Sets Approve of the entry of the key; the number of entries changed.</summary>
+        Protected Function FnSetApprove(ByVal strUnqID As String, ByVal strKey As String, ByVal strApprove As String) As Integer
+            Return objCon.FnExecNonQuery(strUnqID, "UPDATE " & strTable & " SET Approve = @Approve WHERE " & strKeyCol & " = @Key", "@Approve", strApprove, "@Key", strKey)
+        End Function
+
+        ''' <summary>Deletes the entry of the key; the number of entries deleted.</summary>
+        Protected Function FnDelete(ByVal strUnqID As String, ByVal strKey As String) As Integer
+            Return objCon.FnExecNonQuery(strUnqID, "DELETE FROM " & strTable & " WHERE " & strKeyCol & " = @Key", "@Key", strKey)
+        End Function
+
+        Protected Shared Function FnResult(ByVal strStatus As String) As String()
+            Return New String() {strStatus, "", ""}
+        End Function
+
+    End Class
+End Namespace
