@@ -1111,7 +1111,7 @@ Namespace OM_StationeryMaster
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", _
                       "", 1, "", "", "", "", 0)
                         StrRtn = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(StrRtn, "").Tables(0).Rows(0).Item("Value")
                     End If
                     StrRtn = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(StrRtn, "").Tables(0).Rows(0).Item("Value")

@@ -1,0 +1,12 @@
+CREATE TABLE IF NOT EXISTS INT_tStationeryMst (
+    Product TEXT PRIMARY KEY,
+    RCB TEXT,
+    ItemName TEXT,
+    ItemDesc TEXT,
+    MinimumStock TEXT,
+    MaximumStock TEXT,
+    ReorderStock TEXT,
+    OprBrID TEXT,
+    Approve TEXT NOT NULL DEFAULT 'N'
+);
+INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('StationeryItem', 'SELECT Product, ItemName, RCB FROM INT_tStationeryMst ORDER BY Product');
