@@ -994,7 +994,7 @@ Public Class OM_SupplierMaster
                 If strResponse = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1)
                     strSeqNo = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return (objTDll).FnXMLToDS(strResponse).Tables(0).Rows(0).Item("Value")
+                    Return (objTDll).FnXMLToDS(strSeqNo).Tables(0).Rows(0).Item("Value")
                 Else
                     strSeqNo = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return (objTDll).FnXMLToDS(strSeqNo).Tables(0).Rows(0).Item("Value")

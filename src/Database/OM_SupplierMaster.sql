@@ -1,0 +1,9 @@
+CREATE TABLE IF NOT EXISTS INT_tSupplierMst (
+    SupplierCode TEXT PRIMARY KEY,
+    SupplierName TEXT,
+    Address TEXT,
+    PhoneNo TEXT,
+    OprBrID TEXT,
+    Approve TEXT NOT NULL DEFAULT 'N'
+);
+INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('Supplier', 'SELECT SupplierCode, SupplierName FROM INT_tSupplierMst ORDER BY SupplierCode');
