@@ -1265,7 +1265,7 @@ Public Class OM_SupplytoBranch
                 If DsValue = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     dsnextvalue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(DsValue, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(dsnextvalue, "").Tables(0).Rows(0).Item("Value")
                 Else
 
                     ' Only this branch passes strlocation; prefix and suffix are passed only in
