@@ -814,7 +814,7 @@ Public Class OM_TransactionPurcahse
                 If strCurVal = "" Then ''''''------------------default value---------
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strNextVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strCurVal).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strNextVal).Tables(0).Rows(0).Item("Value")
 
                 Else
                     strNextVal = .GetNextValue(strUnqID, Purpose, strlocation)
