@@ -48,9 +48,9 @@ Public Module TestDb
         Return String.Join(",", XElement.Parse(strReply).Descendants("MSGID").Select(Function(x) x.Value))
     End Function
 
-    ''' <summary>The text of the first element of that name in a reply.</summary>
-    Public Function Field(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants(strName).First().Value
+    ''' <summary>The text of the first element at that path (such as "TBLCONTROL/SLNo") in a reply.</summary>
+    Public Function Field(ByVal strReply As String, ByVal strPath As String) As String
+        Return System.Xml.XPath.Extensions.XPathSelectElement(XElement.Parse(strReply), "//" & strPath).Value
     End Function
 
     ''' <summary>Marks the menu as one whose entries need approval.</summary>
