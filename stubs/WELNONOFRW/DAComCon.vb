@@ -149,7 +149,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
 
         Private Function FnSession(ByVal strUnqID As String) As Session
             SyncLock SyncRoot
-                If Not Sessions.ContainsKey(strUnqID) Then FuncCreateConnection(strUnqID, "")
+                FuncCreateConnection(strUnqID, "")
                 Return Sessions(strUnqID)
             End SyncLock
         End Function
