@@ -267,7 +267,7 @@ Namespace INTACCTS.OM
             Dim strHist, strKey As String
             Dim StrRejRet(3) As String
 
-            strKey = ds.Tables("Table").Rows(0)("PolicyTypeID") & "|" & ds.Tables("Table").Rows(0)("EffectDate")
+            strKey = ds.Tables("TBLCONTROL").Rows(0)("Code")
             strHist = FnIsHistory(struniqueid, strScreen, strMnuid)
             StrRejRet = objuna.FnReject(struniqueid, strMnuid, strKey, OprBrID)
             objuna.FnDeleteUnAuth(struniqueid, strMnuid, strKey, OprBrID)
@@ -291,7 +291,7 @@ Namespace INTACCTS.OM
                 StrApprRet = objuna.FnApprove(struniqueid, strMnuid, strKey, OprBrID, strCrtdBy, strCrtdDt)
                 If Not StrApprRet(0) = "-1" Then
                     objuna.FnDeleteUnAuth(struniqueid, strMnuid, strKey, OprBrID)
-                    If StrApprRet(0) = "-1" Then
+                    If StrApprRet(0) = "1" Then
                         strMsgID = "P003"
                     Else
                         strMsgID = "E014"
