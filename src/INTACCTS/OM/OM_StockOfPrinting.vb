@@ -241,7 +241,7 @@ Partial Public Class OM_StockOfPrinting
         Dim Ctrlval As String
         Dim StrRetValrj(3) As String
         Dim strnoinst As String
-        Ctrlval = ds.Tables("Table").Rows(0).Item("PolicyTypeID") & "|" & ds.Tables("Table").Rows(0).Item("EffectDate")
+        Ctrlval = ds.Tables("TBLCONTROL").Rows(0).Item("Code")
         strHiststatus = FnIsHistory(struniqueid, strScreen, strMnuid)
         StrRetValrj = objuna.FnReject(struniqueid, strMnuid, Ctrlval, OprBrID)
         Call objuna.FnDeleteUnAuth(struniqueid, strMnuid, Ctrlval, OprBrID)

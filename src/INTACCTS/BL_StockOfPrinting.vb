@@ -1,0 +1,7 @@
+Namespace INTACCTS
+    ''' <summary>Screen schema and captions the screen hands over before each DAL call.</summary>
+    Public Class BL_StockOfPrinting
+        Public Property ScrXmlSchema As String
+        Public Property ScrXmlCaption As String
+    End Class
+End Namespace
