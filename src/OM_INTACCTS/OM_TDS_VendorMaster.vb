@@ -410,7 +410,7 @@ Public Class OM_TDS_VendorMaster
                 If strRetVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strreturn = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    StrValue = objTDll.FnXMLToDS(strRetVal).Tables(0).Rows(0).Item("Value")
+                    StrValue = objTDll.FnXMLToDS(strreturn).Tables(0).Rows(0).Item("Value")
                     Return StrValue
                 Else
                     strreturn = .GetNextValue(strUnqID, Purpose, strlocation)
