@@ -4,17 +4,13 @@ Namespace DALCommon
     ''' second table (from the screen's first table), both keyed by the header's key column.
     ''' </summary>
     Public Class DAL_HdrItems
-        Inherits DAL_Register
+        Inherits DAL_ApprovalRegister
 
-        Private ReadOnly strHdrTbl As String
         Private ReadOnly strItemTbl As String
-        Private ReadOnly strKey As String
 
         Public Sub New(ByVal strHdrTable As String, ByVal strItemTable As String, ByVal strKeyColumn As String)
             MyBase.New(strHdrTable, strKeyColumn)
-            strHdrTbl = strHdrTable
             strItemTbl = strItemTable
-            strKey = strKeyColumn
         End Sub
 
         ''' <summary>
@@ -26,9 +22,9 @@ Namespace DALCommon
             Dim strKeyVal As String = dtHdr.Rows(0)(strKey).ToString()
             Dim intRows As Integer
             If blnModify Then
-                intRows = objCon.FnUpdateTable(strUnqID, strHdrTbl, dtHdr, strKey)
+                intRows = objCon.FnUpdateTable(strUnqID, strTbl, dtHdr, strKey)
             ElseIf FnExists(strUnqID, strKeyVal) = "0" Then
-                intRows = objCon.FnInsertTable(strUnqID, strHdrTbl, dtHdr)
+                intRows = objCon.FnInsertTable(strUnqID, strTbl, dtHdr)
             End If
             If intRows = 0 Then Return FnResult("-1")
             FnDeleteItems(strUnqID, strKeyVal)
@@ -43,7 +39,7 @@ Namespace DALCommon
 
         ''' <summary>"-1" with the header (table "Table") and its items (table "Table1"), "0" when there is no such entry.</summary>
         Protected Function FnSelHdrItems(ByVal strUnqID As String, ByVal strKeyVal As String) As String()
-            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strHdrTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal)
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal)
             If ds.Tables(0).Rows.Count = 0 Then Return FnResult("0")
             Dim dtItems As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strItemTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal).Tables(0).Copy()
             dtItems.TableName = "Table1"
@@ -51,21 +47,10 @@ Namespace DALCommon
             Return New String() {"-1", ds.GetXml(), ""}
         End Function
 
-        ''' <summary>"-1" when the entry exists and was not rejected, so it may be modified; else "0".</summary>
-        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKeyVal As String) As String
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strHdrTbl & " WHERE " & strKey & " = @Key AND Approve <> 'R'", "@Key", strKeyVal)
-            Return If(CLng(objCount) > 0, "-1", "0")
-        End Function
-
         ''' <summary>Deletes the entry with its items; "1" when deleted, "-1" when there is no such entry.</summary>
         Protected Function FnDeleteHdrItems(ByVal strUnqID As String, ByVal strKeyVal As String) As String()
             FnDeleteItems(strUnqID, strKeyVal)
-            Return FnResult(If(FnDelete(strUnqID, strKeyVal) > 0, "1", "-1"))
-        End Function
-
-        ''' <summary>"1" when Approve of the entry was set, "-1" when there is no such entry.</summary>
-        Protected Function FnMark(ByVal strUnqID As String, ByVal strKeyVal As String, ByVal strApprove As String) As String()
-            Return FnResult(If(FnSetApprove(strUnqID, strKeyVal, strApprove) > 0, "1", "-1"))
+            Return FnRemove(strUnqID, strKeyVal)
         End Function
 
         ''' <summary>"-1" with one row (Status, RCB): Status "-1" when no RCB number failed a check, else "0" and that RCB number.</summary>

@@ -5,7 +5,7 @@ Namespace DAL_INTACCTS
     ''' those give "1" when done.
     ''' </summary>
     Public Class DAL_StationeryMaster
-        Inherits DALCommon.DAL_Register
+        Inherits DALCommon.DAL_ApprovalRegister
 
         Public Sub New()
             MyBase.New("INT_tStationeryMst", "Product")
@@ -29,15 +29,15 @@ Namespace DAL_INTACCTS
         End Function
 
         Public Function ApproveStatMst(ByVal strUnqID As String, ByVal strPrdId As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnSetApprove(strUnqID, strPrdId, "Y") > 0, "1", "-1"))
+            Return FnMark(strUnqID, strPrdId, "Y")
         End Function
 
         Public Function FnRejectStatMst(ByVal strUnqID As String, ByVal strPrdId As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnSetApprove(strUnqID, strPrdId, "R") > 0, "1", "-1"))
+            Return FnMark(strUnqID, strPrdId, "R")
         End Function
 
         Public Function FnDeleteStatMst(ByVal strUnqID As String, ByVal strPrdId As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnDelete(strUnqID, strPrdId) > 0, "1", "-1"))
+            Return FnRemove(strUnqID, strPrdId)
         End Function
 
         Public Function FnIDCheckStatMst(ByVal strUnqID As String, ByVal strPrdId As String) As String

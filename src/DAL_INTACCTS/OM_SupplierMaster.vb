@@ -5,7 +5,7 @@ Namespace DAL_INTACCTS
     ''' (no such supplier), so those give "1" when done.
     ''' </summary>
     Public Class OM_SupplierMaster
-        Inherits DALCommon.DAL_Register
+        Inherits DALCommon.DAL_ApprovalRegister
 
         Public Sub New()
             MyBase.New("INT_tSupplierMst", "SupplierCode")
@@ -21,21 +21,20 @@ Namespace DAL_INTACCTS
         End Function
 
         Public Function ApproveSupplierMst(ByVal strUnqID As String, ByVal strCode As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnSetApprove(strUnqID, strCode, "Y") > 0, "1", "-1"))
+            Return FnMark(strUnqID, strCode, "Y")
         End Function
 
         Public Function FnRejectSupplierMst(ByVal strUnqID As String, ByVal strCode As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnSetApprove(strUnqID, strCode, "R") > 0, "1", "-1"))
+            Return FnMark(strUnqID, strCode, "R")
         End Function
 
         Public Function FnDeleteStatSuply(ByVal strUnqID As String, ByVal strCode As String, ByVal strXml As String) As String()
-            Return FnResult(If(FnDelete(strUnqID, strCode) > 0, "1", "-1"))
+            Return FnRemove(strUnqID, strCode)
         End Function
 
         ''' <summary>"-1" when the supplier exists and was not rejected, so it may be modified; else "0".</summary>
         Public Function FnWhterFrModifyStatSuply(ByVal strUnqID As String, ByVal strCode As String) As String
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM INT_tSupplierMst WHERE SupplierCode = @Code AND Approve <> 'R'", "@Code", strCode)
-            Return If(CLng(objCount) > 0, "-1", "0")
+            Return FnModifiable(strUnqID, strCode)
         End Function
 
         Public Function FnIDCheckStatSuply(ByVal strUnqID As String, ByVal strCode As String) As String

@@ -1,0 +1,35 @@
+Namespace DALCommon
+    ''' <summary>
+    ''' A register whose screens read "-1" from approve, reject and delete as failure (no such
+    ''' entry): those give "1" when done. An entry may be modified until it is rejected.
+    ''' </summary>
+    Public Class DAL_ApprovalRegister
+        Inherits DAL_Register
+
+        Protected ReadOnly strTbl As String
+        Protected ReadOnly strKey As String
+
+        Public Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
+            MyBase.New(strTableName, strKeyColumn)
+            strTbl = strTableName
+            strKey = strKeyColumn
+        End Sub
+
+        ''' <summary>Sets Approve ("Y" approved, "R" rejected): "1" when done, "-1" when there is no such entry.</summary>
+        Protected Function FnMark(ByVal strUnqID As String, ByVal strKeyVal As String, ByVal strApprove As String) As String()
+            Return FnResult(If(FnSetApprove(strUnqID, strKeyVal, strApprove) > 0, "1", "-1"))
+        End Function
+
+        ''' <summary>"1" when the entry is deleted, "-1" when there is no such entry.</summary>
+        Protected Function FnRemove(ByVal strUnqID As String, ByVal strKeyVal As String) As String()
+            Return FnResult(If(FnDelete(strUnqID, strKeyVal) > 0, "1", "-1"))
+        End Function
+
+        ''' <summary>"-1" when the entry exists and was not rejected, so it may be modified; else "0".</summary>
+        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKeyVal As String) As String
+            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTbl & " WHERE " & strKey & " = @Key AND Approve <> 'R'", "@Key", strKeyVal)
+            Return If(CLng(objCount) > 0, "-1", "0")
+        End Function
+
+    End Class
+End Namespace
