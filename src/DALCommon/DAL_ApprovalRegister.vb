@@ -31,5 +31,22 @@ Namespace DALCommon
             Return If(CLng(objCount) > 0, "-1", "0")
         End Function
 
+
+        ''' <summary>
+        ''' Adds (blnModify False; the key must be free) or changes the entry from the screen's
+        ''' TBLCONTROL row, completed with the columns of the screen's first table: "-1" when done, else "0".
+        ''' </summary>
+        Protected Function FnSaveScreenRow(ByVal strUnqID As String, ByVal strXml As String, ByVal blnModify As Boolean) As String()
+            Dim ds As DataSet = objTDll.FnXMLToDS(strXml)
+            Dim dt As DataTable = ds.Tables("TBLCONTROL").Copy()
+            For Each dc As DataColumn In ds.Tables(0).Columns
+                If Not dt.Columns.Contains(dc.ColumnName) Then dt.Columns.Add(dc.ColumnName, GetType(String))
+                dt.Rows(0)(dc.ColumnName) = ds.Tables(0).Rows(0)(dc)
+            Next
+            If blnModify Then Return FnResult(If(objCon.FnUpdateTable(strUnqID, strTbl, dt, strKey) > 0, "-1", "0"))
+            If FnExists(strUnqID, dt.Rows(0)(strKey).ToString()) = "-1" Then Return FnResult("0")
+            Return FnResult(If(objCon.FnInsertTable(strUnqID, strTbl, dt) > 0, "-1", "0"))
+        End Function
+
     End Class
 End Namespace

@@ -908,7 +908,7 @@ ByVal ds As DataSet, ByRef strLclRet() As String) As String()
                     ' create sequence with Purpose
                     strCrSeq = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
 
-                    Return objTDll.FnXMLToDS(strScrVal, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strCrSeq, "").Tables(0).Rows(0).Item("Value")
                 Else
                     ' return next value
                     strCrSeq = .GetNextValue(strUnqID, Purpose, strlocation)

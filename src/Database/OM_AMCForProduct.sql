@@ -1,0 +1,15 @@
+CREATE TABLE IF NOT EXISTS CUS_tAMCForProduct (
+    ProductCode TEXT PRIMARY KEY,
+    PartyCode TEXT,
+    PartyName TEXT,
+    AMCStartDate TEXT,
+    AMCEndDate TEXT,
+    AMCPeriod TEXT,
+    Comprehensive TEXT,
+    PartsInAMC TEXT,
+    Amount TEXT,
+    Remarks TEXT,
+    OprBrID TEXT,
+    Approve TEXT NOT NULL DEFAULT 'N'
+);
+INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('AMCProduct', 'SELECT ProductCode, PartyCode, AMCEndDate FROM CUS_tAMCForProduct ORDER BY ProductCode');
