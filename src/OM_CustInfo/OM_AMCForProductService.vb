@@ -974,7 +974,7 @@ Public Class OM_AMCForProductService
                 If strSeqNo = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "")
                     strValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strSeqNo, "").Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0)("Value")
                 Else
                     strValue = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0)("Value")
