@@ -1792,7 +1792,7 @@ Public Class OM_Arbitration
                 If CurSeqXML = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", , 1, , , , "")
                     strNext = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    FnSeqNoGen = objTDll.FnXMLToDS(CurSeqXML, "").Tables(0).Rows(0)("Value")
+                    FnSeqNoGen = objTDll.FnXMLToDS(strNext, "").Tables(0).Rows(0)("Value")
                 Else
                     strNext = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(strNext, "").Tables(0).Rows(0)("Value")

@@ -1682,7 +1682,7 @@ Public Class OM_Sarfaesi
                 If strCurrGenVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strNxtGenVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strCurrGenVal).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strNxtGenVal).Tables(0).Rows(0).Item("Value")
                 Else
                     ' Once the sequence exists, strlocation is passed in the position used for the
                     ' prefix on first creation, and strPrefx and strSuffx are not used.

@@ -438,6 +438,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
                 dsRtn.Tables("TBLCONTROL").Rows(0).Item("SlNo") = FnGetAutoNum(strUnqID, "RLSOSLNO")
                 StrRet(0) = "-1"
             ElseIf strOPRTN = "U" Then
+                strPKID = dsRtn.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
                 strLclRet = objuna.FnGETUnAuth(strUnqID, strPKID)
                 dss = objTDll.FnXMLToDS(strLclRet(1), "")
 
@@ -954,7 +955,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
                 If strSeqNo = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strNewSeqNo = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    FnSeqNoGen = objTDll.FnXMLToDS(strSeqNo, "").Tables(0).Rows(0)("Value")
+                    FnSeqNoGen = objTDll.FnXMLToDS(strNewSeqNo, "").Tables(0).Rows(0)("Value")
 
                 Else
                     strNewSeqNo = .GetNextValue(strUnqID, Purpose, strlocation)
