@@ -96,6 +96,17 @@ Public Class OM_ChngAcctStatusTests
     End Sub
 
     <Fact>
+    Public Sub DraftView_ReadsDraft()
+        TestDb.Fresh()
+        TestDb.Execute("INSERT INTO FRW_tDraft (SCRXML, MNUID, SCRMNVAL, CRTDBY) VALUES (@X, 'M1', '001|IA|1002', 'u1')", "@X", "<DETAIL>" & Acct("Closed") & "</DETAIL>")
+        Dim strID As String = TestDb.Query("SELECT DRAFTID FROM FRW_tDraft").Rows(0)(0).ToString()
+        Dim arrRet() As String = New OM_ChngAcctStatus().FnFetchFrmDB(TestDb.Request("G", "u1", Acct("", strID)))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("Closed", TestDb.Field(arrRet(1), "AcctStatus"))
+        Assert.Equal(strID, TestDb.Field(arrRet(1), "HDU_PK_ID"))
+    End Sub
+
+    <Fact>
     Public Sub Approve_WritesQueuedStatus()
         TestDb.Fresh()
         SeedAccount("Open")
