@@ -11,10 +11,10 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         Public Sub FuncInitComp()
         End Sub
 
-        ''' <summary>"1" when the menu needs approval, "0" when approval is not set for it.</summary>
+        ''' <summary>"-1" when the menu needs approval, "0" when approval is not set for it.</summary>
         Public Function FnChkApprv(ByVal strUnqID As String, ByVal strMnuID As String) As String()
             Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM FRW_tMnuApprv WHERE MnuID = @MnuID AND ApprvReq = 'Y'", "@MnuID", strMnuID)
-            Return FnResult(If(CLng(objCount) > 0, "1", "0"), "")
+            Return FnResult(If(CLng(objCount) > 0, "-1", "0"), "")
         End Function
 
         ''' <summary>Queues the screen XML for the menu and key, replacing an entry pending for them; (1) is the entry's id.</summary>
