@@ -1,0 +1,11 @@
+Imports WELNONO.OM_INTACCTS
+
+''' <summary>Medical aid register: the jobs of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
+Public Class OM_MedicalAidTests
+    Inherits BranchCheckedRegisterTests
+
+    Public Sub New()
+        MyBase.New(Function() New OM_MedicalAid, "INT_tMedicalAid",
+            "AppName ReceiptDt DisName SanctionDt SancAmount DisburAmount Branch PaymentDt VochrNo WheRejected Remarks", "P020 P020 P020 P007 0")
+    End Sub
+End Class

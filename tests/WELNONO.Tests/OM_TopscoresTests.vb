@@ -1,0 +1,11 @@
+Imports WELNONO.OM_INTACCTS
+
+''' <summary>Top scores register: the jobs of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
+Public Class OM_TopscoresTests
+    Inherits WelfareRegisterTests
+
+    Public Sub New()
+        MyBase.New(Function() New OM_Topscores, "INT_tTopScores",
+            "StudName RepBy MarksObtain Percentge Rank YrPass InstitName Board AwardGiven AmountSaction Branch PaymentDt VouchrNo WheReject Remarks State", "P020 P020 P020 E001 1")
+    End Sub
+End Class
