@@ -1,0 +1,1 @@
+CREATE TABLE IF NOT EXISTS INT_tFileRevReg (SlNo TEXT PRIMARY KEY, LAReffNo TEXT, BrId TEXT, PrdId TEXT, AcctId TEXT, Name TEXT, LnAmt TEXT, DteSanct TEXT, DteFileReve TEXT, DteNxtRev TEXT, Remarks TEXT, OprBrID TEXT, RecStatus TEXT DEFAULT 'U');
