@@ -1,1 +1,1 @@
-CREATE TABLE IF NOT EXISTS INT_tDDCJLARegister (SlNo TEXT PRIMARY KEY, DtofRecpt TEXT, BrId TEXT, NameofDDC TEXT, DtofJoin TEXT, Prdid TEXT, LnAmtRequest TEXT, AmtRecBrch TEXT, AmtSanctn TEXT, Dtofsanctn TEXT, Remarks TEXT, OprBrID TEXT, RecStatus TEXT DEFAULT 'U');
+CREATE TABLE IF NOT EXISTS INT_tDDCJLARegister (SlNo TEXT PRIMARY KEY, DtofRecpt TEXT, BrId TEXT, NameofDDC TEXT, DtofJoin TEXT, Prdid TEXT, LnAmtRequest TEXT, AmtRecBrch TEXT, AmtSanctn TEXT, Dtofsanctn TEXT, Remarks TEXT, OprBrID TEXT, Approve TEXT NOT NULL DEFAULT 'N');

@@ -1,1 +1,1 @@
-CREATE TABLE IF NOT EXISTS INT_tPariSecChrgReg (SlNo TEXT PRIMARY KEY, Brid TEXT, ReffNo TEXT, Name TEXT, LnAmtSanc TEXT, Describe TEXT, NatureChrg TEXT, NameBank TEXT, NameBrch TEXT, AmtSanc TEXT, OprBrID TEXT, RecStatus TEXT DEFAULT 'U');
+CREATE TABLE IF NOT EXISTS INT_tPariSecChrgReg (SlNo TEXT PRIMARY KEY, Brid TEXT, ReffNo TEXT, Name TEXT, LnAmtSanc TEXT, Describe TEXT, NatureChrg TEXT, NameBank TEXT, NameBrch TEXT, AmtSanc TEXT, OprBrID TEXT, Approve TEXT NOT NULL DEFAULT 'N');

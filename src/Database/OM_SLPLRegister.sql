@@ -1,1 +1,1 @@
-CREATE TABLE IF NOT EXISTS INT_tSLPLRegister (SlNo TEXT PRIMARY KEY, LaReffNo TEXT, DteofRecpt TEXT, DBrid TEXT, Brid TEXT, Name TEXT, NoofBorrower TEXT, DPrdid TEXT, Prdid TEXT, LnAmtReq TEXT, AmtSanc TEXT, DteofSanc TEXT, Remarks TEXT, OprBrID TEXT, RecStatus TEXT DEFAULT 'U');
+CREATE TABLE IF NOT EXISTS INT_tSLPLRegister (SlNo TEXT PRIMARY KEY, LaReffNo TEXT, DteofRecpt TEXT, DBrid TEXT, Brid TEXT, Name TEXT, NoofBorrower TEXT, DPrdid TEXT, Prdid TEXT, LnAmtReq TEXT, AmtSanc TEXT, DteofSanc TEXT, Remarks TEXT, OprBrID TEXT, Approve TEXT NOT NULL DEFAULT 'N');

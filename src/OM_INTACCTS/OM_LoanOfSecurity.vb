@@ -1168,7 +1168,7 @@ Public Class OM_LoanOfSecurity
                 If strGetCurrval = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strGetNextval = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strGetCurrval, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strGetNextval, "").Tables(0).Rows(0).Item("Value")
                 End If
 
                 ' The third argument here is strlocation; the initialising path passes prefix and

@@ -1096,7 +1096,7 @@ Public Class  OM_ParisecChrgReg
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     StrNxtVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
                     Dim RetValDs As DataSet
-                    RetValDs = objTDll.FnXMLToDS(StrCurval, "")
+                    RetValDs = objTDll.FnXMLToDS(StrNxtVal, "")
                     Return RetValDs.Tables(0).Rows(0).Item("Value")
                 Else
                     StrNxtVal = .GetNextValue(strUnqID, Purpose, strlocation)

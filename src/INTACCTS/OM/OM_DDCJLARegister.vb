@@ -1302,7 +1302,7 @@ Public Class OM_DDCJLARegister
                 If strval = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strsll = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Dim dsno As DataSet = objTDll.FnXMLToDS(strval, "")
+                    Dim dsno As DataSet = objTDll.FnXMLToDS(strsll, "")
                     dr = dsno.Tables(0).Rows(0)
 
                     Return dr.Item("Value")

@@ -1227,7 +1227,7 @@ Public Class OM_FileRevReg
                     Dim strCurVal As String
                     strCurVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
                     Dim dsRet As Dataset
-                    dsRet = objTDll.FnXMLToDS(strval, "")
+                    dsRet = objTDll.FnXMLToDS(strCurVal, "")
                     FnSeqNoGen = dsRet.Tables(0).Rows(0).Item("Value")
                 Else
                     strval = .GetNextValue(strUnqID, Purpose, strlocation)

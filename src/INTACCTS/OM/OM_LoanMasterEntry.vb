@@ -1367,7 +1367,7 @@ Public Class OM_LoanMasterEntry
                 If strVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strCrtdVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strVal, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strCrtdVal, "").Tables(0).Rows(0).Item("Value")
 
                 Else
                     strCrtdVal = .GetNextValue(strUnqID, Purpose, strlocation)

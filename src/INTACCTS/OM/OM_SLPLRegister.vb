@@ -1102,7 +1102,7 @@ Public Class OM_SLPLRegister
                 If dsCurr = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     str = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return (objTDll.FnXMLToDS(dsCurr, "").Tables(0).Rows(0).Item("Value"))
+                    Return (objTDll.FnXMLToDS(str, "").Tables(0).Rows(0).Item("Value"))
                 Else
                     str = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return (objTDll.FnXMLToDS(str, "").Tables(0).Rows(0).Item("Value"))
