@@ -22,10 +22,14 @@ Namespace INTACCTS.DAL
             Return New String() {IIf(intCnt = 0, "-1", "0"), ""}
         End Function
 
-        ''' <summary>Stores the loan of the screen XML: "-1" when written.</summary>
+        ''' <summary>Stores the loan of the screen XML: "-1" when written, "0" when the loan id of the type is taken.</summary>
         Public Function FunINT_sHOLoanMstEnt(ByVal strXml As String, ByVal strUnqID As String, ByVal strBrID As String) As String()
-            Dim intRows As Integer = objDA.FnInsertTable(strUnqID, "HO_tLoanMstEnt", LoanRow(strXml).Table)
-            Return New String() {IIf(intRows > 0, "-1", "0"), ""}
+            Try
+                objDA.FnInsertTable(strUnqID, "HO_tLoanMstEnt", LoanRow(strXml).Table)
+                Return New String() {"-1", ""}
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+                Return New String() {"0", ""}
+            End Try
         End Function
 
         ''' <summary>Writes the modified loan: "-1" when the loan was found and changed.</summary>
@@ -36,7 +40,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>Marks the loan approved: "0"; "-1" (the screen shows E001) when there is no such loan.</summary>
         Public Function FnApproveStaffloan(ByVal strUnqID As String, ByVal strType As String, ByVal strLonId As String, ByVal strScrId As String, ByVal strLonAcctNo As String, ByVal strScrMnVal As String, ByVal strXml As String, ByVal strBrID As String) As String()
-            Return New String() {IIf(SetStatus(strUnqID, strType, strLonId, "A") > 0, "0", "-1"), ""}
+            Return New String() {IIf(SetStatus(strUnqID, strType, strLonId, "Y") > 0, "0", "-1"), ""}
         End Function
 
         ''' <summary>Marks the loan rejected and rejects its queued entry: "-1" when the loan was found.</summary>
@@ -98,13 +102,13 @@ Namespace INTACCTS.DAL
 
         ''' <summary>"-1" and the sanction order's details for the loan account, or "0" when the account is not under that order.</summary>
         Public Function FnGetDescFld1(ByVal strUnqID As String, ByVal strLSONo As String, ByVal strAcctNo As String) As String()
-            Dim ds As DataSet = objDA.FnGetDataSet(strUnqID, "SELECT LSODate, Name, BranchName, Street, City, State, Pincode, Phone, LoanAmount FROM HO_tLSOMst WHERE LSONo=@L AND AcctNo=@A", "@L", strLSONo, "@A", strAcctNo)
+            Dim ds As DataSet = objDA.FnGetDataSet(strUnqID, "SELECT " & String.Join(", ", {"LSODate", "Name", "BranchName", "Street", "City", "State", "Pincode", "Phone", "LoanAmount"}.Select(Function(c) "IFNULL(" & c & ",'') AS " & c)) & " FROM HO_tLSOMst WHERE LSONo=@L AND AcctNo=@A", "@L", strLSONo, "@A", strAcctNo)
             If ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
             Return New String() {"-1", objTDll.FnDSToXML(ds)}
         End Function
 
         Private Function SetStatus(ByVal strUnqID As String, ByVal strType As String, ByVal strLonId As String, ByVal strStatus As String) As Integer
-            Return objDA.FnExecNonQuery(strUnqID, "UPDATE HO_tLoanMstEnt SET RecStatus=@S WHERE LonId=@I AND LonType=@T", "@S", strStatus, "@I", strLonId, "@T", strType)
+            Return objDA.FnExecNonQuery(strUnqID, "UPDATE HO_tLoanMstEnt SET Approve=@S WHERE LonId=@I AND LonType=@T", "@S", strStatus, "@I", strLonId, "@T", strType)
         End Function
 
         Private Function LoanRow(ByVal strXml As String) As DataRow

@@ -487,7 +487,7 @@ Public Class OM_LoanMasterEntry
             Arry = New String(2) {}
             strBusDate = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             StrBrId = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
-            strPrdId = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+            strPrdId(1) = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
             strAcctId = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("AcctID")
             If strLclRet(0) = "0" Then
                 strerrmsg = strLclRet(1)
