@@ -13,14 +13,14 @@ Namespace INTACCTS.BL
         End Sub
 
         ''' <summary>
-        ''' The key (BrID, PrdID, AcctID) must be filled: "-1" with the request, or "0" with the
+        ''' The key (BrID, PrdID, and AcctID unless a new guarantee is asked for) must be filled: "-1" with the request, or "0" with the
         ''' reply XML carrying V002 for the first empty key field.
         ''' </summary>
         Public Function FnKeyFieldValdtion(ByVal strUnqID As String, ByVal strXml As String) As String()
             Dim Coln() As Collection = Nothing
             Dim ds As New DataSet
             objXMLMsg.FuncGetXMLString(strXml, Coln, ds, "", ScrXmlSchema)
-            Dim strErr As String = Missing(ds, "BrID", "PrdID", "AcctID")
+            Dim strErr As String = Missing(ds, "BrID", "PrdID", IIf(New WELNONO.WELNONOGEN.clsWELNONOGEN().FnRtnEntColValue(Coln, "evOprtnTag") = "N", "BrID", "AcctID"))
             If strErr = "" Then Return New String() {"-1", strXml}
             Return New String() {"0", objXMLMsg.FuncSetXMLString(Coln, ds, strErr)}
         End Function
