@@ -28,7 +28,7 @@ Namespace WELNONOFRW.FRW.TTSeqCreator
         Public Function SetNextValue(ByVal strUnqID As String, ByVal strValue As Object, ByVal strPurpose As String, Optional ByVal obj4 As Object = Nothing, Optional ByVal strLoc As String = "") As String
             Dim drSeq As DataRow = FnSequence(strUnqID, strPurpose, strLoc)
             Dim lngCur As Long = CLng(drSeq("CurVal"))
-            Dim lngValue As Long = FnNumber(Convert.ToString(strValue).Replace(CStr(drSeq("Prefix")), "").Replace(CStr(drSeq("Suffix")), ""), 0)
+            Dim lngValue As Long = FnNumber(Replace(Replace(Convert.ToString(strValue), CStr(drSeq("Prefix")), ""), CStr(drSeq("Suffix")), ""), 0)
             Dim strChanged As String = "0"
             If lngValue <= lngCur Then
                 lngValue = lngCur + CLng(drSeq("Incr"))

@@ -60,12 +60,13 @@ Public Class OMINTAcctBnkGuarRegTests
     End Sub
 
     <Fact>
-    Public Sub SaveOfATakenNumberMovesToTheNextOne()
+    Public Sub SaveOfATakenNumberIsRolledBack()
         Fresh()
         Save("NC", "MAKER", Guarantee("1"))
-        Dim arrRet() As String = Save("NC", "MAKER", Guarantee("1"))
-        Assert.Equal("P010,P006", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tBnkGuarntReg WHERE AcctID = '2'").Rows.Count)
+        Dim arrRet() As String = Save("NC", "MAKER", Guarantee("1", "7"))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("250000", CStr(Stored().Rows(0)("AmtofGuarnt")))
+        Assert.Equal("1", CStr(TestDb.Query("SELECT CurVal FROM FRW_tSeq WHERE Purpose = '70'").Rows(0)(0)))
     End Sub
 
     <Fact>

@@ -17,9 +17,13 @@ Namespace INTACCTS.DAL
             Return Rtn(objDA.FnGetDataSet(strUnqID, "SELECT PrdID FROM INT_tMnuPrd WHERE MnuID=@M", "@M", strMnuID))
         End Function
 
-        ''' <summary>Stores the guarantee of the request, stamped with the request's user and date.</summary>
+        ''' <summary>Stores the guarantee of the request, stamped with the request's user and date; "0" when its account is taken.</summary>
         Public Function FuncINT_sINSBnkGuarReg(ByVal strUnqID As String, ByVal strXml As String, ByVal AllowOverride As String) As String()
-            Return Done(objDA.FnInsertTable(strUnqID, "INT_tBnkGuarntReg", Stamped(strXml)))
+            Try
+                Return Done(objDA.FnInsertTable(strUnqID, "INT_tBnkGuarntReg", Stamped(strXml)))
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+                Return Done(0)
+            End Try
         End Function
 
         ''' <summary>Writes the request's values over the stored guarantee.</summary>
