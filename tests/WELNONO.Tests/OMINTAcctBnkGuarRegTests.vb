@@ -66,7 +66,7 @@ Public Class OMINTAcctBnkGuarRegTests
         Dim arrRet() As String = Save("NC", "MAKER", Guarantee("1", "7"))
         Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("250000", CStr(Stored().Rows(0)("AmtofGuarnt")))
-        Assert.Equal("1", CStr(TestDb.Query("SELECT CurVal FROM FRW_tSeq WHERE Purpose = '70'").Rows(0)(0)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tBnkGuarntReg").Rows.Count)
     End Sub
 
     <Fact>
