@@ -39,11 +39,11 @@ Namespace WELNONOFRW.FRW.TTSeqCreator
             Return FnReply(drSeq, lngValue, strChanged)
         End Function
 
-        ''' <summary>The last value taken; "" when the sequence is not set up.</summary>
+        ''' <summary>The last value taken, as a table with Value; "" when the sequence is not set up.</summary>
         Public Function GetCurrentValue(ByVal strUnqID As String, ByVal strPurpose As String, Optional ByVal strLoc As String = "") As String
             Dim dtSeq As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT * FROM FRW_tSeq WHERE Purpose = @Purpose AND Location = @Location", "@Purpose", strPurpose, "@Location", FnText(strLoc)).Tables(0)
             If dtSeq.Rows.Count = 0 Then Return ""
-            Return dtSeq.Rows(0)("Prefix") & dtSeq.Rows(0)("CurVal") & dtSeq.Rows(0)("Suffix")
+            Return FnReply(dtSeq.Rows(0), CLng(dtSeq.Rows(0)("CurVal")), "0")
         End Function
 
         Private Function FnSequence(ByVal strUnqID As String, ByVal strPurpose As String, ByVal strLoc As String) As DataRow
@@ -57,7 +57,7 @@ Namespace WELNONOFRW.FRW.TTSeqCreator
                 Throw New InvalidOperationException("The sequence " & drSeq("Purpose") & " has reached its maximum value.")
             End If
             Dim xReply As New XElement("NewDataSet", New XElement("Table",
-                New XElement("Value", drSeq("Prefix") & lngValue & drSeq("Suffix")), New XElement("Changed", strChanged)))
+                New XElement("Value", drSeq("Prefix") & lngValue & drSeq("Suffix")), New XElement("Changed", strChanged), New XElement("ErrMsg", "")))
             Return xReply.ToString(SaveOptions.DisableFormatting)
         End Function
 

@@ -5,8 +5,8 @@ Imports System.IO
 Namespace WELNONOFRW.FRW.TTXMLMessage
     Public Class clsXMLMessage
 
-        ''' <summary>ENTVAR values into Coln(0), each item {name, value} keyed by its name; the other tables into ds.</summary>
-        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef Coln() As Collection, ByVal ds As DataSet, ByRef strErrMsg As Object, Optional ByVal strSchema As String = "")
+        ''' <summary>ENTVAR values into Coln(0), each item {name, value} keyed by its name; the other tables into ds (a new one when ds is Nothing).</summary>
+        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef Coln() As Collection, ByRef ds As DataSet, ByRef strErrMsg As Object, Optional ByVal strSchema As String = "")
             Dim xDoc As XDocument = XDocument.Parse(strXml)
             Dim colnEnt As New Collection
             Dim xEnt As XElement = xDoc.Root.Element("ENTVAR")
@@ -17,6 +17,7 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
                 Next
             End If
             Coln = New Collection() {colnEnt}
+            If ds Is Nothing Then ds = New DataSet
             FnReadTables(xDoc, ds)
         End Sub
 
