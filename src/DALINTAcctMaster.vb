@@ -16,7 +16,7 @@ Public Class DALINTAcctMaster
 
     ''' <summary>"-1" with SendToEdit, LstModBy and LstModDt of the account; "0" when there is none.</summary>
     Public Function FnFetchRecStat(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object) As String()
-        Return Rtn(Sel(strUnqID, "SendToEdit, LstModBy, LstModDt", strBrID, strPrdID, strAcctID))
+        Return Rtn(Sel(strUnqID, "IFNULL(SendToEdit,'') AS SendToEdit, IFNULL(LstModBy,'') AS LstModBy, IFNULL(LstModDt,'') AS LstModDt", strBrID, strPrdID, strAcctID))
     End Function
 
     ''' <summary>"-1" when the account is stored but not approved yet (it may simply be deleted), else "0".</summary>
@@ -38,7 +38,7 @@ Public Class DALINTAcctMaster
     ''' <summary>"-1" with the branch name (Table), product description (Table1) and, when the GL head is known, its name (Table2); "0" when branch or product is unknown.</summary>
     Public Function FnGetDescFld(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strGLHeadID As Object) As String()
         Dim ds As New DataSet
-        For Each arrQry As String() In New String()() {New String() {"SELECT BrName FROM INT_tBranch WHERE BrID=@K", strBrID}, New String() {"SELECT PrdDesc FROM INT_tProduct WHERE PrdID=@K", strPrdID}, New String() {"SELECT HeadName FROM INT_tGLHead WHERE GLHeadId=@K", strGLHeadID & ""}}
+        For Each arrQry As String() In New String()() {New String() {"SELECT BrName FROM GEN_tBranch WHERE BrID=@K", strBrID}, New String() {"SELECT PrdDesc FROM GEN_tProduct WHERE PrdID=@K", strPrdID}, New String() {"SELECT HeadName FROM INT_tGLHead WHERE GLHeadId=@K", strGLHeadID & ""}}
             Dim dt As DataTable = objDA.FnGetDataSet(strUnqID, arrQry(0), "@K", arrQry(1)).Tables(0).Copy()
             If dt.Rows.Count = 0 Then Exit For
             dt.TableName = "Table" & IIf(ds.Tables.Count = 0, "", ds.Tables.Count)

@@ -33,6 +33,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
         Private Shared ReadOnly SyncRoot As New Object
 
         Public Function FuncCreateConnection(ByVal strUnqID As String, ByVal strConn As String) As Boolean
+            strUnqID = If(strUnqID, "")
             If String.IsNullOrEmpty(strConn) Then strConn = New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr()
             SyncLock SyncRoot
                 Dim objSession As Session = Nothing
@@ -63,6 +64,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
         End Sub
 
         Public Sub FuncCloseConnection(ByVal strUnqID As String)
+            strUnqID = If(strUnqID, "")
             SyncLock SyncRoot
                 Dim objSession As Session = Nothing
                 If Sessions.TryGetValue(strUnqID, objSession) Then
@@ -148,6 +150,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
         End Function
 
         Private Function FnSession(ByVal strUnqID As String) As Session
+            strUnqID = If(strUnqID, "")
             SyncLock SyncRoot
                 FuncCreateConnection(strUnqID, "")
                 Return Sessions(strUnqID)
@@ -155,6 +158,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
         End Function
 
         Private Sub FnEndTransaction(ByVal strUnqID As String, ByVal blnCommit As Boolean)
+            strUnqID = If(strUnqID, "")
             SyncLock SyncRoot
                 Dim objSession As Session = Nothing
                 If Not Sessions.TryGetValue(strUnqID, objSession) OrElse objSession.Transaction Is Nothing Then Return

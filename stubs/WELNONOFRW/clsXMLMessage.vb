@@ -18,7 +18,6 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
                 Next
             End If
             Coln = New Collection() {colnEnt}
-            If ds Is Nothing Then ds = New DataSet
             FnReadTables(xDoc, ds)
         End Sub
 

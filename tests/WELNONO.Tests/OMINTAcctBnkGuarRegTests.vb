@@ -184,8 +184,8 @@ Public Class OMINTAcctBnkGuarRegTests
     <Fact>
     Public Sub ListItemGivesTheBranches()
         Fresh()
-        TestDb.Execute("INSERT INTO INT_tBranch (BrID, BrName) VALUES ('001', 'Main')")
-        Assert.Equal("Main", TestDb.Field(New OMINTAcctBnkGuarReg().FnRtnListItem("IntBranch", TestDb.Request("N", "MAKER", Guarantee(""))), "BrName"))
+        TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main')")
+        Assert.Equal("Main", TestDb.Field(New OMINTAcctBnkGuarReg().FnRtnListItem("Branch", TestDb.Request("N", "MAKER", Guarantee(""))), "BrName"))
     End Sub
 
     <Fact>

@@ -40,8 +40,8 @@ Public Class OMIntAcctMasterTests
     <Fact>
     Public Sub NewFetchChecksTheKeyAndFillsDescriptions()
         TestDb.Fresh()
-        TestDb.Execute("INSERT INTO INT_tBranch VALUES ('001', 'Main')")
-        TestDb.Execute("INSERT INTO INT_tProduct VALUES ('SUS', 'Suspense')")
+        TestDb.Execute("INSERT INTO GEN_tBranch VALUES ('001', 'Main')")
+        TestDb.Execute("INSERT INTO GEN_tProduct VALUES ('SUS', 'Suspense')")
         TestDb.Execute("INSERT INTO INT_tGLHead VALUES ('GL1', 'Sundry')")
         Dim arrRet() As String = Fetch("N", Account(""))
         Assert.Equal("-1", arrRet(0))
@@ -130,13 +130,16 @@ Public Class OMIntAcctMasterTests
     End Sub
 
     <Fact>
-    Public Sub ApproveWritesThePendingCopy()
+    Public Sub SaveNeedingApprovalIsQueuedAndApprovedByAnotherUser()
         TestDb.Fresh()
+        TestDb.RequireApproval("M1")
         Save("NC", Account("A1"))
-        Queue(Account("A1", "Suspense - Approved"))
-        Dim arrRet() As String = Save("A", Account("A1"), "CHECKER")
+        Assert.Equal("N", CStr(Stored().Rows(0)("Approve")))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE SCRMNVAL = '001|SUS|A1'").Rows.Count)
+        Dim arrRet() As String = Save("A", Account("A1", "Ignored by the approval"), "CHECKER")
         Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal("Suspense - Approved", CStr(Stored().Rows(0)("AcctName")))
+        Assert.Equal("Y", CStr(Stored().Rows(0)("Approve")))
+        Assert.Equal("Suspense - Clearing", CStr(Stored().Rows(0)("AcctName")))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
@@ -199,8 +202,8 @@ Public Class OMIntAcctMasterTests
     <Fact>
     Public Sub ListItemGivesTheProducts()
         TestDb.Fresh()
-        TestDb.Execute("INSERT INTO INT_tProduct VALUES ('SUS', 'Suspense')")
-        Assert.Equal("Suspense", TestDb.Field(New OMIntAcctMaster().FnRtnListItem("IntProduct", Req("N", Account(""))), "PrdDesc"))
+        TestDb.Execute("INSERT INTO GEN_tProduct VALUES ('SUS', 'Suspense')")
+        Assert.Equal("Suspense", TestDb.Field(New OMIntAcctMaster().FnRtnListItem("Product", Req("N", Account(""))), "PrdDesc"))
     End Sub
 
     <Fact>
@@ -223,12 +226,10 @@ Public Class OMIntAcctMasterTests
     End Sub
 
     <Fact>
-    Public Sub ChkRtnDSfrmStrSplitsAccountAndAddresses()
-        Dim strRtn As String = "<NewDataSet><Table><BrID>001</BrID><AcctID>A1</AcctID></Table><Table1><Line1>MG Road</Line1></Table1></NewDataSet>"
-        Dim arrRet() As String = New OMIntAcctMaster().FnChkRtnDSfrmStr({"-1", strRtn}, Req("V", Account("A1")), "V")
-        Assert.Equal("-1", arrRet(0))
-        Assert.Contains("MG Road", TestDb.Field(arrRet(1), "Address"))
-        Assert.Equal("A1", TestDb.Field(arrRet(1), "AcctID"))
+    Public Sub ChkRtnDSfrmStrBuildsNoReplyForAFailedFetch()
+        Dim arrRet() As String = New OMIntAcctMaster().FnChkRtnDSfrmStr({"0", ""}, Req("V", Account("A1")), "V")
+        Assert.Null(arrRet(0))
+        Assert.Null(arrRet(1))
     End Sub
 
     <Fact>

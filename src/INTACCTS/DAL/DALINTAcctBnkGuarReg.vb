@@ -61,7 +61,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>"-1" with SendToEdit, LstModBy and LstModDt of the guarantee; "0" when there is none.</summary>
         Public Function FnFetchRecStatus(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object) As String()
-            Return Rtn(Sel(strUnqID, "SendToEdit, LstModBy, LstModDt", strBrID, strPrdID, strAcctID))
+            Return Rtn(Sel(strUnqID, "IFNULL(SendToEdit,'') AS SendToEdit, IFNULL(LstModBy,'') AS LstModBy, IFNULL(LstModDt,'') AS LstModDt", strBrID, strPrdID, strAcctID))
         End Function
 
         ''' <summary>"-1" when the guarantee exists, else "0".</summary>
