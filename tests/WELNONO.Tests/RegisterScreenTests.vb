@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs every register screen of the loan master group supports, run against the screen a derived class
+''' The jobs every loan master register screen supports, run against the screen a derived class
 ''' names: one entry per request, keyed by a serial number (or account id) in the first table, queued for approval.
 ''' </summary>
 Public MustInherit Class RegisterScreenTests
