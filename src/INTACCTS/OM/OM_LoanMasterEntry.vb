@@ -487,7 +487,7 @@ Public Class OM_LoanMasterEntry
             Arry = New String(2) {}
             strBusDate = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             StrBrId = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
-            strPrdId = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+            strPrdId(1) = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
             strAcctId = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("AcctID")
             If strLclRet(0) = "0" Then
                 strerrmsg = strLclRet(1)
@@ -1367,7 +1367,7 @@ Public Class OM_LoanMasterEntry
                 If strVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strCrtdVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strVal, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strCrtdVal, "").Tables(0).Rows(0).Item("Value")
 
                 Else
                     strCrtdVal = .GetNextValue(strUnqID, Purpose, strlocation)
