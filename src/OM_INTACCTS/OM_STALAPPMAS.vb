@@ -34,7 +34,7 @@ Partial Public Class OM_STALAPPMAS
     Public Function FnInitPage(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Try
             Dim DsRet As New DataSet                                'declare dataset
-            FnInitPage = New String(2) {}
+            Dim strInitRet() As String = New String(2) {}
 
             DsRet.DataSetName = "DETAIL"
             FnAssgnEvToStr(strXml, ColnEntVar, DsRet)
@@ -44,8 +44,9 @@ Partial Public Class OM_STALAPPMAS
             dsRtn.Tables("TBLCONTROL").Rows(0).Item("HiddBrid") = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBrId")
 
 
-            FnInitPage(0) = "-1"
-            FnInitPage(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)          'build XML
+            strInitRet(0) = "-1"
+            strInitRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)          'build XML
+            Return strInitRet
         Catch ex As Exception
             Throw
         End Try
@@ -390,7 +391,7 @@ Partial Public Class OM_STALAPPMAS
     ''' opened here, with no transaction begun, and the Finally block closes it.
     ''' </summary>
     Public Function FnFetchFrmDB(ByVal strXml As String, ByVal AllowOverride As Boolean) As String()
-        FnFetchFrmDB = New String(2) {}
+        Dim strFetchRet() As String = New String(2) {}
         Try
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
 
@@ -409,18 +410,18 @@ Partial Public Class OM_STALAPPMAS
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 ' A "0" from this check blocks the modification with V015, and the record is not
                 ' loaded.
-                FnFetchFrmDB = objDAL.FuncSAM_sCleaRegProposal_Chk(strUnqID, StrDispFld)
-                If FnFetchFrmDB(0) = "0" Then
+                strFetchRet = objDAL.FuncSAM_sCleaRegProposal_Chk(strUnqID, StrDispFld)
+                If strFetchRet(0) = "0" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V015", "PROCESS", objTTDepr.FNReadResource("V015", strlang, "MSG"))
-                    FnFetchFrmDB(0) = "0"
+                    strFetchRet(0) = "0"
                 Else
                     ' The result must contain a table named "table" with at least one row. The
                     ' fifteen columns below are copied into row 0 of the screen table, replacing
                     ' what the request carried.
-                    FnFetchFrmDB = objDAL.FuncCRT_sModViewStaff_Loan_App_Master(strUnqID, strKeyFld, AllowOverride)
+                    strFetchRet = objDAL.FuncCRT_sModViewStaff_Loan_App_Master(strUnqID, strKeyFld, AllowOverride)
 
                     dsAdd = New DataSet
-                    dsAdd = objTDll.FnXMLToDS(FnFetchFrmDB(1))
+                    dsAdd = objTDll.FnXMLToDS(strFetchRet(1))
 
                     dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("SI_No") = dsAdd.Tables("table").Rows(0).Item("SI_No")
                     dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("Date_Of_Receipt") = dsAdd.Tables("table").Rows(0).Item("Date_Of_Receipt")
@@ -437,7 +438,7 @@ Partial Public Class OM_STALAPPMAS
                     dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("Amount_Sanctioned") = dsAdd.Tables("table").Rows(0).Item("Amount_Sanctioned")
                     dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("Date_Of_Sanction") = dsAdd.Tables("table").Rows(0).Item("Date_Of_Sanction")
                     dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("Remarks") = dsAdd.Tables("table").Rows(0).Item("Remarks")
-                    FnFetchFrmDB(0) = "-1"
+                    strFetchRet(0) = "-1"
                 End If
 
             ElseIf (strOPRTN = "N") Then
@@ -448,7 +449,7 @@ Partial Public Class OM_STALAPPMAS
                 ' application table.
                 dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("SI_No") = FnGetAutoNum(strUnqID, "SINOSLAM")
 
-                FnFetchFrmDB(0) = "-1"
+                strFetchRet(0) = "-1"
 
             ElseIf (strOPRTN = "U") Then
                 Dim strPK_RecPkID As String
@@ -465,19 +466,19 @@ Partial Public Class OM_STALAPPMAS
                     ' parsed twice. dsRtn is then replaced by the stored data.
                     dsRtn = objTDll.FnXMLToDS(StrRet(1))
                     dsRtn = objTDll.FnXMLToDS(dsRtn.Tables(0).Rows(0).Item(0))
-                    FnFetchFrmDB(0) = "-1"
+                    strFetchRet(0) = "-1"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "PROCESS", objTTDepr.FNReadResource("V017", strlang, "MSG"))
-                    FnFetchFrmDB(0) = "0"
+                    strFetchRet(0) = "0"
                 End If
             ElseIf (strOPRTN = "V") Then '' strLclRet[0] = Check Key Existence
 
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If FnFetchFrmDB(0) = "0" Then
-                    FnFetchFrmDB(0) = Ret(0)
-                    FnFetchFrmDB(1) = Ret(1)
-                    Return FnFetchFrmDB
+                If strFetchRet(0) = "0" Then
+                    strFetchRet(0) = Ret(0)
+                    strFetchRet(1) = Ret(1)
+                    Return strFetchRet
                 End If
 
                 If strLclRet(0) = "-1" Then '' If Key Exists
@@ -485,12 +486,12 @@ Partial Public Class OM_STALAPPMAS
                     ' A "0" from FnChkExists returns at once with status "1" and the check's own
                     ' XML, skipping the rebuild at the end.
                     If strLclRet(0) = "0" Then
-                        FnFetchFrmDB(1) = strLclRet(1)
-                        FnFetchFrmDB(0) = "1"
-                        Return FnFetchFrmDB
+                        strFetchRet(1) = strLclRet(1)
+                        strFetchRet(0) = "1"
+                        Return strFetchRet
                     Else
-                        FnFetchFrmDB = objadd.FuncCRT_sViewSStaff_Loan_App_Master(strUnqID, strKeyFld, AllowOverride)
-                        DsSel = objTDll.FnXMLToDS(FnFetchFrmDB(1))
+                        strFetchRet = objadd.FuncCRT_sViewSStaff_Loan_App_Master(strUnqID, strKeyFld, AllowOverride)
+                        DsSel = objTDll.FnXMLToDS(strFetchRet(1))
                         ' If the result has no Table, P019 is added and the status becomes "0". A
                         ' Table with no rows keeps the status returned by the view call and adds
                         ' no message.
@@ -517,10 +518,10 @@ Partial Public Class OM_STALAPPMAS
                                 If StrRetLcl(0) = "-1" Then
                                     dsRtn = objTDll.FnXMLToDS(StrRetLcl(1))
                                 End If
-                                FnFetchFrmDB(0) = "-1"
+                                strFetchRet(0) = "-1"
                             End If
                         Else
-                            FnFetchFrmDB(0) = "0"
+                            strFetchRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P019", "PROCESS", objTDll.FNReadResource("P019", strlang, "MSG"))
                         End If
                     End If
@@ -528,8 +529,8 @@ Partial Public Class OM_STALAPPMAS
             End If
             ' Every path that reaches this line returns dsRtn with the collected messages. The
             ' early Returns above send their own XML instead.
-            FnFetchFrmDB(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
-            Return FnFetchFrmDB
+            strFetchRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+            Return strFetchRet
         Catch ex As Exception
             Throw
         Finally
@@ -549,10 +550,10 @@ Partial Public Class OM_STALAPPMAS
             Dim StrRet(2) As String
             Dim resNo3 As Integer
             Dim DsAdd As DataSet
-            FnDeleteFrmDB = New String(2) {}
+            Dim strDelRet() As String = New String(2) {}
 
             StrRet(0) = "-1"
-            FnDeleteFrmDB(0) = "-1"
+            strDelRet(0) = "-1"
             DsAdd = New DataSet
             Dim strval As String
             Dim strMsgID As String
@@ -658,14 +659,14 @@ Partial Public Class OM_STALAPPMAS
             If (StrCommitFld = "-1") Then
                 objtxn.FuncCommitTransaction(strUnqID)
                 IsParentDataDeleted = False
-                FnDeleteFrmDB(0) = "-1"
+                strDelRet(0) = "-1"
             Else
                 objtxn.FuncRollbackTransaction(strUnqID)
                 IsParentDataDeleted = False
-                FnDeleteFrmDB(0) = "0"
+                strDelRet(0) = "0"
             End If
-            FnDeleteFrmDB(1) = StrRet(1)
-            Return FnDeleteFrmDB
+            strDelRet(1) = StrRet(1)
+            Return strDelRet
         Catch ex As Exception
             Throw
         Finally
