@@ -1033,7 +1033,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                 If StrSeqValue = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     StrGetValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(StrSeqValue).Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(StrGetValue).Tables(0).Rows(0)("Value")
                 Else
                     StrGetValue = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(StrGetValue).Tables(0).Rows(0)("Value")

@@ -1204,7 +1204,7 @@ Public Class OM_FORECLO
          If strCurrInitSeqNo = "" Then
             Call objseqcreator.InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
             strNextSeqNo = objseqcreator.GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-            DSseqno = objTDll.FnXMLToDS(strCurrInitSeqNo)
+            DSseqno = objTDll.FnXMLToDS(strNextSeqNo)
             Return (DSseqno.Tables(0).Rows(0).Item("Value"))
          Else
             ' An existing sequence passes strlocation as the third argument of GetNextValue, where

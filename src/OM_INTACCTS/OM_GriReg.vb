@@ -1064,7 +1064,7 @@ Namespace OM_INTACCTS
                     If Ret = "" Then
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         strValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(Ret, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0).Item("Value")
 
                     Else
                         strValue = .GetNextValue(strUnqID, Purpose, strlocation)

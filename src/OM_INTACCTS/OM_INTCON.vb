@@ -1219,9 +1219,9 @@ Namespace OM_INTACCTS
                     ' purpose.
                     strSeqval = .GetCurrentValue(strUnqID, Purpose, "")
                     If (strSeqval = "") Then
-                        .InitializeSeqProperties(strUnqID, Purpose, 1, 1, CShort(""), "", 1, "", "", "", CInt(""), 0)
+                        .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         strValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(strSeqval, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0).Item("Value")
 
                     Else
 

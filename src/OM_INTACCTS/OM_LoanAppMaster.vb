@@ -1472,7 +1472,7 @@ Partial Public Class OM_LoanAppMaster
                 If strCurVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strNexVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strCurVal).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strNexVal).Tables(0).Rows(0).Item("Value")
                 End If
                 strNexVal = .GetNextValue(strUnqID, Purpose, strlocation)
                 Return objTDll.FnXMLToDS(strNexVal).Tables(0).Rows(0).Item("Value")

@@ -1082,7 +1082,7 @@ Public Class OM_RephaseReg
                 If strRes = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strRetVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    FnSeqNoGen = objTDll.FnXMLToDS(strRes, "").Tables(0).Rows(0)("Value")
+                    FnSeqNoGen = objTDll.FnXMLToDS(strRetVal, "").Tables(0).Rows(0)("Value")
                 Else
                     strRetVal = .GetNextValue(strUnqID, Purpose, strlocation)
                     FnSeqNoGen = objTDll.FnXMLToDS(strRetVal, "").Tables(0).Rows(0)("Value")

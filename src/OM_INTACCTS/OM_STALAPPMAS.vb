@@ -1157,7 +1157,7 @@ Partial Public Class OM_STALAPPMAS
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
 
                     strValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strCurrval).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strValue).Tables(0).Rows(0).Item("Value")
 
                 Else
 

@@ -1269,10 +1269,10 @@ Public Class OM_SanAftPerHO
                 strRetSq = .GetCurrentValue(strUnqID, Purpose, "")
                 If strRetSq = "" Then 'If No Next Value exists then
 
-                    .InitializeSeqProperties(strUnqID, Purpose, 1, 1, CShort(""), "", 1, "", "", "", CInt(""), 0)
+                    .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
 
                     strRetSq1 = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strRetSq, "").Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strRetSq1, "").Tables(0).Rows(0).Item("Value")
 
 
                 Else
