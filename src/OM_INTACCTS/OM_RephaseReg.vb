@@ -309,7 +309,8 @@ Public Class OM_RephaseReg
                     strMsgID = "P008"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objMsgDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                 End If
-
+                StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                Return StrRet
             ElseIf strOPRTN = "R" Then
                 Dim strdsData As String
 
