@@ -185,6 +185,15 @@ Friend Module RegisterCases
         Return XElement.Parse(arrRet(1)).Descendants("CTLID").Select(Function(x) x.Value).ToList()
     End Function
 
+    ''' <summary>TBLOMTASK after the member layout and the read-only field layout for an individual.</summary>
+    Friend Function MemberLayout(ByVal objScreen As Object) As DataTable
+        Dim ds As New DataSet
+        ds.ReadXml(New IO.StringReader("<D><CUS_tShrAcctMst><WhetherRepatriate>No</WhetherRepatriate></CUS_tShrAcctMst><TBLOMTASK><CTLID>x</CTLID></TBLOMTASK></D>"))
+        objScreen.FntaskMember(ds, "Mem", "U")
+        objScreen.Fntask(ds, "U", "I")
+        Return ds.Tables("TBLOMTASK")
+    End Function
+
     ''' <summary>TBLOMTASK after a new row for TXTA and an overwrite with TXTB.</summary>
     Friend Function TaskGroupRows(ByVal objScreen As Object) As DataTable
         Dim ds As New DataSet
