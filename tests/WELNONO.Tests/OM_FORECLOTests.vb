@@ -194,6 +194,19 @@ Friend Module RegisterCases
         Return ds.Tables("TBLOMTASK")
     End Function
 
+    ''' <summary>Queues an entry for customer C9 of branch 001 (key "001|C9") under the menu.</summary>
+    Friend Sub QueueCustomerEntry(ByVal strMenu As String)
+        Dim objUnAuth As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+        objUnAuth.FnInsertUnAuth("TESTQ", strMenu, "001|C9", "001", "C9", "MAKER", "2026-12-14", "<DETAIL/>")
+        Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("TESTQ")
+    End Sub
+
+    ''' <summary>A delete request for customer C9 of branch 001.</summary>
+    Friend Function CustomerDeleteRequest(ByVal strMenu As String) As String
+        Return TestDb.Request("D", "MAKER", "<CUS_tCusMst><BrId>001</BrId><CusID>C9</CusID><MemLName>Rao</MemLName></CUS_tCusMst>" &
+            "<TBLCONTROL><ScrMVal></ScrMVal><MnuID></MnuID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>0</HDU_PK_ID></TBLCONTROLDEF>", strMenu, strMenu)
+    End Function
+
     ''' <summary>TBLOMTASK after a new row for TXTA and an overwrite with TXTB.</summary>
     Friend Function TaskGroupRows(ByVal objScreen As Object) As DataTable
         Dim ds As New DataSet
