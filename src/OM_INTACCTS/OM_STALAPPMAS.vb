@@ -285,7 +285,7 @@ Partial Public Class OM_STALAPPMAS
                 strRepci = "y"
                 strAddressType = dsRtn.Tables("CRT_tStaff_Loan_App_Master").Rows(0).Item("SI_No")
                 strRepco = FnIsHistory(strUnqID, StrMnuId, StrMnuId)
-                RetApp = objuna.FnReject(strUnqID, StrMnuId, strAddressType, StrOprBrId)
+                RetApp = objuna.FnReject(strUnqID, StrMnuId, strScrMnVal, StrOprBrId)
                 RetApp = objuna.FnReject(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg), chkApp, strRepci)
 
                 ' Only the result of the second FnReject call decides between commit (P004) and
