@@ -16,9 +16,5 @@ CREATE TABLE IF NOT EXISTS CRT_tInterest_Concession (
     Approve TEXT NOT NULL DEFAULT 'N'
 );
 
--- Branches; a register record must name one of them.
-CREATE TABLE IF NOT EXISTS GEN_tBranch (
-    BrID TEXT PRIMARY KEY,
-    BrName TEXT
-);
+-- Branches (GEN_tBranch) to choose from; a register record must name one of them.
 INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('Branch', 'SELECT BrID, BrName FROM GEN_tBranch ORDER BY BrID');
