@@ -1,7 +1,7 @@
 Namespace DAL_INTACCTS
     ''' <summary>
     ''' A credit register table keyed by one column (see DALCommon.DAL_Register), for screens whose
-    ''' calls carry the record XML without its key, and whose records must name a known branch.
+    ''' calls carry the record XML without its key.
     ''' </summary>
     Public MustInherit Class DAL_CreditRegister
         Inherits DALCommon.DAL_Register
@@ -18,10 +18,14 @@ Namespace DAL_INTACCTS
             Return Convert.ToString(objTDll.FnXMLToDS(strXml).Tables(0).Rows(0)(strKey))
         End Function
 
-        ''' <summary>"-1" when the branch is in GEN_tBranch; "0" makes the screen refuse the record with V012.</summary>
-        Protected Function FnBranchval(ByVal strUnqID As String, ByVal strBrID As String) As String()
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM GEN_tBranch WHERE BrID = @BrID", "@BrID", strBrID)
-            Return FnResult(If(CLng(objCount) > 0, "-1", "0"))
+        ''' <summary>Writes the XML's record over the stored one: "0" when done, "-1" (shown as E001) when there is none.</summary>
+        Protected Function FnModifyByXml(ByVal strUnqID As String, ByVal strXml As String) As String()
+            Return FnFailFlag(FnModify(strUnqID, FnXmlKey(strXml), strXml)(0) = "-1")
+        End Function
+
+        ''' <summary>Approves the XML's record: "0" when done, "-1" (shown as E001) when there is none.</summary>
+        Protected Function FnApproveByXml(ByVal strUnqID As String, ByVal strXml As String) As String()
+            Return FnFailFlag(FnSetApprove(strUnqID, FnXmlKey(strXml), "Y") > 0)
         End Function
 
         ''' <summary>For callers that read "-1" as a failure (message E001): "0" when done, "-1" when not.</summary>

@@ -1,29 +1,22 @@
 Namespace DAL_INTACCTS
     ''' <summary>
-    ''' The interest concession register, CRT_tInterest_Concession, keyed by SI_No. Modify and approve answer "0" when done and "-1" when there is
-    ''' no such entry, which the screen reports as E001. Both take the key from the record XML.
+    ''' The interest concession register, CRT_tInterest_Concession, keyed by SI_No. Modify and approve
+    ''' answer "0" when done and "-1" when there is no such entry, which the screen reports as E001.
+    ''' Both take the key from the record XML.
     ''' </summary>
     Public Class DAL_INTCON
-        Inherits DAL_CreditRegister
+        Inherits DAL_BranchRegister
 
         Public Sub New()
             MyBase.New("CRT_tInterest_Concession", "SI_No")
         End Sub
-
-        Public Function FunCRT_sBranchval(ByVal strUnqID As String, ByVal strBrID As String) As String()
-            Return FnBranchval(strUnqID, strBrID)
-        End Function
 
         Public Function FunCRT_sInterest_Concession(ByVal strXml As String, ByVal strUnqID As String) As String()
             Return FnInsert(strUnqID, strXml)
         End Function
 
         Public Function FuncCRT_smodIntConcession(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnFailFlag(FnModify(strUnqID, FnXmlKey(strXml), strXml)(0) = "-1")
-        End Function
-
-        Public Function FnApproveEduAid(ByVal strUnqID As String, ByVal strDispFld As String, ByVal strXml As String) As String()
-            Return FnFailFlag(FnSetApprove(strUnqID, FnXmlKey(strXml), "Y") > 0)
+            Return FnModifyByXml(strUnqID, strXml)
         End Function
 
         ''' <summary>"-1" when the entry exists; "0" blocks modification with V015.</summary>

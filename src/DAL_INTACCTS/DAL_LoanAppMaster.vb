@@ -1,7 +1,8 @@
 Namespace DAL_INTACCTS
     ''' <summary>
-    ''' The loan application register, CRT_tLoanAPPMaster, keyed by SI_No. Modify and approve answer "0" when done and "-1" when there is
-    ''' no such entry, which the screen reports as E001. Both take the key from the record XML.
+    ''' The loan application register, CRT_tLoanAPPMaster, keyed by SI_No. Modify and approve answer "0"
+    ''' when done and "-1" when there is no such entry, which the screen reports as E001. Both take the
+    ''' key from the record XML.
     ''' </summary>
     Public Class DAL_LoanAppMaster
         Inherits DAL_CreditRegister
@@ -15,11 +16,11 @@ Namespace DAL_INTACCTS
         End Function
 
         Public Function FuncCRT_smodLoanAPPMaster(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnFailFlag(FnModify(strUnqID, FnXmlKey(strXml), strXml)(0) = "-1")
+            Return FnModifyByXml(strUnqID, strXml)
         End Function
 
         Public Function FnApproveEduAid(ByVal strUnqID As String, ByVal strDispFld As String, ByVal strXml As String) As String()
-            Return FnFailFlag(FnSetApprove(strUnqID, FnXmlKey(strXml), "Y") > 0)
+            Return FnApproveByXml(strUnqID, strXml)
         End Function
 
         Public Function FuncCRT_sModViewLoanAPPMaster(ByVal strUnqID As String, ByVal strSINo As String, ByVal AllowOverride As Boolean) As String()
