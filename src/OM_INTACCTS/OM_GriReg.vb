@@ -313,12 +313,12 @@ Namespace OM_INTACCTS
                     If strLclRet(0) = "-1" Then
                         StrRet(0) = "-1"
                         'Append message 
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
                         StrRet(0) = "-1"
                         'Append message 
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         'Rollback transaction 
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If

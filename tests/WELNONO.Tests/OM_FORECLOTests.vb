@@ -5,7 +5,7 @@ Public Class OM_FORECLOTests
     Inherits RecordRegisterTests
 
     Public Sub New()
-        MyBase.New(Function() New OM_FORECLO, "FORECLO", "CRT_tForeclosure", "SI_No", "Nam_Of_Borrower", "SINOFC", "P020 E001 P003 0 OprBrID 001",
+        MyBase.New(Function() New OM_FORECLO, "FORECLO", "CRT_tForeclosure", "SI_No", "Nam_Of_Borrower", "SINOFC", "P020 P001 P003 0 OprBrID 001",
             "<CRT_tForeclosure><SI_No>{0}</SI_No><LANo>LA7</LANo><Branch_ID>{3}</Branch_ID><Nam_Of_Product>Housing</Nam_Of_Product><AccNo>HL-44</AccNo>" &
             "<Nam_Of_Borrower>{1}</Nam_Of_Borrower><Amt_Sanctioned>500000</Amt_Sanctioned><Amt_OutStanding>120000</Amt_OutStanding><As_On_Date>2026-12-01</As_On_Date>" &
             "<Tot_OverDues>0</Tot_OverDues><Pri_Int_Penalty>0</Pri_Int_Penalty><Others>0</Others><Per_Given_On>2026-12-02</Per_Given_On></CRT_tForeclosure>" &
@@ -15,6 +15,11 @@ Public Class OM_FORECLOTests
     <Fact>
     Public Sub FetchForModify_UnknownSerialNumberIsRefused()
         Assert.Equal("0 V194", ModifyRefusal())
+    End Sub
+
+    <Fact>
+    Public Sub Modify_UnknownSerialNumberAnswersWithError()
+        Assert.Equal("E001", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
     End Sub
 
     <Fact>
