@@ -50,5 +50,6 @@ CREATE TABLE IF NOT EXISTS INT_tAcctMst (
     PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
--- Pick list of account statuses.
+-- Pick lists of account statuses and branches.
 INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('ACS', 'SELECT ''Open'' AS AcctStatus UNION ALL SELECT ''Closed''');
+INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Branch', 'SELECT BrID, BrName FROM GEN_tBranch ORDER BY BrID');

@@ -15,6 +15,3 @@ CREATE TABLE IF NOT EXISTS CRT_tInterest_Concession (
     Remarks TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-
--- Branches (GEN_tBranch) to choose from; a register record must name one of them.
-INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('Branch', 'SELECT BrID, BrName FROM GEN_tBranch ORDER BY BrID');
