@@ -1,0 +1,45 @@
+Namespace DAL_INTACCTS
+    ''' <summary>
+    ''' The credit registers' table work on top of DAL_Register: the key of a modification is read
+    ''' from the screen XML, and results are given in either of the two readings the register
+    ''' screens use ("-1" done, or "-1" the error).
+    ''' </summary>
+    Public MustInherit Class DAL_CreditRegister
+        Inherits DALCommon.DAL_Register
+
+        Private ReadOnly strTable As String
+        Private ReadOnly strKey As String
+
+        Protected Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
+            MyBase.New(strTableName, strKeyColumn)
+            strTable = strTableName
+            strKey = strKeyColumn
+        End Sub
+
+        ''' <summary>"-1" when the entry whose key is in the XML's first table is changed to it, "0" when there is none.</summary>
+        Protected Function FnModifyXml(ByVal strUnqID As String, ByVal strXml As String) As String()
+            Return FnModify(strUnqID, CStr(objTDll.FnXMLToDS(strXml).Tables(0).Rows(0)(strKey)), strXml)
+        End Function
+
+        ''' <summary>"-1" when the entry exists and was not rejected, so it may be opened for modification; else "0".</summary>
+        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKeyVal As String) As String
+            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKey & " = @Key AND Approve <> 'R'", "@Key", strKeyVal)
+            Return If(CLng(objCount) > 0, "-1", "0")
+        End Function
+
+        ''' <summary>True when a branch of that id or name is in the branch master GEN_tBranch.</summary>
+        Protected Function FnBranchKnown(ByVal strUnqID As String, ByVal strBranch As String) As Boolean
+            Return CLng(objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM GEN_tBranch WHERE BrID = @Br OR BrName = @Br", "@Br", strBranch)) > 0
+        End Function
+
+        ''' <summary>For callers that read "-1" as the error: "0" when entries were changed, else "-1".</summary>
+        Protected Shared Function FnErrResult(ByVal intRows As Integer) As String()
+            Return FnResult(If(intRows > 0, "0", "-1"))
+        End Function
+
+        ''' <summary>A "-1" (done) / "0" result in the reading of callers that take "-1" as the error.</summary>
+        Protected Shared Function FnErrResult(ByVal arrRet() As String) As String()
+            Return FnErrResult(If(arrRet(0) = "-1", 1, 0))
+        End Function
+    End Class
+End Namespace
