@@ -1259,7 +1259,7 @@ Namespace OM_INTACCTS
                     If Cseq = "" Then
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         NewSeq = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(Cseq, "").Tables(0).Rows(0)("Value")
+                        Return objTDll.FnXMLToDS(NewSeq, "").Tables(0).Rows(0)("Value")
                     Else
                         NewSeq = .GetNextValue(strUnqID, Purpose, strlocation)
                         Return objTDll.FnXMLToDS(NewSeq, "").Tables(0).Rows(0)("Value")

@@ -1339,7 +1339,7 @@ Partial Public Class OM_BDPSANC
                     ' The prefix and suffix are passed only on the first-use path. Later calls
                     ' pass strlocation in their place.
                     strOutVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strCurVal).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strOutVal).Tables(0).Rows(0).Item("Value")
                 Else
                     ' strlocation is the third argument of GetNextValue, where the first-use path
                     ' passes the prefix.

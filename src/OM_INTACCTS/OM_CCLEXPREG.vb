@@ -1191,7 +1191,7 @@ Public Class OM_CCLEXPREG
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     '''' Get Next Value
                     strNextValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strCurrentValue).Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(strNextValue).Tables(0).Rows(0)("Value")
                 End If
                 strNextValue = .GetNextValue(strUnqID, Purpose, strlocation)
                 Return objTDll.FnXMLToDS(strNextValue).Tables(0).Rows(0)("Value")

@@ -1107,7 +1107,7 @@ Public Class OM_PENWAIREG
                 If strCurrent = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     StrNext = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strCurrent, "").Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(StrNext, "").Tables(0).Rows(0)("Value")
                 Else
                     StrNext = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(StrNext, "").Tables(0).Rows(0)("Value")

@@ -1157,7 +1157,7 @@ Public Class OM_TRANIND
                 If SeqCurrVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1)
                     SeqNextValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(SeqCurrVal).Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(SeqNextValue).Tables(0).Rows(0)("Value")
                 Else
                     SeqNextValue = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(SeqNextValue).Tables(0).Rows(0)("Value")
