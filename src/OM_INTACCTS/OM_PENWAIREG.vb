@@ -188,17 +188,17 @@ Public Class OM_PENWAIREG
 
                 strEnablebtns = "Y"
                 strLclRet = objDAL.FunCRT_sInsPenWaiReg(sval, strUnqID)
-                ' A DAL result of "-1" appends E001 and commits. Any other result appends code
-                ' P020 carrying the P006 resource text and rolls back. In both cases element 0 is
+                ' A DAL result of "-1" (not saved) appends E001 and rolls back. Any other result appends code
+                ' P020 carrying the P006 resource text and commits. In both cases element 0 is
                 ' "-1", so the outcome travels only in the message.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    objtxn.FuncCommitTransaction(strUnqID)
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 Else
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
-                    objtxn.FuncRollbackTransaction(strUnqID)
+                    objtxn.FuncCommitTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
