@@ -411,8 +411,8 @@ Public Class OM_PartPayment
                     StrFldXML = "V040"
                 ElseIf strLclAppRet(0) = "5" Then
                     StrFldXML = "P008"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrFldXML, "Process", objStr.FNReadResource(StrFldXML, strlang, "MSG"), "")
                 End If
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrFldXML, "Process", objStr.FNReadResource(StrFldXML, strlang, "MSG"), "")
             End If
 
             'FORREJECT

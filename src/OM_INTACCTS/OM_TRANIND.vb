@@ -354,7 +354,7 @@ Public Class OM_TRANIND
                 Dim dsappr As New DataSet
                 Dim objStrManip As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
-                ' Only status 1 runs ApproveIndent. Status 5 appends P008 and returns at once.
+                ' Only status 1 runs ApproveIndent; statuses 2 to 5 then add their message before the return.
                 strAppRet = objUnAuth.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strCrtdBy, strBusnsDt)
                 If strAppRet(0) = "1" Then
                     strLclRet = objDAL.ApproveIndent(strUnqID, strScrMnVal, strmsgstring)
@@ -382,10 +382,10 @@ Public Class OM_TRANIND
                     strMsgID = "V040"
                 ElseIf strAppRet(0) = "5" Then
                     strMsgID = "P008"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objStrManip.FNReadResource(strMsgID, strlang, "MSG"))
-                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
-                    Return StrRet
                 End If
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objStrManip.FNReadResource(strMsgID, strlang, "MSG"))
+                StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                Return StrRet
             End If
 
             If strOPRTN = "R" Then
