@@ -323,13 +323,13 @@ Partial Public Class OM_BDPSANC
                         objtxn.FuncCommitTransaction(strUnqID)
                     End If
 
-                ElseIf strLclRet(0) = "2" Then
+                ElseIf lclRet(0) = "2" Then
                     StrErr = "P014"
-                ElseIf strLclRet(0) = "3" Then
+                ElseIf lclRet(0) = "3" Then
                     StrErr = "P007"
-                ElseIf strLclRet(0) = "4" Then
+                ElseIf lclRet(0) = "4" Then
                     StrErr = "V040"
-                ElseIf strLclRet(0) = "5" Then
+                ElseIf lclRet(0) = "5" Then
                     StrErr = "P008"
                 End If
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrErr, "Process", OBJstr.FNReadResource(StrErr, strlang, "MSG"), "")

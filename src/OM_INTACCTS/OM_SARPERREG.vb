@@ -235,15 +235,15 @@ Partial Public Class OM_SARPERREG
                     End If
 
                 Else
-                    ' Status codes 2 to 5 in strLclRet map to message ids P014, P007, V040 and
+                    ' Status codes 2 to 5 from FnApprove map to message ids P014, P007, V040 and
                     ' P008.
-                    If strLclRet(0) = "2" Then
+                    If strstringret(0) = "2" Then
                         StrmsgShow = "P014"
-                    ElseIf strLclRet(0) = "3" Then
+                    ElseIf strstringret(0) = "3" Then
                         StrmsgShow = "P007"
-                    ElseIf strLclRet(0) = "4" Then
+                    ElseIf strstringret(0) = "4" Then
                         StrmsgShow = "V040"
-                    ElseIf strLclRet(0) = "5" Then
+                    ElseIf strstringret(0) = "5" Then
                         StrmsgShow = "P008"
                     End If
                 End If

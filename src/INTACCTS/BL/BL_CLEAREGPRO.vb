@@ -1,4 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW.FRW.TTXMLMessage
 
 Namespace INTACCTS.BL
@@ -9,7 +8,6 @@ Namespace INTACCTS.BL
     ''' </summary>
     Public Class BL_CLEAREGPRO
 
-        Private ReadOnly objCon As New DAComCon
         Private ReadOnly objXMLMsg As New clsXMLMessage
 
         Public Property ScrXmlSchema As String
@@ -21,14 +19,12 @@ Namespace INTACCTS.BL
             End Get
         End Property
 
-        ''' <summary>"-1" when the record of the screen's SI_No exists; else "0" (the screen then shows P019).</summary>
+        ''' <summary>
+        ''' The key check of BL_ChngAcctStatus: "-1" when the key (first field of the first table) is
+        ''' given; "0" with the reply carrying V002 when it is empty.
+        ''' </summary>
         Public Function FnKeyvaldtn(ByVal strUnqID As String, ByVal strXml As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As New DataSet
-            Dim strTable As String = FnRegister(strXml, ColnEntVar, ds)
-            If strTable = "" Then Return New String() {"0", strXml, ""}
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE SI_No = @Key", "@Key", ds.Tables(strTable).Rows(0)("SI_No"))
-            Return New String() {If(CLng(objCount) > 0, "-1", "0"), strXml, ""}
+            Return New BL_ChngAcctStatus With {.ScrXmlSchema = ScrXmlSchema}.FnKeyFiledValdtion(strXml, strUnqID)
         End Function
 
         ''' <summary>
