@@ -123,12 +123,12 @@ Partial Public Class OM_CLEARPRO
         End Set
     End Property
     ''' <summary>
-    ''' Parses the request into ColnEntVar and dsRtn. It copies the menu, user, time, language,
+    ''' Parses the request into ColnEntVar and DS. It copies the menu, user, time, language,
     ''' operation, branch and screen into class fields that every entry point reads afterwards.
     ''' </summary>
     Private Function FnAssgnEvToStr(ByVal strXML As String, ByRef Coln() As Collection, ByRef DS As DataSet)
         Try
-            objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsRtn, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, DS, strerrmsg, _ScrXmlSchema)
             strconn = objBbkConfig.GetCnStr
             StrMnuId = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
