@@ -1,8 +1,8 @@
 Namespace DAL_INTACCTS
     ''' <summary>
-    ''' ARC permission register (CRT_tARCPerReg, keyed on SI_No). Saving and modifying answer "-1"
-    ''' when done; approve, reject, delete and modify answer "0" when done and "-1" when no record
-    ''' matched, which the screen shows as E001.
+    ''' ARC permission register (CRT_tARCPerReg, keyed on SI_No). Saving answers "-1" when done;
+    ''' modify, approve, reject and delete answer "0" when done and "-1" when no record matched,
+    ''' which the screen shows as E001.
     ''' </summary>
     Public Class DAL_ARCPERREG
         Inherits DAL_CreditRegister

@@ -1,7 +1,7 @@
 Namespace DAL_INTACCTS
     ''' <summary>
     ''' Cash credit limit expiry register (CRT_tCClimitExpReg, keyed on SI_No). Saving answers "-1"
-    ''' when done; approve, reject, delete and modify answer "0" when done and "-1" when no record
+    ''' when done; modify, approve, reject and delete answer "0" when done and "-1" when no record
     ''' matched, which the screen shows as E001.
     ''' </summary>
     Public Class DAL_CCLEXPREG
