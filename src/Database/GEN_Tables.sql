@@ -1,4 +1,4 @@
--- Tables shared by the screens: pick-list queries by purpose, addresses.
+-- Tables shared by the screens: pick-list queries by purpose, addresses, branches, products, internal accounts.
 CREATE TABLE IF NOT EXISTS GEN_tListItem (
     Purpose TEXT PRIMARY KEY,
     ListSQL TEXT NOT NULL
@@ -10,3 +10,39 @@ CREATE TABLE IF NOT EXISTS GEN_tAddress (
     AddrXML TEXT,
     PRIMARY KEY (Purpose, ID)
 );
+
+-- Branch names and product descriptions shown beside the account keys.
+CREATE TABLE IF NOT EXISTS GEN_tBranch (
+    BrID TEXT PRIMARY KEY,
+    BrName TEXT
+);
+CREATE TABLE IF NOT EXISTS GEN_tProduct (
+    PrdID TEXT PRIMARY KEY,
+    PrdDesc TEXT
+);
+
+-- Internal accounts and their status, keyed by BrID, PrdID and AcctID.
+CREATE TABLE IF NOT EXISTS INT_tAcctMst (
+    BrID TEXT NOT NULL,
+    PrdID TEXT NOT NULL,
+    AcctID TEXT NOT NULL,
+    AcctName TEXT,
+    AcctStatus TEXT,
+    AcctOpenDt TEXT,
+    AcctCloseDt TEXT,
+    Freezed TEXT,
+    FreezedDt TEXT,
+    CrtdBy TEXT,
+    CrtdDt TEXT,
+    LstModBy TEXT,
+    LstModDt TEXT,
+    LstApprvdBy TEXT,
+    LstApprvdDt TEXT,
+    Approve TEXT,
+    Reject TEXT,
+    SendToEdit TEXT,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Pick list of account statuses.
+INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('ACS', 'SELECT ''Open'' AS AcctStatus UNION ALL SELECT ''Closed''');

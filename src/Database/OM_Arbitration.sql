@@ -1,0 +1,97 @@
+-- Arbitration cases (OM_Arbitration): one row per OPNo, columns named as the screen's TBLCONTROL fields;
+-- the grids are kept as the grid XML the screen sends.
+CREATE TABLE IF NOT EXISTS FAM_tArbitation (
+    OPNo TEXT PRIMARY KEY,
+    BrID TEXT,
+    PrdID TEXT,
+    AcctID TEXT,
+    BoMno TEXT,
+    sdwo TEXT,
+    BroName TEXT,
+    PayOffice TEXT,
+    Designation TEXT,
+    Address TEXT,
+    LSONo TEXT,
+    Branch TEXT,
+    Date TEXT,
+    ROI TEXT,
+    PrdName TEXT,
+    PayAmt TEXT,
+    DemandNotice TEXT,
+    AckDetails TEXT,
+    RegNotice TEXT,
+    AckDetails2 TEXT,
+    Foreclor TEXT,
+    AckDetails3 TEXT,
+    ForeclosExp TEXT,
+    DoPermission TEXT,
+    FilingDt TEXT,
+    StateMentDt TEXT,
+    OthAmt TEXT,
+    HearingDt TEXT,
+    ABJNo TEXT,
+    ABJDate TEXT,
+    ABJDetl TEXT,
+    ABJOrderDt TEXT,
+    ABJAmount TEXT,
+    MPNo TEXT,
+    MPDt TEXT,
+    MPDetl TEXT,
+    OrderDt TEXT,
+    AwardDt TEXT,
+    AwrdAmount TEXT,
+    RatInterest TEXT,
+    EPDate TEXT,
+    EPAmount TEXT,
+    Asondate TEXT,
+    EPROI TEXT,
+    Writtenoff TEXT,
+    DOWritten TEXT,
+    WrittenAmt TEXT,
+    DoD2Notice TEXT,
+    DOD6Notice TEXT,
+    DOD7Notice TEXT,
+    DOD8Notice TEXT,
+    DOD9Notice TEXT,
+    D9details TEXT,
+    DOD10Notice TEXT,
+    PublicationDate TEXT,
+    Publicparticular TEXT,
+    SaleDate TEXT,
+    SaleConfirm TEXT,
+    HighBid TEXT,
+    SaleCertificateDt TEXT,
+    Legalcases TEXT,
+    ClosureLoan TEXT,
+    Withdrawal TEXT,
+    PendingSarfaesi TEXT,
+    Status TEXT,
+    NetRate TEXT,
+    Quantity TEXT,
+    Stt TEXT,
+    TotalValue TEXT,
+    GrdCoBorrower_GrdXml TEXT,
+    Mortgagor_GrdXml TEXT,
+    gurantor_GrdXml TEXT,
+    GrdDisburseDetl_GrdXml TEXT,
+    GrdDocument_GrdXml TEXT,
+    GrdMortDetl_GrdXml TEXT,
+    GrdPropertyDetl_GrdXml TEXT,
+    Approve TEXT NOT NULL DEFAULT 'N'
+);
+
+-- Loan account details a new case starts from, keyed by BrID, PrdID and AcctID.
+CREATE TABLE IF NOT EXISTS FAM_tLoanAppl (
+    BrID TEXT NOT NULL, PrdID TEXT NOT NULL, AcctID TEXT NOT NULL,
+    LsoNo TEXT, Branch TEXT, Date TEXT, ROI TEXT, PrdName TEXT, PayAmt TEXT,
+    CusID TEXT, Snwo TEXT, MemberName TEXT, ForeclosExp TEXT,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Coborrowers (BrID TEXT, PrdID TEXT, AcctID TEXT, CoBorrowerName TEXT, Relation TEXT);
+CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Mortgagors (BrID TEXT, PrdID TEXT, AcctID TEXT, MortgagorName TEXT, PropertyDetl TEXT);
+CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Gurantors (BrID TEXT, PrdID TEXT, AcctID TEXT, GurantorName TEXT, Address TEXT);
+CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Disbursements (BrID TEXT, PrdID TEXT, AcctID TEXT, DisbDt TEXT, DisbAmt TEXT);
+
+-- Charges that apply to a product, the LCharge pick list (@P_PrdID, "Manual" when the screen has no product).
+CREATE TABLE IF NOT EXISTS GEN_tPrdCharge (PrdID TEXT NOT NULL, ChargeID TEXT NOT NULL, ChargeDesc TEXT, PRIMARY KEY (PrdID, ChargeID));
+INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('LCharge', 'SELECT ChargeID, ChargeDesc FROM GEN_tPrdCharge WHERE PrdID = @P_PrdID');
