@@ -17,7 +17,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>The product id of the product named on the screen (by id or name), "" when there is none (V009).</summary>
         Public Function FnChkProductID_VAL(ByVal strUnqID As String, ByVal strProduct As String) As String
-            Dim objPrdID As Object = objCon.FnExecScalar(strUnqID, "SELECT PrdID FROM GEN_tProduct WHERE PrdID = @Prd OR PrdName = @Prd", "@Prd", strProduct)
+            Dim objPrdID As Object = objCon.FnExecScalar(strUnqID, "SELECT PrdID FROM GEN_tProduct WHERE PrdID = @Prd OR PrdDesc = @Prd", "@Prd", strProduct)
             Return If(objPrdID Is Nothing OrElse IsDBNull(objPrdID), "", CStr(objPrdID))
         End Function
 

@@ -11,7 +11,7 @@ Public Class OM_SARPERREGTests
     Public Sub New()
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main Road')")
-        TestDb.Execute("INSERT INTO GEN_tProduct (PrdID, PrdName) VALUES ('HL', 'Housing')")
+        TestDb.Execute("INSERT INTO GEN_tProduct (PrdID, PrdDesc) VALUES ('HL', 'Housing')")
     End Sub
 
     Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strBranch As String = "001", Optional ByVal strPK As String = "0", Optional ByVal strCount As String = "700000", Optional ByVal strProduct As String = "Housing") As String
