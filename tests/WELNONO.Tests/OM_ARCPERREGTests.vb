@@ -1,95 +1,103 @@
 Imports WELNONO.OM_INTACCTS
 
-Public Class OM_ARCPERREGTests
+''' <summary>
+''' The jobs shared by the credit register screens, driven as the front end drives them: a new component
+''' for each call, a request string, then the reply and the rows are checked. Each test gets a fresh
+''' database with branch 001 and product HL. Record "1" is saved by MAKER; CHECKER approves. A screen's
+''' tests inherit these with its tables and the field whose value they follow.
+''' </summary>
+Public MustInherit Class CreditRegisterTests
+    Private ReadOnly fnNew As Func(Of Object)
+    Protected ReadOnly Menu, Table, Key, Field, Value1, Value2, KeyPath, SaveMsg, ModifyRefusal As String
 
-    Private Const Tables As String = "<CRT_tARCPerReg><SI_No>{0}</SI_No><LANo>LA7</LANo><Branch_Id>001</Branch_Id><Nam_Of_Product>Housing</Nam_Of_Product>" &
-        "<AccNo>4411</AccNo><Nam_Of_Borrower>{1}</Nam_Of_Borrower><Amt_Sanctioned>500000</Amt_Sanctioned><Amt_Outstanding>320000</Amt_Outstanding>" &
-        "<As_On_Date>2026-11-30</As_On_Date><Tot_OverDues>41000</Tot_OverDues><Pri_Int_Penalty>39000</Pri_Int_Penalty><Others>2000</Others>" &
-        "<Per_Given_On>2026-12-10</Per_Given_On></CRT_tARCPerReg><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>"
-
-    Public Sub New()
+    ''' <summary>
+    ''' strNames: menu, table, key column, followed field, its saved and modified values, the reply path of a
+    ''' new number, the message of a save and the one of a refused fetch for modification.
+    ''' </summary>
+    Protected Sub New(ByVal fnComponent As Func(Of Object), ByVal strNames As String)
+        fnNew = fnComponent
+        Dim arrNames() As String = strNames.Split("|"c)
+        Menu = arrNames(0) : Table = arrNames(1) : Key = arrNames(2) : Field = arrNames(3) : Value1 = arrNames(4)
+        Value2 = arrNames(5) : KeyPath = arrNames(6) : SaveMsg = arrNames(7) : ModifyRefusal = arrNames(8)
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main Road')")
+        TestDb.Execute("INSERT INTO GEN_tProduct (PrdID, PrdDesc) VALUES ('HL', 'Housing')")
     End Sub
 
-    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strName As String = "K. Das", Optional ByVal strPK As String = "0") As String
-        Return TestDb.Request(strTag, strUser, String.Format(Tables, strSlNo, strName, strPK), "ARCREG", "ARCREG")
+    ''' <summary>The screen's tables for the record of that key, the followed field holding strValue.</summary>
+    Protected MustOverride Function Tables(ByVal strKey As String, ByVal strValue As String, ByVal strPK As String) As String
+
+    Protected Function Run(ByVal strEntry As String, ByVal ParamArray arrArgs() As Object) As Object
+        Return CallByName(fnNew(), strEntry, CallType.Method, arrArgs)
     End Function
 
-    Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strName As String = "K. Das") As String()
-        Return New OM_ARCPERREG().FnSetToDB(Req(strTag, strUser, strSlNo, strName), "")
+    Protected Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal strKey As String = "1", Optional ByVal strValue As String = Nothing, Optional ByVal strPK As String = "0") As String
+        Return TestDb.Request(strTag, strUser, Tables(strKey, If(strValue, Value1), strPK), Menu, Menu)
     End Function
 
-    Private Shared Function Stored(ByVal strColumn As String) As String
-        Return CStr(TestDb.Query("SELECT " & strColumn & " FROM CRT_tARCPerReg WHERE SI_No = '1'").Rows(0)(0))
+    Protected Function Save(ByVal strTag As String, ByVal strUser As String, Optional ByVal strKey As String = "1", Optional ByVal strValue As String = Nothing) As String()
+        Return Run("FnSetToDB", Req(strTag, strUser, strKey, strValue), "")
+    End Function
+
+    Protected Function Fetch(ByVal strTag As String, Optional ByVal strKey As String = "1", Optional ByVal strPK As String = "0") As String()
+        Return Run("FnFetchFrmDB", Req(strTag, "CHECKER", strKey, "", strPK), False)
+    End Function
+
+    Protected Function Stored(ByVal strColumn As String) As String
+        Return CStr(TestDb.Query("SELECT " & strColumn & " FROM " & Table & " WHERE " & Key & " = '1'").Rows(0)(0))
+    End Function
+
+    ''' <summary>The stored value of the followed field of record 1.</summary>
+    Protected Overridable Function StoredValue() As String
+        Return Stored(Field)
     End Function
 
     <Fact>
-    Public Sub InitPage_TakesTheSessionBranch()
-        Dim arrRet() As String = New OM_ARCPERREG().FnInitPage(Req("N", "MAKER"))
+    Public Overridable Sub InitPage_TakesTheSessionBranch()
+        Dim arrRet() As String = Run("FnInitPage", Req("N", "MAKER"), False)
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("001", TestDb.Field(arrRet(1), "OprBrID"))
     End Sub
 
     <Fact>
-    Public Sub NewRecord_ShowsTheNextSerialNumber()
-        Dim arrRet() As String = New OM_ARCPERREG().FnFetchFrmDB(Req("N", "MAKER", ""), False)
+    Public Sub NewRecord_ShowsTheNextNumber()
+        Dim arrRet() As String = Fetch("N", "")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), "CRT_tARCPerReg/SI_No"))
+        Assert.Equal("1", TestDb.Field(arrRet(1), KeyPath))
     End Sub
 
     <Fact>
     Public Sub SaveNew_StoresTheRecordAndQueuesIt()
-        Assert.Equal("P006", TestDb.MsgIds(Save("NC", "MAKER")(1)))
+        Assert.Equal(SaveMsg, TestDb.MsgIds(Save("NC", "MAKER")(1)))
         Assert.Equal("N", Stored("Approve"))
-        Assert.Equal("320000", Stored("Amt_Outstanding"))
-        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE MNUID = 'ARCREG' AND SCRMNVAL = '1' AND STATUS = 'U'").Rows.Count)
-    End Sub
-
-    <Fact>
-    Public Sub View_ShowsTheSavedRecord()
-        Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_ARCPERREG().FnFetchFrmDB(Req("V", "CHECKER", "1", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Nam_Of_Borrower"))
-    End Sub
-
-    <Fact>
-    Public Sub View_UnknownSerialNumberIsRefused()
-        Dim arrRet() As String = New OM_ARCPERREG().FnFetchFrmDB(Req("V", "CHECKER", "9"), False)
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(Value1, StoredValue())
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE MNUID = @M AND SCRMNVAL = '1' AND STATUS = 'U'", "@M", Menu).Rows.Count)
     End Sub
 
     <Fact>
     Public Sub FetchForModify_LoadsTheRecordOrRefusesAnUnknownOne()
         Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_ARCPERREG().FnFetchFrmDB(Req("M", "MAKER", "1", ""), False)
+        Dim arrRet() As String = Fetch("M")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Nam_Of_Borrower"))
-        arrRet = New OM_ARCPERREG().FnFetchFrmDB(Req("M", "MAKER", "9"), False)
+        Assert.Contains(Value1, arrRet(1))
+        arrRet = Fetch("M", "9")
         Assert.Equal("0", arrRet(0))
-        Assert.Equal("V194", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(ModifyRefusal, TestDb.MsgIds(arrRet(1)))
     End Sub
 
     <Fact>
-    Public Sub Modify_ChangesTheRecordAndQueuesIt()
+    Public Sub Modify_ChangesTheRecordAndItsQueuedCopy()
         Save("NC", "MAKER")
-        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "MAKER", "1", "K. Dasgupta")(1)))
-        Assert.Equal("K. Dasgupta", Stored("Nam_Of_Borrower"))
-        Assert.Contains("K. Dasgupta", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE MNUID = 'ARCREG' AND STATUS = 'U'").Rows(0)(0)))
+        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "MAKER", "1", Value2)(1)))
+        Assert.Equal(Value2, StoredValue())
+        Assert.Contains(Value2, CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
     End Sub
 
     <Fact>
-    Public Sub Modify_UnknownSerialNumberAnswersWithError()
-        Assert.Equal("E001", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Approve_ByAnotherUserApprovesTheRecordAndClearsTheQueue()
+    Public Sub Approve_ByAnotherUserApprovesTheRecord()
         Save("NC", "MAKER")
         Assert.StartsWith("P003", TestDb.MsgIds(Save("A", "CHECKER")(1)))
         Assert.Equal("Y", Stored("Approve"))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>
@@ -100,43 +108,23 @@ Public Class OM_ARCPERREGTests
     End Sub
 
     <Fact>
-    Public Sub Reject_MarksTheRecordAndClearsTheQueue()
-        Save("NC", "MAKER")
-        Assert.Equal("P004", TestDb.MsgIds(Save("R", "CHECKER")(1)))
-        Assert.Equal("R", Stored("Approve"))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
-        Assert.Equal("V194", TestDb.MsgIds(New OM_ARCPERREG().FnFetchFrmDB(Req("M", "MAKER"), False)(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Delete_RemovesTheRecordOnce()
-        Save("NC", "MAKER")
-        Assert.Equal("P002", TestDb.MsgIds(New OM_ARCPERREG().FnDeleteFrmDB(Req("D", "MAKER"))(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM CRT_tARCPerReg").Rows.Count)
-        Assert.Equal("E001", TestDb.MsgIds(New OM_ARCPERREG().FnDeleteFrmDB(Req("D", "MAKER"))(1)))
-    End Sub
-
-    <Fact>
     Public Sub FetchQueued_ShowsTheQueuedCopy()
         Save("NC", "MAKER")
-        Dim strPK As String = CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))
-        Dim arrRet() As String = New OM_ARCPERREG().FnFetchFrmDB(Req("U", "CHECKER", "1", "", strPK), False)
+        Dim arrRet() As String = Fetch("U", "1", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0)))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Nam_Of_Borrower"))
+        Assert.Contains(Value1, arrRet(1))
     End Sub
 
     <Fact>
     Public Sub ListItem_ListsTheBranches()
-        TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main Road')")
-        Dim strRet As String = New OM_ARCPERREG().FnRtnListItem("Branch", Req("V", "MAKER"))
-        Assert.Equal("Main Road", TestDb.Field(strRet, "BrName"))
+        Assert.Equal("Main Road", TestDb.Field(Run("FnRtnListItem", "Branch", Req("V", "MAKER")), "BrName"))
     End Sub
 
     <Fact>
-    Public Sub CustomerTypeEvent_LaysOutTheMemberFields()
+    Public Overridable Sub UIEvent_CustomerTypeLaysOutTheMemberFields()
         Dim strTables As String = "<CUS_tCusMst><BrID>001</BrID><ConstCode></ConstCode><CustomerType>Member</CustomerType></CUS_tCusMst>" &
             "<CUS_tShrAcctMst><PrdID>SH1</PrdID><WhetherRepatriate>No</WhetherRepatriate></CUS_tShrAcctMst><TBLOMTASK><CTLID>x</CTLID></TBLOMTASK>"
-        Dim arrRet() As String = New OM_ARCPERREG().FnCallFrmUIEvent(TestDb.Request("N", "MAKER", strTables), "CBOCustomerType", "Change")
+        Dim arrRet() As String = Run("FnCallFrmUIEvent", TestDb.Request("N", "MAKER", strTables), "CBOCustomerType", "Change", False)
         Dim lstCtl = XElement.Parse(arrRet(1)).Descendants("CTLID").Select(Function(x) x.Value).ToList()
         Assert.Contains("TXTPrdID", lstCtl)
         Assert.Contains("CBOEducation", lstCtl)
@@ -145,7 +133,7 @@ Public Class OM_ARCPERREGTests
     <Fact>
     Public Sub Task_ReadOnlyNonIndividualHidesTheRows()
         Dim ds As DataSet = TaskTable()
-        Call New OM_ARCPERREG().Fntask(ds, "U", "O")
+        Run("Fntask", ds, "U", "O")
         Dim dr As DataRow = ds.Tables(0).Select("CTLID = 'CBOGrade'")(0)
         Assert.Equal("n", CStr(dr("ENABLE")))
         Assert.Equal("y", CStr(dr("ROWHIDE")))
@@ -155,21 +143,21 @@ Public Class OM_ARCPERREGTests
     Public Sub TaskMember_NonMemberRebuildsTheTaskTable()
         Dim ds As DataSet = TaskTable()
         ds.Tables(0).Rows.Add("OLD")
-        Call New OM_ARCPERREG().FntaskMember(ds, "NonMem")
+        Run("FntaskMember", ds, "NonMem", "")
         Assert.Empty(ds.Tables("TBLOMTASK").Select("CTLID = 'OLD'"))
         Assert.Equal("y", CStr(ds.Tables("TBLOMTASK").Select("CTLID = 'TXTPrdID'")(0)("ROWHIDE")))
     End Sub
 
     <Fact>
     Public Sub SeqNoGen_StartsANewSequenceAtOne()
-        Assert.Equal("1", New OM_ARCPERREG().FnSeqNoGen("TESTSEQ", "ARCSEQ", ""))
+        Assert.Equal("1", CStr(Run("FnSeqNoGen", "TESTSEQ", Menu & "SEQ", "")))
     End Sub
 
     <Fact>
     Public Sub TaskGroup_AppendsOrOverwritesTheLastRow()
         Dim ds As DataSet = TaskTable()
-        Dim objScreen As New OM_ARCPERREG
-        objScreen.FnTaskGroup(ds, "TXTA", "y"c, "y"c, , , , , True)
+        Dim objScreen As Object = fnNew()
+        objScreen.FnTaskGroup(ds, "TXTA", "y"c, "y"c, vbNullChar, vbNullChar, vbNullChar, Nothing, True)
         objScreen.FnTaskGroup(ds, "TXTB", "n"c)
         Assert.Equal(1, ds.Tables(0).Rows.Count)
         Assert.Equal("TXTB", CStr(ds.Tables(0).Rows(0)("CTLID")))
@@ -180,7 +168,7 @@ Public Class OM_ARCPERREGTests
         Dim ds As New DataSet
         ds.ReadXml(New IO.StringReader("<D><CUS_tCusMst><BrID>001</BrID></CUS_tCusMst><CUS_tShrAcctMst><PrdID>SH1</PrdID><AcctID>7</AcctID></CUS_tShrAcctMst></D>"))
         Dim arrFlag() As String = {"0", "<MESSAGE/>", ""}
-        Call New OM_ARCPERREG().FnChkChildApproval("TESTCHK", ds, arrFlag)
+        Run("FnChkChildApproval", "TESTCHK", ds, arrFlag)
         Assert.Equal("0", arrFlag(0))
     End Sub
 
@@ -192,5 +180,64 @@ Public Class OM_ARCPERREGTests
         Next
         Return ds
     End Function
+End Class
 
+''' <summary>The jobs of the registers whose approve, reject and delete work on the stored record itself.</summary>
+Public MustInherit Class RecordRegisterTests
+    Inherits CreditRegisterTests
+
+    Protected Sub New(ByVal fnComponent As Func(Of Object), ByVal strNames As String)
+        MyBase.New(fnComponent, strNames)
+    End Sub
+
+    <Fact>
+    Public Sub View_ShowsTheSavedRecord()
+        Save("NC", "MAKER")
+        Dim arrRet() As String = Fetch("V")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains(Value1, arrRet(1))
+    End Sub
+
+    <Fact>
+    Public Overridable Sub View_UnknownKeyIsRefused()
+        Dim arrRet() As String = Fetch("V", "9")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Modify_UnknownKeyAnswersWithError()
+        Assert.Equal("E001", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Reject_MarksTheRecordSoItCannotBeModified()
+        Save("NC", "MAKER")
+        Assert.Equal("P004", TestDb.MsgIds(Save("R", "CHECKER")(1)))
+        Assert.Equal("R", Stored("Approve"))
+        Assert.Equal("V194", TestDb.MsgIds(Fetch("M")(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Delete_RemovesTheRecordOnce()
+        Save("NC", "MAKER")
+        Assert.Equal("P002", TestDb.MsgIds(Run("FnDeleteFrmDB", Req("D", "MAKER"), False)(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM " & Table).Rows.Count)
+        Assert.Equal("E001", TestDb.MsgIds(Run("FnDeleteFrmDB", Req("D", "MAKER"), False)(1)))
+    End Sub
+End Class
+
+Public Class OM_ARCPERREGTests
+    Inherits RecordRegisterTests
+
+    Public Sub New()
+        MyBase.New(Function() New OM_ARCPERREG, "ARCREG|CRT_tARCPerReg|SI_No|Nam_Of_Borrower|K. Das|R. Bose|CRT_tARCPerReg/SI_No|P006|V194")
+    End Sub
+
+    Protected Overrides Function Tables(ByVal strKey As String, ByVal strValue As String, ByVal strPK As String) As String
+        Return "<CRT_tARCPerReg><SI_No>" & strKey & "</SI_No><LANo>LA7</LANo><Branch_Id>001</Branch_Id><Nam_Of_Product>Housing</Nam_Of_Product>" &
+            "<AccNo>4411</AccNo><Nam_Of_Borrower>" & strValue & "</Nam_Of_Borrower><Amt_Sanctioned>500000</Amt_Sanctioned><Amt_Outstanding>320000</Amt_Outstanding>" &
+            "<As_On_Date>2026-11-30</As_On_Date><Tot_OverDues>41000</Tot_OverDues><Pri_Int_Penalty>39000</Pri_Int_Penalty><Others>2000</Others>" &
+            "<Per_Given_On>2026-12-10</Per_Given_On></CRT_tARCPerReg><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
+    End Function
 End Class

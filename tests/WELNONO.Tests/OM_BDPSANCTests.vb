@@ -1,109 +1,41 @@
 Imports WELNONO.OM_INTACCTS
 
-Public Class OM_BDPSANCTests
+''' <summary>
+''' The jobs of the registers that show a record only once no entry of it waits for approval, reject only
+''' the queued entry and delete the queued entries of a customer key.
+''' </summary>
+Public MustInherit Class QueueCheckedRegisterTests
+    Inherits CreditRegisterTests
 
-    Private Const Tables As String = "<CRT_tBDPSanction><SI_No>{0}</SI_No><Branch_Name>{1}</Branch_Name><Date_Of_Receipt>2026-12-03</Date_Of_Receipt>" &
-        "<No_Of_Ac_Sanctioned>{3}</No_Of_Ac_Sanctioned><Amount>1250000</Amount><Monthname>November</Monthname><Yearname>2026</Yearname>" &
-        "<Verified_On>2026-12-05</Verified_On><Remarks>Checked</Remarks></CRT_tBDPSanction><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL>" &
-        "<TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>"
-
-    Public Sub New()
-        TestDb.Fresh()
-        TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main Road')")
+    Protected Sub New(ByVal fnComponent As Func(Of Object), ByVal strNames As String)
+        MyBase.New(fnComponent, strNames)
     End Sub
 
-    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strBranch As String = "Main Road", Optional ByVal strPK As String = "0", Optional ByVal strCount As String = "14") As String
-        Return TestDb.Request(strTag, strUser, String.Format(Tables, strSlNo, strBranch, strPK, strCount), "BDPS", "BDPS")
-    End Function
-
-    Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strCount As String = "14") As String()
-        Return New OM_BDPSANC().FnSetToDB(Req(strTag, strUser, strSlNo, "Main Road", "0", strCount), "")
-    End Function
-
-    Private Shared Function Stored(ByVal strColumn As String) As String
-        Return CStr(TestDb.Query("SELECT " & strColumn & " FROM CRT_tBDPSanction WHERE SI_No = '1'").Rows(0)(0))
-    End Function
-
     <Fact>
-    Public Sub InitPage_AnswersWithTheScreen()
-        Dim arrRet() As String = New OM_BDPSANC().FnInitPage(Req("N", "MAKER"))
+    Public Overrides Sub InitPage_TakesTheSessionBranch()
+        Dim arrRet() As String = Run("FnInitPage", Req("N", "MAKER"), False)
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Main Road", TestDb.Field(arrRet(1), "Branch_Name"))
-    End Sub
-
-    <Fact>
-    Public Sub NewRecord_ShowsTheNextSerialNumber()
-        Dim arrRet() As String = New OM_BDPSANC().FnFetchFrmDB(Req("N", "MAKER", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), "CRT_tBDPSanction/SI_No"))
-    End Sub
-
-    <Fact>
-    Public Sub SaveNew_StoresTheRecordAndQueuesIt()
-        Assert.Equal("P006", TestDb.MsgIds(Save("NC", "MAKER")(1)))
-        Assert.Equal("N", Stored("Approve"))
-        Assert.Equal("14", Stored("No_Of_Ac_Sanctioned"))
-        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE MNUID = 'BDPS' AND SCRMNVAL = '1' AND STATUS = 'U'").Rows.Count)
-    End Sub
-
-    <Fact>
-    Public Sub SaveNew_UnknownBranchIsRefused()
-        Dim arrRet() As String = New OM_BDPSANC().FnSetToDB(Req("NC", "MAKER", "1", "Nowhere"), "")
-        Assert.Equal("V012", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM CRT_tBDPSanction").Rows.Count)
+        Assert.Equal(Value1, TestDb.Field(arrRet(1), Field))
     End Sub
 
     <Fact>
     Public Sub View_PendingRecordIsRefusedUntilApproved()
         Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_BDPSANC().FnFetchFrmDB(Req("V", "CHECKER", "1", ""), False)
+        Dim arrRet() As String = Fetch("V")
         Assert.Equal("1", arrRet(0))
         Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
         Save("A", "CHECKER")
-        arrRet = New OM_BDPSANC().FnFetchFrmDB(Req("V", "CHECKER", "1", ""), False)
+        arrRet = Fetch("V")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Main Road", TestDb.Field(arrRet(1), "Branch_Name"))
+        Assert.Equal(Value1, TestDb.Field(arrRet(1), Field))
         Assert.Equal("A", TestDb.Field(arrRet(1), "evRecStatus"))
     End Sub
 
     <Fact>
-    Public Sub View_UnknownSerialNumberIsRefused()
-        Dim arrRet() As String = New OM_BDPSANC().FnFetchFrmDB(Req("V", "CHECKER", "9"), False)
+    Public Sub View_UnknownKeyIsRefused()
+        Dim arrRet() As String = Fetch("V", "9")
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
-    End Sub
-
-    <Fact>
-    Public Sub FetchForModify_LoadsTheRecordOrRefusesAnUnknownOne()
-        Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_BDPSANC().FnFetchFrmDB(Req("M", "MAKER", "1", "", "0", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("14", TestDb.Field(arrRet(1), "No_Of_Ac_Sanctioned"))
-        arrRet = New OM_BDPSANC().FnFetchFrmDB(Req("M", "MAKER", "9"), False)
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("V015", TestDb.MsgIds(arrRet(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Modify_ChangesTheRecordAndItsQueuedCopy()
-        Save("NC", "MAKER")
-        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "MAKER", "1", "16")(1)))
-        Assert.Equal("16", Stored("No_Of_Ac_Sanctioned"))
-        Assert.Contains("<No_Of_Ac_Sanctioned>16<", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
-    End Sub
-
-    <Fact>
-    Public Sub Approve_ByAnotherUserApprovesTheRecord()
-        Save("NC", "MAKER")
-        Assert.StartsWith("P003", TestDb.MsgIds(Save("A", "CHECKER")(1)))
-        Assert.Equal("Y", Stored("Approve"))
-    End Sub
-
-    <Fact>
-    Public Sub Approve_ByTheMakerIsRefused()
-        Save("NC", "MAKER")
-        Assert.Equal("P014", TestDb.MsgIds(Save("A", "MAKER")(1)))
-        Assert.Equal("N", Stored("Approve"))
     End Sub
 
     <Fact>
@@ -115,89 +47,35 @@ Public Class OM_BDPSANCTests
 
     <Fact>
     Public Sub Delete_ClearsTheQueueEntriesOfTheCustomerKey()
-        TestDb.Execute("INSERT INTO FRW_tUnAuth (SCRXML, MNUID, SCRMNVAL) VALUES ('<D/>', 'BDPS', '001|C9')")
+        TestDb.Execute("INSERT INTO FRW_tUnAuth (SCRXML, MNUID, SCRMNVAL) VALUES ('<D/>', @M, '001|C9')", "@M", Menu)
         Dim strTables As String = "<CUS_tCusMst><BrId>001</BrId><CusID>C9</CusID><MemLName>Rao</MemLName></CUS_tCusMst>" &
             "<TBLCONTROL><ScrMVal></ScrMVal><MnuID></MnuID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>0</HDU_PK_ID></TBLCONTROLDEF>"
-        Dim arrRet() As String = New OM_BDPSANC().FnDeleteFrmDB(TestDb.Request("D", "MAKER", strTables, "BDPS", "BDPS"))
+        Dim arrRet() As String = Run("FnDeleteFrmDB", TestDb.Request("D", "MAKER", strTables, Menu, Menu), False)
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("P002", TestDb.MsgIds(arrRet(1)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
+End Class
 
-    <Fact>
-    Public Sub FetchQueued_ShowsTheQueuedCopy()
-        Save("NC", "MAKER")
-        Dim strPK As String = CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))
-        Dim arrRet() As String = New OM_BDPSANC().FnFetchFrmDB(Req("U", "CHECKER", "1", "", strPK, ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("14", TestDb.Field(arrRet(1), "No_Of_Ac_Sanctioned"))
+''' <summary>BDP sanction register: the jobs of QueueCheckedRegisterTests, and the branch named on the screen must exist.</summary>
+Public Class OM_BDPSANCTests
+    Inherits QueueCheckedRegisterTests
+
+    Public Sub New()
+        MyBase.New(Function() New OM_BDPSANC, "BDPS|CRT_tBDPSanction|SI_No|Remarks|Checked by AGM|Rechecked by DGM|CRT_tBDPSanction/SI_No|P006|V015")
     End Sub
 
-    <Fact>
-    Public Sub ListItem_ListsTheBranches()
-        Dim strRet As String = New OM_BDPSANC().FnRtnListItem("Branch", Req("V", "MAKER"))
-        Assert.Equal("Main Road", TestDb.Field(strRet, "BrName"))
-    End Sub
-
-    <Fact>
-    Public Sub CustomerTypeEvent_LaysOutTheMemberFields()
-        Dim strTables As String = "<CUS_tCusMst><BrID>001</BrID><ConstCode></ConstCode><CustomerType>Member</CustomerType></CUS_tCusMst>" &
-            "<CUS_tShrAcctMst><PrdID>SH1</PrdID><WhetherRepatriate>No</WhetherRepatriate></CUS_tShrAcctMst><TBLOMTASK><CTLID>x</CTLID></TBLOMTASK>"
-        Dim arrRet() As String = New OM_BDPSANC().FnCallFrmUIEvent(TestDb.Request("N", "MAKER", strTables), "CBOCustomerType", "Change")
-        Dim lstCtl = XElement.Parse(arrRet(1)).Descendants("CTLID").Select(Function(x) x.Value).ToList()
-        Assert.Contains("TXTPrdID", lstCtl)
-        Assert.Contains("CBOEducation", lstCtl)
-    End Sub
-
-    <Fact>
-    Public Sub Task_ReadOnlyNonIndividualHidesTheRows()
-        Dim ds As DataSet = TaskTable()
-        Call New OM_BDPSANC().Fntask(ds, "U", "O")
-        Dim dr As DataRow = ds.Tables(0).Select("CTLID = 'CBOGrade'")(0)
-        Assert.Equal("n", CStr(dr("ENABLE")))
-        Assert.Equal("y", CStr(dr("ROWHIDE")))
-    End Sub
-
-    <Fact>
-    Public Sub TaskMember_NonMemberRebuildsTheTaskTable()
-        Dim ds As DataSet = TaskTable()
-        ds.Tables(0).Rows.Add("OLD")
-        Call New OM_BDPSANC().FntaskMember(ds, "NonMem")
-        Assert.Empty(ds.Tables("TBLOMTASK").Select("CTLID = 'OLD'"))
-        Assert.Equal("y", CStr(ds.Tables("TBLOMTASK").Select("CTLID = 'TXTPrdID'")(0)("ROWHIDE")))
-    End Sub
-
-    <Fact>
-    Public Sub SeqNoGen_StartsANewSequenceAtOne()
-        Assert.Equal("1", New OM_BDPSANC().FnSeqNoGen("TESTSEQ", "BDPSEQ", ""))
-    End Sub
-
-    <Fact>
-    Public Sub TaskGroup_AppendsOrOverwritesTheLastRow()
-        Dim ds As DataSet = TaskTable()
-        Dim objScreen As New OM_BDPSANC
-        objScreen.FnTaskGroup(ds, "TXTA", "y"c, "y"c, , , , , True)
-        objScreen.FnTaskGroup(ds, "TXTB", "n"c)
-        Assert.Equal(1, ds.Tables(0).Rows.Count)
-        Assert.Equal("TXTB", CStr(ds.Tables(0).Rows(0)("CTLID")))
-    End Sub
-
-    <Fact>
-    Public Sub ChkChildApproval_KeepsTheRefusalPassedIn()
-        Dim ds As New DataSet
-        ds.ReadXml(New IO.StringReader("<D><CUS_tCusMst><BrID>001</BrID></CUS_tCusMst><CUS_tShrAcctMst><PrdID>SH1</PrdID><AcctID>7</AcctID></CUS_tShrAcctMst></D>"))
-        Dim arrFlag() As String = {"0", "<MESSAGE/>", ""}
-        Call New OM_BDPSANC().FnChkChildApproval("TESTCHK", ds, arrFlag)
-        Assert.Equal("0", arrFlag(0))
-    End Sub
-
-    Private Shared Function TaskTable() As DataSet
-        Dim ds As New DataSet
-        ds.Tables.Add("TBLOMTASK")
-        For Each strCol As String In {"CTLID", "ENABLE", "VISIBLE", "READONLY", "ROWHIDE", "CLEARCTL", "FOCUSTOCTRL"}
-            ds.Tables(0).Columns.Add(strCol)
-        Next
-        Return ds
+    Protected Overrides Function Tables(ByVal strKey As String, ByVal strValue As String, ByVal strPK As String) As String
+        Return "<CRT_tBDPSanction><SI_No>" & strKey & "</SI_No><Branch_Name>Main Road</Branch_Name><Date_Of_Receipt>2026-12-03</Date_Of_Receipt>" &
+            "<No_Of_Ac_Sanctioned>14</No_Of_Ac_Sanctioned><Amount>1250000</Amount><Monthname>November</Monthname><Yearname>2026</Yearname>" &
+            "<Verified_On>2026-12-05</Verified_On><Remarks>" & strValue & "</Remarks></CRT_tBDPSanction><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL>" &
+            "<TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
+    <Fact>
+    Public Sub SaveNew_UnknownBranchIsRefused()
+        Dim arrRet() As String = Run("FnSetToDB", Req("NC", "MAKER").Replace("Main Road", "Nowhere"), "")
+        Assert.Equal("V012", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM CRT_tBDPSanction").Rows.Count)
+    End Sub
 End Class

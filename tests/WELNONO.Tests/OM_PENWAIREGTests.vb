@@ -1,205 +1,26 @@
 Imports WELNONO.OM_INTACCTS
 
+''' <summary>Penalty waiver register: the jobs of RecordRegisterTests (OM_ARCPERREGTests.vb), and a refused save.</summary>
 Public Class OM_PENWAIREGTests
-
-    Private Const Tables As String = "<CRT_tPenWaiReg><SI_No>{0}</SI_No><Date_Of_Receipt>2026-12-02</Date_Of_Receipt><LANo>LA3</LANo><Branch_Id>001</Branch_Id>" &
-        "<Product_Name>Vehicle loan</Product_Name><AccNo>7301</AccNo><Name_Of_The_Party>{1}</Name_Of_The_Party><Name_Of_Gurantor>P. Rao</Name_Of_Gurantor>" &
-        "<Loan_Amount>300000</Loan_Amount><Total_Dues>52000</Total_Dues><Int_Penalty_Charge>6000</Int_Penalty_Charge><Penalty_Waived>4500</Penalty_Waived>" &
-        "<Dat_Of_Sanction>2026-12-09</Dat_Of_Sanction><Tot_Amt_Collected>47500</Tot_Amt_Collected><Dat_Of_Collection>2026-12-11</Dat_Of_Collection>" &
-        "<Remarks>One-time settlement</Remarks></CRT_tPenWaiReg><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>"
+    Inherits RecordRegisterTests
 
     Public Sub New()
-        TestDb.Fresh()
+        MyBase.New(Function() New OM_PENWAIREG, "PENWAI|CRT_tPenWaiReg|SI_No|Name_Of_The_Party|M. Nair|T. Joseph|CRT_tPenWaiReg/SI_No|P020|V194")
     End Sub
 
-    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strName As String = "K. Das", Optional ByVal strPK As String = "0") As String
-        Return TestDb.Request(strTag, strUser, String.Format(Tables, strSlNo, strName, strPK), "PENWAI", "PENWAI")
+    Protected Overrides Function Tables(ByVal strKey As String, ByVal strValue As String, ByVal strPK As String) As String
+        Return "<CRT_tPenWaiReg><SI_No>" & strKey & "</SI_No><Date_Of_Receipt>2026-12-02</Date_Of_Receipt><LANo>LA3</LANo><Branch_Id>001</Branch_Id>" &
+            "<Product_Name>Vehicle loan</Product_Name><AccNo>7301</AccNo><Name_Of_The_Party>" & strValue & "</Name_Of_The_Party><Name_Of_Gurantor>P. Rao</Name_Of_Gurantor>" &
+            "<Loan_Amount>300000</Loan_Amount><Total_Dues>52000</Total_Dues><Int_Penalty_Charge>6000</Int_Penalty_Charge><Penalty_Waived>4500</Penalty_Waived>" &
+            "<Dat_Of_Sanction>2026-12-09</Dat_Of_Sanction><Tot_Amt_Collected>47500</Tot_Amt_Collected><Dat_Of_Collection>2026-12-11</Dat_Of_Collection>" &
+            "<Remarks>One-time settlement</Remarks></CRT_tPenWaiReg><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
-
-    Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, Optional ByVal strSlNo As String = "1", Optional ByVal strName As String = "K. Das") As String()
-        Return New OM_PENWAIREG().FnSetToDB(Req(strTag, strUser, strSlNo, strName), "")
-    End Function
-
-    Private Shared Function Stored(ByVal strColumn As String) As String
-        Return CStr(TestDb.Query("SELECT " & strColumn & " FROM CRT_tPenWaiReg WHERE SI_No = '1'").Rows(0)(0))
-    End Function
-
-    <Fact>
-    Public Sub InitPage_TakesTheSessionBranch()
-        Dim arrRet() As String = New OM_PENWAIREG().FnInitPage(Req("N", "MAKER"))
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("001", TestDb.Field(arrRet(1), "OprBrID"))
-    End Sub
-
-    <Fact>
-    Public Sub NewRecord_ShowsTheNextSerialNumber()
-        Dim arrRet() As String = New OM_PENWAIREG().FnFetchFrmDB(Req("N", "MAKER", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), "CRT_tPenWaiReg/SI_No"))
-    End Sub
-
-    <Fact>
-    Public Sub SaveNew_StoresTheRecordAndQueuesIt()
-        Assert.Equal("P020", TestDb.MsgIds(Save("NC", "MAKER")(1)))
-        Assert.Equal("N", Stored("Approve"))
-        Assert.Equal("4500", Stored("Penalty_Waived"))
-        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE MNUID = 'PENWAI' AND SCRMNVAL = '1' AND STATUS = 'U'").Rows.Count)
-    End Sub
 
     <Fact>
     Public Sub SaveNew_TakenSerialNumberIsRefusedAndNothingChanges()
         Save("NC", "MAKER")
-        Assert.Equal("E001", TestDb.MsgIds(Save("NC", "OTHER", "1", "Someone else")(1)))
-        Assert.Equal("K. Das", Stored("Name_Of_The_Party"))
+        Assert.Equal("E001", TestDb.MsgIds(Save("NC", "OTHER", "1", "T. Joseph")(1)))
+        Assert.Equal("M. Nair", StoredValue())
         Assert.Equal("MAKER", CStr(TestDb.Query("SELECT CRTDBY FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
     End Sub
-
-    <Fact>
-    Public Sub View_ShowsTheSavedRecord()
-        Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_PENWAIREG().FnFetchFrmDB(Req("V", "CHECKER", "1", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Name_Of_The_Party"))
-    End Sub
-
-    <Fact>
-    Public Sub View_UnknownSerialNumberIsRefused()
-        Dim arrRet() As String = New OM_PENWAIREG().FnFetchFrmDB(Req("V", "CHECKER", "9"), False)
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
-    End Sub
-
-    <Fact>
-    Public Sub FetchForModify_LoadsTheRecordOrRefusesAnUnknownOne()
-        Save("NC", "MAKER")
-        Dim arrRet() As String = New OM_PENWAIREG().FnFetchFrmDB(Req("M", "MAKER", "1", ""), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Name_Of_The_Party"))
-        arrRet = New OM_PENWAIREG().FnFetchFrmDB(Req("M", "MAKER", "9"), False)
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("V194", TestDb.MsgIds(arrRet(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Modify_ChangesTheRecordAndQueuesIt()
-        Save("NC", "MAKER")
-        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "MAKER", "1", "K. Dasgupta")(1)))
-        Assert.Equal("K. Dasgupta", Stored("Name_Of_The_Party"))
-        Assert.Contains("K. Dasgupta", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE MNUID = 'PENWAI' AND STATUS = 'U'").Rows(0)(0)))
-    End Sub
-
-    <Fact>
-    Public Sub Modify_UnknownSerialNumberAnswersWithError()
-        Assert.Equal("E001", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Approve_ByAnotherUserApprovesTheRecordAndClearsTheQueue()
-        Save("NC", "MAKER")
-        Assert.StartsWith("P003", TestDb.MsgIds(Save("A", "CHECKER")(1)))
-        Assert.Equal("Y", Stored("Approve"))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
-    End Sub
-
-    <Fact>
-    Public Sub Approve_ByTheMakerIsRefused()
-        Save("NC", "MAKER")
-        Assert.Equal("P014", TestDb.MsgIds(Save("A", "MAKER")(1)))
-        Assert.Equal("N", Stored("Approve"))
-    End Sub
-
-    <Fact>
-    Public Sub Reject_MarksTheRecordAndClearsTheQueue()
-        Save("NC", "MAKER")
-        Assert.Equal("P004", TestDb.MsgIds(Save("R", "CHECKER")(1)))
-        Assert.Equal("R", Stored("Approve"))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
-        Assert.Equal("V194", TestDb.MsgIds(New OM_PENWAIREG().FnFetchFrmDB(Req("M", "MAKER"), False)(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Delete_RemovesTheRecordOnce()
-        Save("NC", "MAKER")
-        Assert.Equal("P002", TestDb.MsgIds(New OM_PENWAIREG().FnDeleteFrmDB(Req("D", "MAKER"))(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM CRT_tPenWaiReg").Rows.Count)
-        Assert.Equal("E001", TestDb.MsgIds(New OM_PENWAIREG().FnDeleteFrmDB(Req("D", "MAKER"))(1)))
-    End Sub
-
-    <Fact>
-    Public Sub FetchQueued_ShowsTheQueuedCopy()
-        Save("NC", "MAKER")
-        Dim strPK As String = CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))
-        Dim arrRet() As String = New OM_PENWAIREG().FnFetchFrmDB(Req("U", "CHECKER", "1", "", strPK), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("K. Das", TestDb.Field(arrRet(1), "Name_Of_The_Party"))
-    End Sub
-
-    <Fact>
-    Public Sub ListItem_ListsTheBranches()
-        TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main Road')")
-        Dim strRet As String = New OM_PENWAIREG().FnRtnListItem("Branch", Req("V", "MAKER"))
-        Assert.Equal("Main Road", TestDb.Field(strRet, "BrName"))
-    End Sub
-
-    <Fact>
-    Public Sub CustomerTypeEvent_LaysOutTheMemberFields()
-        Dim strTables As String = "<CUS_tCusMst><BrID>001</BrID><ConstCode></ConstCode><CustomerType>Member</CustomerType></CUS_tCusMst>" &
-            "<CUS_tShrAcctMst><PrdID>SH1</PrdID><WhetherRepatriate>No</WhetherRepatriate></CUS_tShrAcctMst><TBLOMTASK><CTLID>x</CTLID></TBLOMTASK>"
-        Dim arrRet() As String = New OM_PENWAIREG().FnCallFrmUIEvent(TestDb.Request("N", "MAKER", strTables), "CBOCustomerType", "Change")
-        Dim lstCtl = XElement.Parse(arrRet(1)).Descendants("CTLID").Select(Function(x) x.Value).ToList()
-        Assert.Contains("TXTPrdID", lstCtl)
-        Assert.Contains("CBOEducation", lstCtl)
-    End Sub
-
-    <Fact>
-    Public Sub Task_ReadOnlyNonIndividualHidesTheRows()
-        Dim ds As DataSet = TaskTable()
-        Call New OM_PENWAIREG().Fntask(ds, "U", "O")
-        Dim dr As DataRow = ds.Tables(0).Select("CTLID = 'CBOGrade'")(0)
-        Assert.Equal("n", CStr(dr("ENABLE")))
-        Assert.Equal("y", CStr(dr("ROWHIDE")))
-    End Sub
-
-    <Fact>
-    Public Sub TaskMember_NonMemberRebuildsTheTaskTable()
-        Dim ds As DataSet = TaskTable()
-        ds.Tables(0).Rows.Add("OLD")
-        Call New OM_PENWAIREG().FntaskMember(ds, "NonMem")
-        Assert.Empty(ds.Tables("TBLOMTASK").Select("CTLID = 'OLD'"))
-        Assert.Equal("y", CStr(ds.Tables("TBLOMTASK").Select("CTLID = 'TXTPrdID'")(0)("ROWHIDE")))
-    End Sub
-
-    <Fact>
-    Public Sub SeqNoGen_StartsANewSequenceAtOne()
-        Assert.Equal("1", New OM_PENWAIREG().FnSeqNoGen("TESTSEQ", "PWRSEQ", ""))
-    End Sub
-
-    <Fact>
-    Public Sub TaskGroup_AppendsOrOverwritesTheLastRow()
-        Dim ds As DataSet = TaskTable()
-        Dim objScreen As New OM_PENWAIREG
-        objScreen.FnTaskGroup(ds, "TXTA", "y"c, "y"c, , , , , True)
-        objScreen.FnTaskGroup(ds, "TXTB", "n"c)
-        Assert.Equal(1, ds.Tables(0).Rows.Count)
-        Assert.Equal("TXTB", CStr(ds.Tables(0).Rows(0)("CTLID")))
-    End Sub
-
-    <Fact>
-    Public Sub ChkChildApproval_KeepsTheRefusalPassedIn()
-        Dim ds As New DataSet
-        ds.ReadXml(New IO.StringReader("<D><CUS_tCusMst><BrID>001</BrID></CUS_tCusMst><CUS_tShrAcctMst><PrdID>SH1</PrdID><AcctID>7</AcctID></CUS_tShrAcctMst></D>"))
-        Dim arrFlag() As String = {"0", "<MESSAGE/>", ""}
-        Call New OM_PENWAIREG().FnChkChildApproval("TESTCHK", ds, arrFlag)
-        Assert.Equal("0", arrFlag(0))
-    End Sub
-
-    Private Shared Function TaskTable() As DataSet
-        Dim ds As New DataSet
-        ds.Tables.Add("TBLOMTASK")
-        For Each strCol As String In {"CTLID", "ENABLE", "VISIBLE", "READONLY", "ROWHIDE", "CLEARCTL", "FOCUSTOCTRL"}
-            ds.Tables(0).Columns.Add(strCol)
-        Next
-        Return ds
-    End Function
-
 End Class
