@@ -1,0 +1,17 @@
+Imports WELNONO.OM_INTACCTS
+
+''' <summary>Cash credit limit expiry register: the jobs of RecordRegisterScreenTests (OM_ARCPERREGTests.vb).</summary>
+Public Class OM_CCLEXPREGTests
+    Inherits RecordRegisterScreenTests
+
+    Public Sub New()
+        MyBase.New(Function() New OM_CCLEXPREG, "CCLEXP|CRT_tCClimitExpReg|SI_No|Name_Of_The_Borrower|Anand Traders|Anand Exports|CRT_tCClimitExpReg/SI_No|P006|V194")
+    End Sub
+
+    Protected Overrides Function Tables(ByVal strKey As String, ByVal strValue As String, ByVal strPK As String) As String
+        Return "<CRT_tCClimitExpReg><SI_No>" & strKey & "</SI_No><MonthName>December</MonthName><LANo>LA9</LANo><Name_Of_Branch>Main Road</Name_Of_Branch>" &
+            "<Product_Name>Cash credit</Product_Name><AccNo>5120</AccNo><Name_Of_The_Borrower>" & strValue & "</Name_Of_The_Borrower><Limit_Sanctioned>800000</Limit_Sanctioned>" &
+            "<Valid_Limit>2026-12-31</Valid_Limit><Due_Dat_Limit>2027-01-15</Due_Dat_Limit><Remarks>Renewal awaited</Remarks></CRT_tCClimitExpReg>" &
+            "<TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
+    End Function
+End Class
