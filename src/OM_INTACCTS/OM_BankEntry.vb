@@ -1138,7 +1138,7 @@ Public Class OM_BankEntry
                     'first call to this purpose
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, , , , "", 0)
                     Dim strr As String = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return objTDll.FnXMLToDS(strcurrentvalue).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(strr).Tables(0).Rows(0).Item("Value")
 
                 End If
             End With

@@ -295,9 +295,7 @@ Namespace OM_INTACCTS
                     ' FnApprove returns a status code in element 0, which selects between updating
                     ' the record and reporting a status message.
                     StrRet15 = TXNUAModul.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, strDtforLog)
-                    ' The test compares strings, not numbers: "2" > "1" is True, and so is "10" >
-                    ' "1".
-                    If StrRet15(0) > "1" Then
+                    If StrRet15(0) = "1" Then
                         ' A "-1" from the approve call is reported as E001 and rolled back. Any
                         ' other result is reported as P003 and committed.
                         strLclRet = objDAL.FnHO_sApproveFileReviewAbove15lakhs(strUnqID, strSlNo, strXMLDoc)
@@ -1218,7 +1216,7 @@ Namespace OM_INTACCTS
                         ' pass only strlocation.
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         strNxtSeq = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(strCurrSeq, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(strNxtSeq, "").Tables(0).Rows(0).Item("Value")
                     Else 'if seq exists generate next seq
                         strNxtSeq = .GetNextValue(strUnqID, Purpose, strlocation)
                         Return objTDll.FnXMLToDS(strNxtSeq, "").Tables(0).Rows(0).Item("Value")

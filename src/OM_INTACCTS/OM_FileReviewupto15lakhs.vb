@@ -1092,7 +1092,7 @@ Public Class OM_FileReviewupto15lakhs
                 If CurrentVal = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, CShort(1), CShort(1), "", "", 1, "", "", "", "", 0)
                     nextVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-                    Return (objTDll.FnXMLToDS(CurrentVal, "")).Tables(0).Rows(0).Item("Value")
+                    Return (objTDll.FnXMLToDS(nextVal, "")).Tables(0).Rows(0).Item("Value")
                 Else
                     nextVal = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return (objTDll.FnXMLToDS(nextVal, "")).Tables(0).Rows(0).Item("Value")

@@ -1178,7 +1178,7 @@ Public Class OM_MarkToMarketOfGOI
                 If initNo = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     StrReturn = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    FnSeqNoGen = objTDll.FnXMLToDS(initNo, "").Tables(0).Rows(0)("Value")
+                    FnSeqNoGen = objTDll.FnXMLToDS(StrReturn, "").Tables(0).Rows(0)("Value")
                     Exit Function
                 Else
                     StrReturn = .GetNextValue(strUnqID, Purpose, strlocation)
