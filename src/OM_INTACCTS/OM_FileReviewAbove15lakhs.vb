@@ -397,19 +397,19 @@ Namespace OM_INTACCTS
                     .Item("TTDDateOfReivew") = dsFetch.Tables(0).Rows(0).Item("TTDDateOfReivew")
                     .Item("TXTLoanReferenceNo") = dsFetch.Tables(0).Rows(0).Item("TXTLoanReferenceNo")
                     .Item("TXTBrID") = dsFetch.Tables(0).Rows(0).Item("TXTBrID")
-                    .Item("TXTPrdID") = dsFetch.Tables(0).Rows(0).Item("GLHeadIdCD")
+                    .Item("TXTPrdID") = dsFetch.Tables(0).Rows(0).Item("TXTPrdID")
                     .Item("TXTAcctID") = dsFetch.Tables(0).Rows(0).Item("TXTAcctID")
                     .Item("TXTNameOfTheParty") = dsFetch.Tables(0).Rows(0).Item("TXTNameOfTheParty")
                     .Item("TXTNameOfGuarantor") = dsFetch.Tables(0).Rows(0).Item("TXTNameOfGuarantor")
                     .Item("TXTLineOfActivity") = dsFetch.Tables(0).Rows(0).Item("TXTLineOfActivity")
                     .Item("TXTLSONo") = dsFetch.Tables(0).Rows(0).Item("TXTLSONo")
                     .Item("TTDDateOfAvailment") = dsFetch.Tables(0).Rows(0).Item("TTDDateOfAvailment")
-                    .Item("TXTLoanAmount") = dsFetch.Tables(0).Rows(0).Item("TxnAmount")
+                    .Item("TXTLoanAmount") = dsFetch.Tables(0).Rows(0).Item("TXTLoanAmount")
                     .Item("TTDAsOnDate") = dsFetch.Tables(0).Rows(0).Item("TTDAsOnDate")
                     .Item("TXTBalOs") = dsFetch.Tables(0).Rows(0).Item("TXTBalOs")
                     .Item("TXTToTalDue") = dsFetch.Tables(0).Rows(0).Item("TXTToTalDue")
                     .Item("TXTGroupLiability") = dsFetch.Tables(0).Rows(0).Item("TXTGroupLiability")
-                    .Item("TXTRepaymentPerformance") = dsFetch.Tables(0).Rows(0).Item("TxnACNo")
+                    .Item("TXTRepaymentPerformance") = dsFetch.Tables(0).Rows(0).Item("TXTRepaymentPerformance")
                     .Item("CBOSubmissonBCSEUC") = dsFetch.Tables(0).Rows(0).Item("CBOSubmissonBCSEUC")
                     .Item("TXTDateOfSubMission") = dsFetch.Tables(0).Rows(0).Item("TXTDateOfSubMission")
                     .Item("TXTComplianceOfLSOCondition") = dsFetch.Tables(0).Rows(0).Item("TXTComplianceOfLSOCondition")
@@ -428,7 +428,7 @@ Namespace OM_INTACCTS
                     .Item("TXTGrossProfit") = dsFetch.Tables(0).Rows(0).Item("TXTGrossProfit")
                     .Item("TXTNetProfit") = dsFetch.Tables(0).Rows(0).Item("TXTNetProfit")
                 End With
-                Return FnGenInsLdgrDet
+                Return objTDll.FnDSToXML(dsFetch)
 
             Catch
                 Throw
