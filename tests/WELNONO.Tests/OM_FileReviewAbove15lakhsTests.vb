@@ -8,15 +8,23 @@ Public Class OM_FileReviewAbove15lakhsTests
         "TypeOfMortgage", "CreditRating", "PresentStatusTheProject", "GeneralRemarks", "NewReviewDateOn", "FinYear", "SalesTurnOver", "Purchases",
         "GrossProfit", "NetProfit", "HDNOprBrID"}
 
-    ''' <summary>A request for review strSlNo; the fields not given (name=value) are empty.</summary>
-    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, ByVal strSlNo As String, ByVal ParamArray arrSet() As String) As String
-        Dim dicVal As New Dictionary(Of String, String) From {{"SLNo", strSlNo}, {"HDU_PK_ID", "0"}}
+    ''' <summary>
+    ''' A request whose first table holds only the key and whose TBLCONTROL holds every field of
+    ''' arrFields, empty unless given as name=value in arrSet (HDU_PK_ID=n sets the pending entry).
+    ''' </summary>
+    Friend Shared Function CtlRequest(ByVal strTag As String, ByVal strUser As String, ByVal strTable As String, ByVal strKeyCol As String, ByVal strKey As String,
+                                      ByVal arrFields() As String, ByVal arrSet() As String) As String
+        Dim dicVal As New Dictionary(Of String, String) From {{strKeyCol, strKey}, {"HDU_PK_ID", "0"}}
         For Each strSet As String In arrSet
             dicVal(strSet.Split("="c)(0)) = strSet.Split("="c)(1)
         Next
-        Dim strCtl As String = String.Concat(Fields.Select(Function(f) "<" & f & ">" & If(dicVal.ContainsKey(f), dicVal(f), "") & "</" & f & ">"))
-        Return TestDb.Request(strTag, strUser, "<INT_tFileReviewAbove15lakhs><SLNo>" & strSlNo & "</SLNo></INT_tFileReviewAbove15lakhs><TBLCONTROL>" & strCtl &
+        Dim strCtl As String = String.Concat(arrFields.Select(Function(f) "<" & f & ">" & If(dicVal.ContainsKey(f), dicVal(f), "") & "</" & f & ">"))
+        Return TestDb.Request(strTag, strUser, "<" & strTable & "><" & strKeyCol & ">" & strKey & "</" & strKeyCol & "></" & strTable & "><TBLCONTROL>" & strCtl &
             "</TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & dicVal("HDU_PK_ID") & "</HDU_PK_ID></TBLCONTROLDEF>")
+    End Function
+
+    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, ByVal strSlNo As String, ByVal ParamArray arrSet() As String) As String
+        Return CtlRequest(strTag, strUser, "INT_tFileReviewAbove15lakhs", "SLNo", strSlNo, Fields, arrSet)
     End Function
 
     Private Shared Function Review(ByVal strSlNo As String) As DataRow
