@@ -215,16 +215,10 @@ Public Class OM_BankEntryTests
     <Fact>
     Public Sub SeqNoGen_GivesOneOnTheFirstCallAndCountsOn()
         TestDb.Fresh()
-        Dim objCon As New TTDataAccess.FRW.TTDataAccess.DAComCon
-        objCon.FuncCreateConnection("SEQ", New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr())
-        Try
-            Assert.Equal("1", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
-            Assert.Equal("1", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
-            TestDb.Execute("UPDATE FRW_tSeq SET CurVal = 1 WHERE Purpose = 'BankCode'")
-            Assert.Equal("2", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
-        Finally
-            objCon.FuncCloseConnection("SEQ")
-        End Try
+        Assert.Equal("1", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
+        Assert.Equal("1", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
+        TestDb.Execute("UPDATE FRW_tSeq SET CurVal = 1 WHERE Purpose = 'BankCode'")
+        Assert.Equal("2", New OM_BankEntry().FnSeqNoGen("SEQ", "BankCode", ""))
     End Sub
 
 End Class

@@ -227,11 +227,7 @@ Public Class OM_FileReviewAbove15lakhsTests
     <Fact>
     Public Sub SeqNoGen_GivesOneOnTheFirstCall()
         TestDb.Fresh()
-        Try
-            Assert.Equal("1", New OM_FileReviewAbove15lakhs().FnSeqNoGen("SEQ", "SerNo", ""))
-        Finally
-            Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("SEQ")
-        End Try
+        Assert.Equal("1", New OM_FileReviewAbove15lakhs().FnSeqNoGen("SEQ", "SerNo", ""))
     End Sub
 
 End Class

@@ -191,11 +191,7 @@ Public Class OM_FileReviewupto15lakhsTests
     <Fact>
     Public Sub SeqNoGen_GivesOneOnTheFirstCall()
         TestDb.Fresh()
-        Try
-            Assert.Equal("1", New OM_FileReviewupto15lakhs().FnSeqNoGen("SEQ", "SeirallNumber", ""))
-        Finally
-            Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("SEQ")
-        End Try
+        Assert.Equal("1", New OM_FileReviewupto15lakhs().FnSeqNoGen("SEQ", "SeirallNumber", ""))
     End Sub
 
 End Class
