@@ -1317,9 +1317,9 @@ Public Class OM_FixedDepositForOtherbank
             With objseq
                 strCurVal = .GetCurrentValue(strUnqID, Purpose, "")
                 If strCurVal = "" Then
-                    .InitializeSeqProperties(strUnqID, Purpose, 1, 1, CShort(""), "", CStr(1), "", "", "", CInt(""), 0)
+                    .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", CStr(1), "", "", "", "", 0)
                     strNextVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return objTDll.FnXMLToDS(strCurVal, "").Tables(0).Rows(0)("Value")
+                    Return objTDll.FnXMLToDS(strNextVal, "").Tables(0).Rows(0)("Value")
                 End If
                 ' When a current value exists, the next value for Purpose at strlocation is read
                 ' and its Value column returned.
