@@ -219,6 +219,21 @@ Public Class OM_FixedDepositForOtherbankTests
     End Sub
 
     <Fact>
+    Public Sub BrValidation_ReportsTheBrokenRulesUnlessOverriddenOrForAnotherOperation()
+        TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tBRRule VALUES ('M1', '', '1', 'SELECT CAST(@DepositAmt AS REAL) > 1000000', 'V002', 'TBLCONTROL', 'DepositAmt', 'Y')")
+        TestDb.Execute("INSERT INTO GEN_tBRRule VALUES ('M1', 'NC', '2', 'SELECT @NameOfBank = ''''', 'V001', 'TBLCONTROL', 'NameOfBank', 'N')")
+        Dim strXml As String = "<MAINTAG>" & Req("NC", "U1", "FD1", "DepositAmt=2500000") & "</MAINTAG>"
+        Dim objBR As New WELNONO.BRValidation.ClsBRValidation
+        Dim arrRet() As String = objBR.FnBrValidation("M1", strXml, "NC", "BRV", "en-US", False, "<C><TBLCONTROL><DepositAmt>Deposit amount</DepositAmt></TBLCONTROL></C>", "", "U1", "", "")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V002,V001", TestDb.MsgIds("<M>" & arrRet(1) & "</M>"))
+        Assert.Contains("Deposit amount is not valid.", arrRet(1))
+        Assert.Equal("V001", TestDb.MsgIds("<M>" & objBR.FnBrValidation("M1", strXml, "NC", "BRV", "en-US", True, "", "", "U1", "", "")(1) & "</M>"))
+        Assert.Equal("-1", objBR.FnBrValidation("M1", strXml, "MC", "BRV", "en-US", True, "", "", "U1", "", "")(0))
+    End Sub
+
+    <Fact>
     Public Sub SeqNoGen_GivesOneOnTheFirstCall()
         TestDb.Fresh()
         Assert.Equal("1", New OM_FixedDepositForOtherbank().FnSeqNoGen("SEQ", "AcctNo", ""))
