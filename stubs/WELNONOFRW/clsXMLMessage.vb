@@ -33,7 +33,6 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
         Private Sub FnReadTables(ByVal xDoc As XDocument, ByVal ds As DataSet)
             xDoc.Root.Elements("ENTVAR").Remove()
             xDoc.Root.Elements("MESSAGES").Remove()
-            If ds Is Nothing Then Return
             ds.Reset()
             If xDoc.Root.HasElements Then ds.ReadXml(New StringReader(xDoc.ToString()))
             ds.DataSetName = xDoc.Root.Name.LocalName
