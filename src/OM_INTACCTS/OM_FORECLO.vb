@@ -391,11 +391,11 @@ Public Class OM_FORECLO
 
             If strLclRet(0) = "-1" Then
                StrRet(0) = "-1"
-               strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+               strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                objtxn.FuncCommitTransaction(strUnqID)
             Else
                StrRet(0) = "-1"
-               strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+               strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                objtxn.FuncRollbackTransaction(strUnqID)
             End If
 
@@ -1204,7 +1204,7 @@ Public Class OM_FORECLO
          If strCurrInitSeqNo = "" Then
             Call objseqcreator.InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
             strNextSeqNo = objseqcreator.GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
-            DSseqno = objTDll.FnXMLToDS(strCurrInitSeqNo)
+            DSseqno = objTDll.FnXMLToDS(strNextSeqNo)
             Return (DSseqno.Tables(0).Rows(0).Item("Value"))
          Else
             ' An existing sequence passes strlocation as the third argument of GetNextValue, where

@@ -313,12 +313,12 @@ Namespace OM_INTACCTS
                     If strLclRet(0) = "-1" Then
                         StrRet(0) = "-1"
                         'Append message 
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
                         StrRet(0) = "-1"
                         'Append message 
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         'Rollback transaction 
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -1064,7 +1064,7 @@ Namespace OM_INTACCTS
                     If Ret = "" Then
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         strValue = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(Ret, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(strValue, "").Tables(0).Rows(0).Item("Value")
 
                     Else
                         strValue = .GetNextValue(strUnqID, Purpose, strlocation)
