@@ -295,9 +295,7 @@ Namespace OM_INTACCTS
                     ' FnApprove returns a status code in element 0, which selects between updating
                     ' the record and reporting a status message.
                     StrRet15 = TXNUAModul.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, strDtforLog)
-                    ' The test compares strings, not numbers: "2" > "1" is True, and so is "10" >
-                    ' "1".
-                    If StrRet15(0) > "1" Then
+                    If StrRet15(0) = "1" Then
                         ' A "-1" from the approve call is reported as E001 and rolled back. Any
                         ' other result is reported as P003 and committed.
                         strLclRet = objDAL.FnHO_sApproveFileReviewAbove15lakhs(strUnqID, strSlNo, strXMLDoc)
@@ -399,19 +397,19 @@ Namespace OM_INTACCTS
                     .Item("TTDDateOfReivew") = dsFetch.Tables(0).Rows(0).Item("TTDDateOfReivew")
                     .Item("TXTLoanReferenceNo") = dsFetch.Tables(0).Rows(0).Item("TXTLoanReferenceNo")
                     .Item("TXTBrID") = dsFetch.Tables(0).Rows(0).Item("TXTBrID")
-                    .Item("TXTPrdID") = dsFetch.Tables(0).Rows(0).Item("GLHeadIdCD")
+                    .Item("TXTPrdID") = dsFetch.Tables(0).Rows(0).Item("TXTPrdID")
                     .Item("TXTAcctID") = dsFetch.Tables(0).Rows(0).Item("TXTAcctID")
                     .Item("TXTNameOfTheParty") = dsFetch.Tables(0).Rows(0).Item("TXTNameOfTheParty")
                     .Item("TXTNameOfGuarantor") = dsFetch.Tables(0).Rows(0).Item("TXTNameOfGuarantor")
                     .Item("TXTLineOfActivity") = dsFetch.Tables(0).Rows(0).Item("TXTLineOfActivity")
                     .Item("TXTLSONo") = dsFetch.Tables(0).Rows(0).Item("TXTLSONo")
                     .Item("TTDDateOfAvailment") = dsFetch.Tables(0).Rows(0).Item("TTDDateOfAvailment")
-                    .Item("TXTLoanAmount") = dsFetch.Tables(0).Rows(0).Item("TxnAmount")
+                    .Item("TXTLoanAmount") = dsFetch.Tables(0).Rows(0).Item("TXTLoanAmount")
                     .Item("TTDAsOnDate") = dsFetch.Tables(0).Rows(0).Item("TTDAsOnDate")
                     .Item("TXTBalOs") = dsFetch.Tables(0).Rows(0).Item("TXTBalOs")
                     .Item("TXTToTalDue") = dsFetch.Tables(0).Rows(0).Item("TXTToTalDue")
                     .Item("TXTGroupLiability") = dsFetch.Tables(0).Rows(0).Item("TXTGroupLiability")
-                    .Item("TXTRepaymentPerformance") = dsFetch.Tables(0).Rows(0).Item("TxnACNo")
+                    .Item("TXTRepaymentPerformance") = dsFetch.Tables(0).Rows(0).Item("TXTRepaymentPerformance")
                     .Item("CBOSubmissonBCSEUC") = dsFetch.Tables(0).Rows(0).Item("CBOSubmissonBCSEUC")
                     .Item("TXTDateOfSubMission") = dsFetch.Tables(0).Rows(0).Item("TXTDateOfSubMission")
                     .Item("TXTComplianceOfLSOCondition") = dsFetch.Tables(0).Rows(0).Item("TXTComplianceOfLSOCondition")
@@ -430,7 +428,7 @@ Namespace OM_INTACCTS
                     .Item("TXTGrossProfit") = dsFetch.Tables(0).Rows(0).Item("TXTGrossProfit")
                     .Item("TXTNetProfit") = dsFetch.Tables(0).Rows(0).Item("TXTNetProfit")
                 End With
-                Return FnGenInsLdgrDet
+                Return objTDll.FnDSToXML(dsFetch)
 
             Catch
                 Throw
@@ -1218,7 +1216,7 @@ Namespace OM_INTACCTS
                         ' pass only strlocation.
                         .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                         strNxtSeq = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                        Return objTDll.FnXMLToDS(strCurrSeq, "").Tables(0).Rows(0).Item("Value")
+                        Return objTDll.FnXMLToDS(strNxtSeq, "").Tables(0).Rows(0).Item("Value")
                     Else 'if seq exists generate next seq
                         strNxtSeq = .GetNextValue(strUnqID, Purpose, strlocation)
                         Return objTDll.FnXMLToDS(strNxtSeq, "").Tables(0).Rows(0).Item("Value")
