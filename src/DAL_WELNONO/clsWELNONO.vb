@@ -34,5 +34,12 @@ Namespace DAL_WELNONO
             objGen.FnChngEntColValues(ColnEntVar, "evRecStatus", If(arrPending(0) = "-1", "U", "A"))
         End Sub
 
+        ''' <summary>Puts the transaction's status into evRecStatus: "U" while its group (key XML as the approval queue takes it) waits for approval, else "A".</summary>
+        Public Sub FnReturnRecStatusTxn(ByVal strUnqID As String, ByVal strLang As String, ByVal strKeyXml As String, ByRef ColnEntVar() As Collection, ByVal strApprove As String, ByVal strReject As String)
+            Dim dicKey As Dictionary(Of String, String) = WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized.FnTxnKey(strKeyXml)
+            Dim arrPending() As String = New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized().FnFetchFrmUnAuth(strUnqID, dicKey("MNU"), dicKey("KEY"), dicKey("BrID"))
+            objGen.FnChngEntColValues(ColnEntVar, "evRecStatus", If(arrPending(0) = "-1", "U", "A"))
+        End Sub
+
     End Class
 End Namespace

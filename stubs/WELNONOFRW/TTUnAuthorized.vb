@@ -88,6 +88,67 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
             Return FnResult("-1", "")
         End Function
 
+        ''' <summary>
+        ''' The transaction forms take the key XML of a ledger group (table HeaderDetail: ScrID = the menu, OprtnID,
+        ''' BrID, InsGrpID, BusnDt, CrtdBy, CrtdDt) and keep it as the entry's XML, under the menu and the key
+        ''' OprtnID|BrID|InsGrpID|BusnDt. FnChkApprvTXN: "-1" when the menu needs approval, "0" when it does not.
+        ''' </summary>
+        Public Function FnChkApprvTXN(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
+            Return FnResult(If(FnChkApprv(strUnqID, FnTxnKey(strKeyXml)("MNU"))(0) = "1", "-1", "0"), "")
+        End Function
+
+        ''' <summary>Queues the group: "-1" with the entry's id.</summary>
+        Public Function FnInsertUnauthTxn(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
+            Dim dicKey As Dictionary(Of String, String) = FnTxnKey(strKeyXml)
+            Return FnInsertUnAuth(strUnqID, dicKey("MNU"), dicKey("KEY"), dicKey("BrID"), "", dicKey("CrtdBy"), dicKey("CrtdDt"), strKeyXml)
+        End Function
+
+        ''' <summary>As FnApprove, with the user and time of the key XML as the approver.</summary>
+        Public Function FnApproveTXN(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
+            Dim dicKey As Dictionary(Of String, String) = FnTxnKey(strKeyXml)
+            Return FnApprove(strUnqID, dicKey("MNU"), dicKey("KEY"), dicKey("BrID"), dicKey("CrtdBy"), dicKey("CrtdDt"))
+        End Function
+
+        ''' <summary>"-1" when the pending entry of the group is marked rejected, "0" when none is pending.</summary>
+        Public Function FnRejectTXN(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
+            Dim dicKey As Dictionary(Of String, String) = FnTxnKey(strKeyXml)
+            Return FnReject(strUnqID, dicKey("MNU"), dicKey("KEY"), dicKey("BrID"))
+        End Function
+
+        ''' <summary>"-1" when the entries of the group are deleted, "0" when there were none.</summary>
+        Public Function FnDeleteUnAuthTXN(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
+            Dim dicKey As Dictionary(Of String, String) = FnTxnKey(strKeyXml)
+            Return FnDeleteUnAuth(strUnqID, dicKey("MNU"), dicKey("KEY"), dicKey("BrID"))
+        End Function
+
+        ''' <summary>"-1" with the key XML kept by the entry of that id, "0" when there is none.</summary>
+        Public Function FnGETUnAuthTXN(ByVal strUnqID As String, ByVal strPKID As String) As String()
+            Dim objXml As Object = objCon.FnExecScalar(strUnqID, "SELECT SCRXML FROM FRW_tUnAuth WHERE UNAUTHID = @UNAUTHID", "@UNAUTHID", strPKID)
+            If objXml Is Nothing OrElse IsDBNull(objXml) Then Return FnResult("0", "")
+            Return FnResult("-1", CStr(objXml))
+        End Function
+
+        ''' <summary>The queue key of a group: OprtnID|BrID|InsGrpID|BusnDt, the business date as yyyy-MM-dd.</summary>
+        Public Shared Function FnTxnQueueKey(ByVal strOprID As String, ByVal strBrID As String, ByVal strInsGrp As String, ByVal strBusnDt As String) As String
+            Dim dtBusn As Date
+            If Date.TryParseExact(strBusnDt, {"yyyy-MM-dd", "dd-MM-yyyy", "dd/MM/yyyy"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtBusn) Then strBusnDt = dtBusn.ToString("yyyy-MM-dd")
+            Return strOprID & "|" & strBrID & "|" & strInsGrp & "|" & strBusnDt
+        End Function
+
+        ''' <summary>The values of the key XML's first row, with MNU (the menu, ScrID) and KEY (FnTxnQueueKey).</summary>
+        Public Shared Function FnTxnKey(ByVal strKeyXml As String) As Dictionary(Of String, String)
+            Dim dicKey As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            For Each strName As String In {"ScrID", "OprtnID", "BrID", "InsGrpID", "BusnDt", "CrtdBy", "CrtdDt"}
+                dicKey(strName) = ""
+            Next
+            For Each xVal As XElement In XElement.Parse(strKeyXml).Elements().First().Elements()
+                dicKey(xVal.Name.LocalName) = xVal.Value
+            Next
+            dicKey("MNU") = dicKey("ScrID")
+            dicKey("KEY") = FnTxnQueueKey(dicKey("OprtnID"), dicKey("BrID"), dicKey("InsGrpID"), dicKey("BusnDt"))
+            Return dicKey
+        End Function
+
         Protected Shared Function FnRowResult(ByVal dsEntry As DataSet, ByVal strFound As String) As String()
             If dsEntry.Tables(0).Rows.Count = 0 Then Return FnResult("0", "")
             Return FnResult(strFound, dsEntry.GetXml())

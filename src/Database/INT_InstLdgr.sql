@@ -1,0 +1,93 @@
+-- Tables of the instruction ledger posting shared by the transaction screens: products, operations and
+-- their GL heads, branches, accounts, the ledger with its amounts and its history, report parameters.
+CREATE TABLE IF NOT EXISTS SAM_tPrdt (
+    PrdID TEXT PRIMARY KEY,
+    PrdName TEXT,
+    PrdType TEXT NOT NULL DEFAULT 'INT',
+    AcctType TEXT NOT NULL DEFAULT 'INT'
+);
+
+CREATE TABLE IF NOT EXISTS SAM_tOprtn (
+    OprID TEXT PRIMARY KEY,
+    OprtnName TEXT,
+    PrdID TEXT,
+    ShowApprop TEXT NOT NULL DEFAULT 'N',
+    OprtnType TEXT
+);
+
+CREATE TABLE IF NOT EXISTS SAM_tMnuOprtn (
+    MnuID TEXT NOT NULL,
+    BrID TEXT NOT NULL,
+    OprID TEXT NOT NULL,
+    PRIMARY KEY (MnuID, BrID, OprID)
+);
+
+CREATE TABLE IF NOT EXISTS SAM_tOprsOptions (
+    OprID TEXT NOT NULL,
+    OptType TEXT NOT NULL DEFAULT 'F',
+    SlNo INTEGER NOT NULL DEFAULT 1,
+    GLHeadID TEXT,
+    GLHeadName TEXT NOT NULL,
+    PRIMARY KEY (OprID, OptType, GLHeadName)
+);
+
+CREATE TABLE IF NOT EXISTS SAM_tPrdChrg (
+    PrdID TEXT NOT NULL,
+    PrdChrgID TEXT NOT NULL,
+    ChrgRate REAL NOT NULL DEFAULT 0,
+    OptnTypeID TEXT,
+    PRIMARY KEY (PrdID, PrdChrgID)
+);
+
+CREATE TABLE IF NOT EXISTS GEN_tCurrency (
+    CyID TEXT PRIMARY KEY,
+    CyName TEXT
+);
+
+CREATE TABLE IF NOT EXISTS GEN_tBranch (
+    BrID TEXT PRIMARY KEY,
+    BrName TEXT
+);
+
+CREATE TABLE IF NOT EXISTS INT_tAcctMst (
+    BrID TEXT NOT NULL,
+    PrdID TEXT NOT NULL,
+    AcctID TEXT NOT NULL,
+    AcctName TEXT,
+    AcctStatus TEXT,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE IF NOT EXISTS INT_tInstLdgr (
+    LdgrType TEXT, MnuID TEXT, OprBrID TEXT NOT NULL, BusnDt TEXT NOT NULL, InsGrpID INTEGER NOT NULL, InsGrpSlNo INTEGER NOT NULL,
+    OprID TEXT, BrID TEXT, PrdID TEXT, AcctID TEXT, CyID TEXT, TxnID TEXT, FASTxnID TEXT, TxnJVNo TEXT, TmpVch TEXT,
+    SetlmntName TEXT, SetGLHeadID TEXT, TxnBrID TEXT, TxnPrdID TEXT, TxnAcctNo TEXT, InstrNo TEXT, InstrDt TEXT,
+    DrawnBnk TEXT, DrawnBr TEXT, InFavourof TEXT, GLHeadIdCD TEXT, GLHead TEXT, GLHeadGrp TEXT, ValueDt TEXT, AvailDt TEXT,
+    Narration TEXT, PK_ID TEXT, IDHID TEXT, AutoCr TEXT, VchType TEXT, AOprtnID TEXT, DTXTAOprtnID TEXT, DLTXTTrnProduct TEXT,
+    DLTXTTrnACNo TEXT, DLTXTTrnBranchName TEXT, IsIDH TEXT, GrdRecStatus TEXT, TokenNo TEXT,
+    SunRevBrId TEXT, SunRevBusnsDt TEXT, SunRevTxnId TEXT, SunReversed TEXT,
+    Status TEXT NOT NULL DEFAULT 'U', SendToEdit TEXT NOT NULL DEFAULT 'Y', CrtdBy TEXT, CrtdDt TEXT, LstModBy TEXT, LstModDt TEXT,
+    PRIMARY KEY (OprBrID, BusnDt, InsGrpID, InsGrpSlNo)
+);
+
+CREATE TABLE IF NOT EXISTS INT_tInstLdgrDtl (
+    OprBrID TEXT NOT NULL, BusnDt TEXT NOT NULL, InsGrpID INTEGER NOT NULL, InsGrpSlNo INTEGER NOT NULL,
+    GLHeadName TEXT NOT NULL, TxnAmt REAL NOT NULL DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS INT_tInstLdgr_H AS SELECT * FROM INT_tInstLdgr WHERE 0;
+CREATE TABLE IF NOT EXISTS INT_tInstLdgrDtl_H AS SELECT * FROM INT_tInstLdgrDtl WHERE 0;
+
+CREATE TABLE IF NOT EXISTS GEN_tRptParam (
+    RptCode TEXT NOT NULL,
+    ParamOrder INTEGER NOT NULL,
+    ParameterName TEXT NOT NULL,
+    ParamTblName TEXT,
+    ParameterField TEXT,
+    ParamSection TEXT,
+    ParamValue TEXT,
+    PRIMARY KEY (RptCode, ParamOrder)
+);
+
+INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('BSOPR', 'SELECT o.OprID, o.OprtnName FROM SAM_tMnuOprtn m JOIN SAM_tOprtn o ON o.OprID = m.OprID WHERE m.MnuID = @p_MnuID AND m.BrID = @p_BrID AND (@p_OprID = '''' OR o.OprID = @p_OprID) ORDER BY o.OprID');
+INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('CY', 'SELECT CyID, CyName FROM GEN_tCurrency ORDER BY CyID');
