@@ -33,14 +33,13 @@ Public Class clsInstLdgrPosting
         Return FnPost(strUnqID, strXml, strType, True)
     End Function
 
-    ''' <summary>Approves the pending group of the header's group id and gives it a voucher number, returned in (2).</summary>
+    ''' <summary>Approves the pending group of the header's group id and gives it the branch's next voucher number (FASTxnID), returned in (2).</summary>
     Public Function FnApproveInstLdgrEntry(ByVal strUnqID As String, ByVal strXml As String, ByVal strType As String, ByVal strExtra As String, ByVal AllowOverride As Boolean, ByVal intMode As Integer) As String()
         Dim objKey As GroupKey = FnGroupKey(strXml)
-        Dim strVchNo As String = CStr(objTDll.FnXMLToDS(New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator().GetNextValue(strUnqID, "INSTLDGRVCH", objKey.OprBrID)).Tables(0).Rows(0)("Value"))
+        Dim strVchNo As String = CStr(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(CAST(FASTxnID AS INTEGER)), 0) + 1 FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND Status = 'A'", FnKeyParams(objKey)))
         Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INT_tInstLdgr SET Status = 'A', SendToEdit = 'N', FASTxnID = @Vch, LstModBy = @User, LstModDt = @Dt WHERE Status = 'U' AND " & GROUP_KEY,
             FnKeyParams(objKey, "@Vch", strVchNo, "@User", objKey.User, "@Dt", objKey.LogDt))
         If intRows = 0 Then Return FnResult("0", "0")
-        Call New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator().SetNextValue(strUnqID, strVchNo, "INSTLDGRVCH", Nothing, objKey.OprBrID)
         Return New String() {"-1", CStr(objKey.InsGrpID), strVchNo, "", ""}
     End Function
 

@@ -73,6 +73,7 @@ Namespace DALAppropriation
 
         Private Shared Function FnXml(ByVal dt As DataTable) As String
             Dim ds As New DataSet("Apprptn")
+            If dt.DataSet IsNot Nothing Then dt.DataSet.Tables.Remove(dt)
             ds.Tables.Add(dt)
             Return ds.GetXml()
         End Function

@@ -1524,7 +1524,7 @@ Public Class OM_AcctTransaction
     ''' </summary>
     Private Function FnSetDraft(ByVal strXml As String) As String()
         Try
-            Dim strErr(2), strRslts(2), DrftTxn As DAL_Draft
+            Dim strErr(2), strRslts(2) As String, DrftTxn As DAL_Draft
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
