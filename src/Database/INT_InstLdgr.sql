@@ -64,7 +64,7 @@ CREATE TABLE IF NOT EXISTS INT_tInstLdgr (
     SetlmntName TEXT, SetGLHeadID TEXT, TxnBrID TEXT, TxnPrdID TEXT, TxnAcctNo TEXT, InstrNo TEXT, InstrDt TEXT,
     DrawnBnk TEXT, DrawnBr TEXT, InFavourof TEXT, GLHeadIdCD TEXT, GLHead TEXT, GLHeadGrp TEXT, ValueDt TEXT, AvailDt TEXT,
     Narration TEXT, PK_ID TEXT, IDHID TEXT, AutoCr TEXT, VchType TEXT, AOprtnID TEXT, DTXTAOprtnID TEXT, DLTXTTrnProduct TEXT,
-    DLTXTTrnACNo TEXT, DLTXTTrnBranchName TEXT, IsIDH TEXT, GrdRecStatus TEXT, TokenNo TEXT,
+    DLTXTTrnACNo TEXT, DLTXTTrnBranchName TEXT, IsIDH TEXT, GrdRecStatus TEXT, TokenNo TEXT, BRSID TEXT, Purpose TEXT,
     SunRevBrId TEXT, SunRevBusnsDt TEXT, SunRevTxnId TEXT, SunReversed TEXT,
     Status TEXT NOT NULL DEFAULT 'U', SendToEdit TEXT NOT NULL DEFAULT 'Y', CrtdBy TEXT, CrtdDt TEXT, LstModBy TEXT, LstModDt TEXT,
     PRIMARY KEY (OprBrID, BusnDt, InsGrpID, InsGrpSlNo)

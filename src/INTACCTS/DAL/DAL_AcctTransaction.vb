@@ -19,7 +19,7 @@ Namespace INTACCTS.DAL
         Private Shared ReadOnly LedgerCols() As String = {"OprBrID", "BusnDt", "InsGrpID", "InsGrpSlNo", "OprID", "BrID", "PrdID", "AcctID", "CyID", "TxnID", "FASTxnID", "TxnJVNo", "TmpVch",
             "SetlmntName", "SetGLHeadID", "TxnBrID", "TxnPrdID", "TxnAcctNo", "InstrNo", "InstrDt", "DrawnBnk", "DrawnBr", "InFavourof", "GLHeadIdCD", "GLHead", "GLHeadGrp",
             "ValueDt", "AvailDt", "Narration", "PK_ID", "IDHID", "AutoCr", "VchType", "AOprtnID", "DTXTAOprtnID", "DLTXTTrnProduct", "DLTXTTrnACNo", "DLTXTTrnBranchName",
-            "IsIDH", "GrdRecStatus", "TokenNo", "SunRevBrId", "SunRevBusnsDt", "SunReversed", "Status", "SendToEdit", "LstModBy", "LstModDt"}
+            "IsIDH", "GrdRecStatus", "TokenNo", "BRSID", "Purpose", "SunRevBrId", "SunRevBusnsDt", "SunReversed", "Status", "SendToEdit", "LstModBy", "LstModDt"}
 
         ''' <summary>"-1" with the operation's product (PrdID) and whether it shows the appropriation (ShowApprop); "0" for an unknown operation.</summary>
         Public Function Fn_SAM_sSelOprtnPrdID(ByVal strUnqID As String, ByVal strOprID As Object, ByVal strMnuID As String) As String()
@@ -142,7 +142,7 @@ Namespace INTACCTS.DAL
             Dim strHist As String = FnHist(If(strHDTLId = "Y", "Y", strIDHFetch))
             Dim strWhere As String = " WHERE " & GROUP_KEY & If(strHist = "" AndAlso strHDTLId <> "V", " AND l.Status = 'U'", "")
             Dim strCols As String = String.Join(", ", LedgerCols.Select(Function(c) "COALESCE(l." & c & ", '') AS " & c))
-            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT " & strCols & ", NULLIF(l.SunRevTxnId, '') AS SunRevTxnId, COALESCE(a.AcctName, '') AS AcctName, COALESCE(o.OprtnName, '') AS OprtnName, " &
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT " & strCols & ", NULLIF(l.SunRevTxnId, '') AS SunRevTxnId, COALESCE(a.AcctName, '') AS AcctName, COALESCE(o.OprtnName, '') AS OprtnName, COALESCE(l.InFavourof, '') AS TxnInFavourof, " &
                 "COALESCE(d.GLHeadName, 'TxnAmount') AS GLHeadName, COALESCE(d.TxnAmt, 0) AS TxnAmt, CASE WHEN l.Status = 'U' THEN 'Y' ELSE 'N' END AS Approve, CASE WHEN l.Status = 'U' THEN 'Y' ELSE 'N' END AS Reject FROM INT_tInstLdgr" & strHist &
                 String.Format(AMOUNTS, strHist) & " LEFT JOIN INT_tAcctMst a ON a.BrID = l.BrID AND a.PrdID = l.PrdID AND a.AcctID = l.AcctID LEFT JOIN SAM_tOprtn o ON o.OprID = l.OprID" & strWhere & " ORDER BY l.InsGrpSlNo",
                 FnKey(strOprBrID, intInsGrp, strBusnDt))
