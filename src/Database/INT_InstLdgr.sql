@@ -91,3 +91,17 @@ CREATE TABLE IF NOT EXISTS GEN_tRptParam (
 
 INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('BSOPR', 'SELECT o.OprID, o.OprtnName FROM SAM_tMnuOprtn m JOIN SAM_tOprtn o ON o.OprID = m.OprID WHERE m.MnuID = @p_MnuID AND m.BrID = @p_BrID AND (@p_OprID = '''' OR o.OprID = @p_OprID) ORDER BY o.OprID');
 INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('CY', 'SELECT CyID, CyName FROM GEN_tCurrency ORDER BY CyID');
+
+-- Screens of the investment group and the units bought and sold on investment accounts.
+CREATE TABLE IF NOT EXISTS SAM_tScrGroup (
+    ScrID TEXT PRIMARY KEY,
+    GroupID TEXT NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS INV_tShareEntry (
+    EntryID INTEGER PRIMARY KEY AUTOINCREMENT,
+    EntryType TEXT NOT NULL,
+    BrID TEXT, PrdID TEXT, AcctID TEXT NOT NULL, OprID TEXT, InsGrpID INTEGER, BusnDt TEXT,
+    Units REAL NOT NULL DEFAULT 0, UnitVal REAL NOT NULL DEFAULT 0, Amount REAL NOT NULL DEFAULT 0,
+    Status TEXT NOT NULL DEFAULT 'U', CrtdBy TEXT
+);
