@@ -54,8 +54,8 @@ Namespace DALAppropriation
         Private Function FnList(ByVal strUnqID As String, ByVal strSQL As String, ByVal ParamArray arrParam() As Object) As DataTable
             Dim dt As DataTable = objCon.FnGetDataSet(strUnqID, strSQL, arrParam).Tables(0)
             dt.TableName = "ApprRec"
-            For Each strCol As String In {"OptnTypeID", "OptnAmt", "OverDueAmt", "PendAmt", "CurrDueAmt", "CurrPendingAmt", "OSAmt"}
-                dt.Columns.Add(strCol)
+            For Each strCol As String In {"OptnTypeID", "OptnAmt", "OverDueAmt", "PendAmt", "CurrDueAmt", "CurrPendingAmt", "OSAmt", "PrevDueAmt", "PrevPendingAmt"}
+                dt.Columns.Add(strCol, If(strCol = "OptnTypeID", GetType(String), GetType(Double)))
             Next
             Return dt
         End Function
@@ -66,7 +66,7 @@ Namespace DALAppropriation
             Dim dblPend As Double = CDbl(objCon.FnExecScalar(strUnqID, AMOUNT & "l.Status = 'U'", arrParam))
             dr("OptnTypeID") = dr("OptnType")
             dr("OptnAmt") = If(IsNumeric(objAmt), CDbl(objAmt), 0)
-            dr("OverDueAmt") = 0 : dr("CurrDueAmt") = 0
+            dr("OverDueAmt") = 0 : dr("CurrDueAmt") = 0 : dr("PrevDueAmt") = 0 : dr("PrevPendingAmt") = 0
             dr("PendAmt") = dblPend : dr("CurrPendingAmt") = dblPend
             dr("OSAmt") = CDbl(objCon.FnExecScalar(strUnqID, AMOUNT & "l.Status = 'A' AND (@Dt = '' OR l.BusnDt <= @Dt)", arrParam))
         End Sub
@@ -75,7 +75,10 @@ Namespace DALAppropriation
             Dim ds As New DataSet("Apprptn")
             If dt.DataSet IsNot Nothing Then dt.DataSet.Tables.Remove(dt)
             ds.Tables.Add(dt)
-            Return ds.GetXml()
+            Using sw As New IO.StringWriter
+                ds.WriteXml(sw, XmlWriteMode.WriteSchema)
+                Return sw.ToString()
+            End Using
         End Function
 
     End Class

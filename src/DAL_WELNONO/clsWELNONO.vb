@@ -41,5 +41,40 @@ Namespace DAL_WELNONO
             objGen.FnChngEntColValues(ColnEntVar, "evRecStatus", If(arrPending(0) = "-1", "U", "A"))
         End Sub
 
+        ''' <summary>
+        ''' The charges the operation frames for the settlement head on the loan account, as XML (table "Table": PrdChrgID, Amt the
+        ''' loan amount, Yrs, Mnths and Days from its first disbursement to the business date, CalcDays 365); "" when there are none.
+        ''' </summary>
+        Public Function Fn_SAM_sGetChrgs(ByVal strUnqID As String, ByVal strMnuID As String, ByVal strOprID As String, ByVal strSetlmntID As Object, ByVal strBrID As Object,
+                                         ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strBusnDt As String) As String
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT c.PrdChrgID, l.LnAmt AS Amt, COALESCE(NULLIF(l.FirstDisbDt, ''), @BusnDt) AS FromDt FROM LON_tOprChrg c " &
+                "JOIN SAM_tPrdChrg p ON p.PrdID = @PrdID AND p.PrdChrgID = c.PrdChrgID JOIN LON_tInstEnt l ON l.BrID = @BrID AND l.PrdID = @PrdID AND l.AcctID = @AcctID " &
+                "WHERE c.OprID = @OprID AND c.SetlmntID = @SetlmntID ORDER BY c.PrdChrgID", "@BusnDt", clsInstLdgrPosting.FnDt(strBusnDt), "@PrdID", Convert.ToString(strPrdID),
+                "@BrID", Convert.ToString(strBrID), "@AcctID", Convert.ToString(strAcctID), "@OprID", strOprID, "@SetlmntID", Convert.ToString(strSetlmntID))
+            Dim dt As DataTable = ds.Tables(0)
+            If dt.Rows.Count = 0 Then Return ""
+            For Each strCol As String In {"Yrs", "Mnths", "Days", "CalcDays"}
+                dt.Columns.Add(strCol)
+            Next
+            Dim dtTo As Date = CDate(clsInstLdgrPosting.FnDt(strBusnDt))
+            For Each dr As DataRow In dt.Rows
+                Dim dtFrom As Date = CDate(dr("FromDt"))
+                Dim intMonths As Integer = CInt(DateDiff(DateInterval.Month, dtFrom, dtTo))
+                If dtFrom.AddMonths(intMonths) > dtTo Then intMonths -= 1
+                dr("Yrs") = intMonths \ 12 : dr("Mnths") = intMonths Mod 12
+                dr("Days") = (dtTo - dtFrom.AddMonths(intMonths)).Days : dr("CalcDays") = 365
+            Next
+            dt.Columns.Remove("FromDt")
+            Return ds.GetXml()
+        End Function
+
+        ''' <summary>"-1" with the product and account posted to (TxnPrdID, TxnAcctNo) by that serial number of the group's history copy; "0" when there is none.</summary>
+        Public Function FnSAM_sGetAcctFrmIDH(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrp As Integer, ByVal strBusnDt As String, ByVal objInsGrpSlNo As Object) As String()
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT COALESCE(TxnPrdID, '') AS TxnPrdID, COALESCE(TxnAcctNo, '') AS TxnAcctNo FROM INT_tInstLdgr_H WHERE OprBrID = @OprBrID AND BusnDt = @BusnDt AND InsGrpID = @InsGrpID AND InsGrpSlNo = @SlNo",
+                "@OprBrID", strOprBrID, "@BusnDt", clsInstLdgrPosting.FnDt(strBusnDt), "@InsGrpID", intInsGrp, "@SlNo", CInt(Val(objInsGrpSlNo)))
+            If ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+            Return New String() {"-1", ds.GetXml(), ""}
+        End Function
+
     End Class
 End Namespace

@@ -335,7 +335,7 @@ Namespace OM_Loans
                                             ' strIstSchDt passes through a string and DateAdd
                                             ' parses it back, so both the conversion and the
                                             ' result depend on the current culture's date format.
-                                            dt = DateAdd(DateInterval.Day, 1, strIstSchDt)
+                                            dt = DateAdd(DateInterval.Day, 1, CDate(strIstSchDt))
                                             strIstSchDt = dt.ToString
                                             ' When the effect date is the business date, two rows
                                             ' are written: the first instalment at the effect date

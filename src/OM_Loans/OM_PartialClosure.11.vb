@@ -205,7 +205,7 @@ Partial Public Class OM_PartialClosure
                                             ' the current culture's format and carries a time part
                                             ' when passed on.
                                             strEffectdt = effdt.ToString()
-                                            effdt = DateAdd(DateInterval.Day, 1, strEffectdt)
+                                            effdt = DateAdd(DateInterval.Day, 1, CDate(strEffectdt))
                                             strEffectdt = effdt.ToString()
 
                                             ' When the effective date is the business date, only

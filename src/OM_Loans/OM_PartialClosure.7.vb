@@ -360,7 +360,7 @@ Partial Public Class OM_PartialClosure
 											' The date passes through ToString and back to Date,
 											' so the round trip depends on the current culture's
 											' date format.
-											strBusDt = DateAdd(DateInterval.Day, 1, strNextBusDt)
+											strBusDt = DateAdd(DateInterval.Day, 1, CDate(strNextBusDt))
 											strNextBusDt = strBusDt.ToString
 											' When the business date equals EffectDt, two rows are
 											' written: the first instalment at EffectDt and the

@@ -1,0 +1,3 @@
+''' <summary>Base of the partial closure screen; the screen uses none of its members.</summary>
+Public Class ConfigurationLayer
+End Class

@@ -1,0 +1,192 @@
+Imports WELNONO.OM_Loans
+
+Public Class OM_HOOpeningEntryTests
+
+    Public Sub New()
+        TestDb.Fresh()
+        LoanLedger.Seed("Disbursement")
+    End Sub
+
+    Private Shared Function Req(ByVal strTag As String, ByVal strUser As String, Optional ByVal intGrp As Integer = 0, Optional ByVal strAmt As String = "50000",
+                                Optional ByVal strScr As String = "LS30", Optional ByVal strPK As String = "") As String
+        Return LoanLedger.Request(strTag, strUser, intGrp, strAmt, strScr, strPK)
+    End Function
+
+    Private Shared Function Save(Optional ByVal strUser As String = "MAKER", Optional ByVal strScr As String = "LS30") As String()
+        Return New OM_HOOpeningEntry().FnSetToDB(Req("NC", strUser, 0, "50000", strScr), False)
+    End Function
+
+    <Fact>
+    Public Sub InitPage_TakesTheSessionBranchAndDate()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnInitPage(Req("N", "MAKER"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("2026-12-14", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/BusnDt"))
+        Assert.Equal("001", TestDb.Field(arrRet(1), "TBLCONTROL/OprBrID"))
+    End Sub
+
+    <Fact>
+    Public Sub NewEntry_LoadsTheOperationsProduct()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("N", "MAKER"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("LP1", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/PrdID"))
+        Assert.Equal("Y", TestDb.Field(arrRet(1), "AppropReq"))
+    End Sub
+
+    <Fact>
+    Public Sub NewEntry_OperationNotSetForTheMenuIsRefused()
+        TestDb.Execute("DELETE FROM SAM_tMnuOprtn")
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("N", "MAKER"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V031", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Save_PostsTheGroupAndQueuesIt()
+        TestDb.RequireApproval("LM30")
+        Dim arrRet() As String = Save()
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P006,P023", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("1", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/InsGrpID"))
+        Assert.Equal(50000.0, CDbl(TestDb.Query("SELECT TxnAmt FROM INT_tInstLdgrDtl WHERE InsGrpID = 1 AND GLHeadName = 'Principal'").Rows(0)(0)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE MNUID = 'LM30' AND STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub View_ShowsTheGroupWithItsAmounts()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("V", "CHECKER", 1))
+        Assert.Equal("-1", arrRet(0))
+        Dim dsGrid As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(TestDb.Field(arrRet(1), "BOXML"))
+        Assert.Equal("50000", CStr(dsGrid.Tables(0).Rows(0)("Principal")))
+        Assert.Equal("U", TestDb.Field(arrRet(1), "EVRECSTATUS"))
+    End Sub
+
+    <Fact>
+    Public Sub FetchForModify_UnknownGroupIsRefused()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("M", "MAKER", 9))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Modify_ReplacesThePendingGroup()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("MC", "MAKER", 1, "42000"), False)
+        Assert.Equal("P001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(42000.0, CDbl(TestDb.Query("SELECT TxnAmt FROM INT_tInstLdgrDtl WHERE InsGrpID = 1").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Approve_ByAnotherUserApprovesTheGroup()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("A", "CHECKER", 1), False)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003,P042", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("A", CStr(TestDb.Query("SELECT Status FROM INT_tInstLdgr WHERE InsGrpID = 1").Rows(0)(0)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Approve_ByTheMakerIsRefused()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("A", "MAKER", 1), False)
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("U", CStr(TestDb.Query("SELECT Status FROM INT_tInstLdgr WHERE InsGrpID = 1").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Reject_MarksTheGroupRejected()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("R", "CHECKER", 1), False)
+        Assert.Equal("P004", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", CStr(TestDb.Query("SELECT Status FROM INT_tInstLdgr WHERE InsGrpID = 1").Rows(0)(0)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tInstLdgr_H WHERE InsGrpID = 1").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Delete_RemovesThePendingGroup()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))
+        Assert.Equal("P002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count)
+        Assert.Equal("V017", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ListItem_GivesTheMenusOperations()
+        Dim strRet As String = New OM_HOOpeningEntry().FnRtnListItem("BSOPR", Req("N", "MAKER"))
+        Assert.Equal("OP1", TestDb.Field(strRet, "OprID"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountEvent_FillsTheCustomerAndAppropriation()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnCallFrmUIEvent(Req("N", "MAKER"), "TXTAcctID", "Change")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("C9", TestDb.Field(arrRet(1), "CusID"))
+        Assert.Contains("ApprRec", TestDb.Field(arrRet(1), "ActualApp"))
+        Assert.Equal("TXTAcctID", TestDb.Field(arrRet(1), "TBLOMTASK/FOCUSTOCTRL"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountEvent_UnknownAccountIsRefused()
+        TestDb.Execute("DELETE FROM INT_tAcctMst")
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnCallFrmUIEvent(Req("N", "MAKER"), "TXTAcctID", "Change")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("Y", TestDb.Field(arrRet(1), "TBLOMTASK/CLEARCTL"))
+    End Sub
+
+    <Fact>
+    Public Sub TaskGroup_AppendsARowWhenAsked()
+        Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
+        Call New OM_HOOpeningEntry().FnTaskGroup(ds, "TTNRepayAmt", "N"c, "N"c, , "Y"c, , "", True)
+        Assert.Equal(2, ds.Tables("TBLOMTASK").Rows.Count)
+        Assert.Equal("Y", CStr(ds.Tables("TBLOMTASK").Rows(1)("ROWHIDE")))
+        Assert.Equal("", CStr(ds.Tables("TBLOMTASK").Rows(1)("READONLY")))
+    End Sub
+
+    <Fact>
+    Public Sub GetFldValues_GivesNullForABlankField()
+        Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
+        Dim objScreen As New OM_HOOpeningEntry
+        Assert.Equal("L100", objScreen.FnGetFldValues(ds, "LON_tInstLdgrHdr", "AcctID"))
+        Assert.Equal("Null", objScreen.FnGetFldValues(ds, "TBLCONTROL", "CusID"))
+    End Sub
+
+End Class
+
+''' <summary>A loan operation, product and account, and the loan ledger screens' requests on them.</summary>
+Public Module LoanLedger
+
+    ''' <summary>Operation OP1 of the given type on product LP1 (amount head Principal) for menu LM30 at branch 001; loan account L100.</summary>
+    Public Sub Seed(ByVal strOprtnType As String)
+        TestDb.Execute("INSERT INTO SAM_tOprtn (OprID, OprtnName, PrdID, ShowApprop, OprtnType) VALUES ('OP1', 'Loan posting', 'LP1', 'Y', @Type)", "@Type", strOprtnType)
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES ('LM30', '001', 'OP1')")
+        TestDb.Execute("INSERT INTO SAM_tOprsOptions (OprID, OptType, SlNo, GLHeadID, GLHeadName) VALUES ('OP1', 'F', 1, 'GL1', 'Principal')")
+        TestDb.Execute("INSERT INTO INT_tAcctMst (BrID, PrdID, AcctID, AcctName, AcctStatus) VALUES ('001', 'LP1', 'L100', 'R. Menon', 'Open')")
+        TestDb.Execute("INSERT INTO LON_tInstEnt (BrID, PrdID, AcctID, CusID, LnAmt, RepayMethod, TenureYears, ROI, EffectDt) VALUES ('001', 'LP1', 'L100', 'C9', 0, 'EFIFR', 1, 12, '2026-12-14')")
+    End Sub
+
+    ''' <summary>A request of the loan ledger screens for group intGrp, its grid one posting of strAmt to L100.</summary>
+    Public Function Request(ByVal strTag As String, ByVal strUser As String, ByVal intGrp As Integer, ByVal strAmt As String, ByVal strScr As String, Optional ByVal strPK As String = "",
+                            Optional ByVal strGridMore As String = "") As String
+        Dim strGrid As String = "<NewDataSet><ITEMDET><HeadName>Principal</HeadName><BrID>001</BrID><PrdID>LP1</PrdID><AcctID>L100</AcctID><Principal>" & strAmt & "</Principal>" &
+            "<TxnAmount>" & strAmt & "</TxnAmount><TxnBranch>001</TxnBranch><TxnProduct>LP1</TxnProduct><TxnACNo>L100</TxnACNo><Option>CSH</Option><PKID>0</PKID><TokenNo>0</TokenNo>" &
+            "<ValueDt>2026-12-14</ValueDt><Purpose>Manual</Purpose><GrdRecStatus>I</GrdRecStatus><InsGrpSlNo>1</InsGrpSlNo><OprID>OP1</OprID><CyID>INR</CyID>" & strGridMore & "</ITEMDET></NewDataSet>"
+        Dim strTables As String = "<LON_tInstLdgrHdr><OprID>OP1</OprID><DOprID>x</DOprID><BrID>001</BrID><DBrID>x</DBrID><PrdID>LP1</PrdID><AcctID>L100</AcctID><DAcctID>x</DAcctID>" &
+            "<CyID>INR</CyID><InsGrpID>" & intGrp & "</InsGrpID><ValueDt>2026-12-14</ValueDt><BusnDt>2026-12-14</BusnDt><InsHdrLdgrNo>" & intGrp & "</InsHdrLdgrNo></LON_tInstLdgrHdr>" &
+            "<TBLCONTROL><TxnSrc>x</TxnSrc><BOXML>" & Security.SecurityElement.Escape(strGrid) & "</BOXML><PendingApp>x</PendingApp><ActualApp></ActualApp><CHKForIDH>N</CHKForIDH><HdrCnt>0</HdrCnt>" &
+            "<GetGridRowsCnt>0</GetGridRowsCnt><AppropReq>x</AppropReq><AcctStsID>x</AcctStsID><CusID> </CusID><TskGrpPurp>x</TskGrpPurp><IsRepayDt>x</IsRepayDt><RepayAmt>" & strAmt & "</RepayAmt><OprBrID>001</OprBrID></TBLCONTROL>" &
+            "<TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID><DynTlBrChange>x</DynTlBrChange><URL>x</URL></TBLCONTROLDEF>" &
+            "<TBLOMTASK><CTLID>x</CTLID><ENABLE>x</ENABLE><VISIBLE>x</VISIBLE><READONLY>x</READONLY><ROWHIDE>x</ROWHIDE><CLEARCTL>x</CLEARCTL><FOCUSTOCTRL>x</FOCUSTOCTRL></TBLOMTASK>" &
+            "<LON_tInstEnt><LnAmt>0</LnAmt><ExpiryDt>x</ExpiryDt><DmdStarted>Y</DmdStarted><DmdStrtMnth>1</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr></LON_tInstEnt>"
+        Return TestDb.Request(strTag, strUser, strTables, "LM30", strScr)
+    End Function
+
+End Module
