@@ -119,6 +119,64 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub Draft_IsSavedAndFetchedBack()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("NF", "MAKER"), False)
+        Assert.Equal("P005", TestDb.MsgIds(arrRet(1)))
+        Dim strDraft As String = CStr(TestDb.Query("SELECT DRAFTID FROM FRW_tDraft").Rows(0)(0))
+        arrRet = New OM_HOOpeningEntry().FnFetchFrmDB(Req("G", "MAKER", 0, "1", "LS30", strDraft))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains("<Principal>50000</Principal>", TestDb.Field(arrRet(1), "BOXML"))
+    End Sub
+
+    <Fact>
+    Public Sub FetchQueued_ShowsTheQueuedGroup()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim strPK As String = CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("U", "CHECKER", 0, "1", "LS30", strPK))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("1", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/InsGrpID"))
+        Assert.Equal("L100", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/AcctID"))
+        Assert.Contains("50000", TestDb.Field(arrRet(1), "BOXML"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveWithoutApproval_BuildsTheRepaymentSchedule()
+        Dim strReq As String = LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", "<DmdStarted>Y</DmdStarted><DmdStrtMnth>1</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr>")
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(strReq, False)
+        Assert.Equal("P020,P023", TestDb.MsgIds(arrRet(1)))
+        Dim dtSchd As DataTable = TestDb.Query("SELECT EffectDt, PrinAmt, IntAmt, InstAmt FROM LON_tRepaySchd ORDER BY SchdID")
+        Assert.Equal(2, dtSchd.Rows.Count)
+        Assert.Equal({"2026-12-14", "3942.44", "500", "4442.44"}, dtSchd.Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal({"2027-01-15", "3981.86", "460.58", "4442.44"}, dtSchd.Rows(1).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Dim drLoan As DataRow = TestDb.Query("SELECT LnAmt, FirstDisbDt, DmdStarted, DmdStrtYr FROM LON_tInstEnt").Rows(0)
+        Assert.Equal({"50000", "2026-12-14", "Y", "2027"}, drLoan.ItemArray.Select(Function(o) CStr(o)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SaveWithoutApproval_BadRepaymentTermsPostNothing()
+        TestDb.Execute("UPDATE LON_tInstEnt SET TenureYears = 0")
+        Dim strReq As String = LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", "<DmdStarted>Y</DmdStarted>")
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(strReq, False)
+        Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count)
+        Assert.Equal(0.0, CDbl(TestDb.Query("SELECT LnAmt FROM LON_tInstEnt").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub View_AddsTheOperationsChargesToWhatIsDue()
+        TestDb.RequireApproval("LM30")
+        TestDb.Execute("UPDATE LON_tInstEnt SET LnAmt = 100000, FirstDisbDt = '2025-06-14'")
+        TestDb.Execute("INSERT INTO SAM_tPrdChrg (PrdID, PrdChrgID, ChrgRate, OptnTypeID) VALUES ('LP1', 'PC1', 2, 'Disbursement')")
+        TestDb.Execute("INSERT INTO LON_tOprChrg (OprID, SetlmntID, PrdChrgID) VALUES ('OP1', 'CSH', 'PC1')")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("M", "MAKER", 1))
+        Assert.Equal("-1", arrRet(0))
+        Dim drAppr As DataRow = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(TestDb.Field(arrRet(1), "ActualApp")).Tables("ApprRec").Rows(0)
+        Assert.Equal("3000", CStr(drAppr("OverDueAmt")))
+    End Sub
+
+    <Fact>
     Public Sub ListItem_GivesTheMenusOperations()
         Dim strRet As String = New OM_HOOpeningEntry().FnRtnListItem("BSOPR", Req("N", "MAKER"))
         Assert.Equal("OP1", TestDb.Field(strRet, "OprID"))
@@ -177,7 +235,7 @@ Public Module LoanLedger
     Public Function Request(ByVal strTag As String, ByVal strUser As String, ByVal intGrp As Integer, ByVal strAmt As String, ByVal strScr As String, Optional ByVal strPK As String = "",
                             Optional ByVal strGridMore As String = "") As String
         Dim strGrid As String = "<NewDataSet><ITEMDET><HeadName>Principal</HeadName><BrID>001</BrID><PrdID>LP1</PrdID><AcctID>L100</AcctID><Principal>" & strAmt & "</Principal>" &
-            "<TxnAmount>" & strAmt & "</TxnAmount><TxnBranch>001</TxnBranch><TxnProduct>LP1</TxnProduct><TxnACNo>L100</TxnACNo><Option>CSH</Option><PKID>0</PKID><TokenNo>0</TokenNo>" &
+            "<TxnAmount>" & strAmt & "</TxnAmount><TxnBranch>001</TxnBranch><TxnProduct>LP1</TxnProduct><TxnACNo>L100</TxnACNo><Option>CSH</Option><AOprtnID>0</AOprtnID><PKID>0</PKID><TokenNo>0</TokenNo>" &
             "<ValueDt>2026-12-14</ValueDt><Purpose>Manual</Purpose><GrdRecStatus>I</GrdRecStatus><InsGrpSlNo>1</InsGrpSlNo><OprID>OP1</OprID><CyID>INR</CyID>" & strGridMore & "</ITEMDET></NewDataSet>"
         Dim strTables As String = "<LON_tInstLdgrHdr><OprID>OP1</OprID><DOprID>x</DOprID><BrID>001</BrID><DBrID>x</DBrID><PrdID>LP1</PrdID><AcctID>L100</AcctID><DAcctID>x</DAcctID>" &
             "<CyID>INR</CyID><InsGrpID>" & intGrp & "</InsGrpID><ValueDt>2026-12-14</ValueDt><BusnDt>2026-12-14</BusnDt><InsHdrLdgrNo>" & intGrp & "</InsHdrLdgrNo></LON_tInstLdgrHdr>" &
