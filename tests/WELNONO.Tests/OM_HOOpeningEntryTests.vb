@@ -177,6 +177,39 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub ApproveFirstDisbursement_FixesTheProductRateAndSchedulesAtIt()
+        TestDb.RequireApproval("LM30")
+        TestDb.Execute("INSERT INTO INT_tPrdIntParam (PrdID, CyID, IntType, EffDt, Irid, Irsrc) VALUES ('LP1', '', 'DBT', '2026-01-01', 'IR1', 'P')")
+        TestDb.Execute("INSERT INTO INT_tIntSlab (Irid, FrmMnths, ToMnths, FrmAmt, ToAmt, NetRoI) VALUES ('IR1', '0', '120', '0', '1000000', '10.5')")
+        Dim strMore As String = "<DmdStarted>Y</DmdStarted><DmdStrtMnth>1</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr>"
+        Assert.Equal("P006,P023", TestDb.MsgIds(New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", strMore), False)(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM LON_tDmdDetl WHERE InsGrpID = 1 AND DmdStarted = 'Y'").Rows.Count)
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("A", "CHECKER", 1, "50000", "LS42", "", strMore), False)
+        Assert.Equal("P003,P042", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("10.5", CStr(TestDb.Query("SELECT NetRoI FROM INT_tAcctIntParam WHERE AcctID = 'L100'").Rows(0)(0)))
+        Dim dtSchd As DataTable = TestDb.Query("SELECT PrinAmt, IntAmt, InstAmt, Irid FROM LON_tRepaySchd ORDER BY SchdID")
+        Assert.Equal({"3969.93", "437.5", "4407.43", "IR1"}, dtSchd.Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal({"4004.67", "402.76", "4407.43", "IR1"}, dtSchd.Rows(1).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal(0, TestDb.Query("SELECT * FROM LON_tDmdDetl").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub NewChallanEntry_OffersPrintWhileItsHeaderWaits()
+        Assert.Equal("x", TestDb.Field(New OM_HOOpeningEntry().FnFetchFrmDB(Req("N", "MAKER", 1, "1", "LS85"))(1), "DynTlBrChange"))
+        TestDb.RequireApproval("LM30")
+        Save()
+        Assert.Equal("P|Y", TestDb.Field(New OM_HOOpeningEntry().FnFetchFrmDB(Req("N", "MAKER", 1, "1", "LS85"))(1), "DynTlBrChange"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteChallanEntry_RemovesTheGroupAndItsHistory()
+        Save(, "LS85")
+        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tInstLdgr_H").Rows.Count)
+        Assert.Equal("P002", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1, "1", "LS85"))(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr UNION ALL SELECT * FROM INT_tInstLdgr_H").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ListItem_GivesTheMenusOperations()
         Dim strRet As String = New OM_HOOpeningEntry().FnRtnListItem("BSOPR", Req("N", "MAKER"))
         Assert.Equal("OP1", TestDb.Field(strRet, "OprID"))
