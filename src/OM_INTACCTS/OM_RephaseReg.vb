@@ -309,7 +309,8 @@ Public Class OM_RephaseReg
                     strMsgID = "P008"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objMsgDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                 End If
-
+                StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                Return StrRet
             ElseIf strOPRTN = "R" Then
                 Dim strdsData As String
 
@@ -1082,7 +1083,7 @@ Public Class OM_RephaseReg
                 If strRes = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", 1, "", "", "", "", 0)
                     strRetVal = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    FnSeqNoGen = objTDll.FnXMLToDS(strRes, "").Tables(0).Rows(0)("Value")
+                    FnSeqNoGen = objTDll.FnXMLToDS(strRetVal, "").Tables(0).Rows(0)("Value")
                 Else
                     strRetVal = .GetNextValue(strUnqID, Purpose, strlocation)
                     FnSeqNoGen = objTDll.FnXMLToDS(strRetVal, "").Tables(0).Rows(0)("Value")
