@@ -105,3 +105,16 @@ CREATE TABLE IF NOT EXISTS INV_tShareEntry (
     Units REAL NOT NULL DEFAULT 0, UnitVal REAL NOT NULL DEFAULT 0, Amount REAL NOT NULL DEFAULT 0,
     Status TEXT NOT NULL DEFAULT 'U', CrtdBy TEXT
 );
+
+-- Debentures and bonds held on an investment account: units held, face value, units sold (approved and pending), interest.
+CREATE TABLE IF NOT EXISTS INV_tBondHolding (
+    AcctID TEXT PRIMARY KEY,
+    NoOfUnits REAL NOT NULL DEFAULT 0,
+    FaceValue REAL NOT NULL DEFAULT 0,
+    UnitsSold REAL NOT NULL DEFAULT 0,
+    UnitVal REAL NOT NULL DEFAULT 0,
+    PendUnits REAL NOT NULL DEFAULT 0,
+    PendUnitVal REAL NOT NULL DEFAULT 0,
+    IntRate REAL NOT NULL DEFAULT 0,
+    LastIntDt TEXT
+);
