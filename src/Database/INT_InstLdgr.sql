@@ -1,5 +1,5 @@
--- Tables of the instruction ledger posting shared by the transaction screens: products, operations and
--- their GL heads, branches, accounts, the ledger with its amounts and its history, report parameters.
+-- Tables of the instruction ledger posting shared by the transaction screens (branches and internal accounts are
+-- in GEN_Tables.sql): product types, operations and their GL heads, the ledger with its amounts and its history, report parameters.
 CREATE TABLE IF NOT EXISTS SAM_tPrdt (
     PrdID TEXT PRIMARY KEY,
     PrdName TEXT,
@@ -42,20 +42,6 @@ CREATE TABLE IF NOT EXISTS SAM_tPrdChrg (
 CREATE TABLE IF NOT EXISTS GEN_tCurrency (
     CyID TEXT PRIMARY KEY,
     CyName TEXT
-);
-
-CREATE TABLE IF NOT EXISTS GEN_tBranch (
-    BrID TEXT PRIMARY KEY,
-    BrName TEXT
-);
-
-CREATE TABLE IF NOT EXISTS INT_tAcctMst (
-    BrID TEXT NOT NULL,
-    PrdID TEXT NOT NULL,
-    AcctID TEXT NOT NULL,
-    AcctName TEXT,
-    AcctStatus TEXT,
-    PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
 CREATE TABLE IF NOT EXISTS INT_tInstLdgr (

@@ -94,7 +94,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' OprtnID|BrID|InsGrpID|BusnDt. FnChkApprvTXN: "-1" when the menu needs approval, "0" when it does not.
         ''' </summary>
         Public Function FnChkApprvTXN(ByVal strUnqID As String, ByVal strKeyXml As String) As String()
-            Return FnResult(If(FnChkApprv(strUnqID, FnTxnKey(strKeyXml)("MNU"))(0) = "1", "-1", "0"), "")
+            Return FnResult(FnChkApprv(strUnqID, FnTxnKey(strKeyXml)("MNU"))(0), "")
         End Function
 
         ''' <summary>Queues the group: "-1" with the entry's id.</summary>
