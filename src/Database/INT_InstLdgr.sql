@@ -89,6 +89,8 @@ CREATE TABLE IF NOT EXISTS INV_tShareEntry (
     EntryType TEXT NOT NULL,
     BrID TEXT, PrdID TEXT, AcctID TEXT NOT NULL, OprID TEXT, InsGrpID INTEGER, BusnDt TEXT,
     Units REAL NOT NULL DEFAULT 0, UnitVal REAL NOT NULL DEFAULT 0, Amount REAL NOT NULL DEFAULT 0,
+    Buyid TEXT, BuyDate TEXT, Quantity TEXT, DividendAmount TEXT, NAVPrice TEXT, Brokerageamt TEXT, NetRate TEXT, STT TEXT, TotalValue TEXT,
+    BrokerCode TEXT, IncomeCode TEXT, FundType TEXT, LockInType TEXT, InvestmentType TEXT, VoucherDate TEXT, VoucherNo TEXT, BankAccount TEXT,
     Status TEXT NOT NULL DEFAULT 'U', CrtdBy TEXT
 );
 
