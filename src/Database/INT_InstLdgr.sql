@@ -1,5 +1,5 @@
--- Tables of the instruction ledger posting shared by the transaction screens: products, operations and
--- their GL heads, branches, accounts, the ledger with its amounts and its history, report parameters.
+-- Tables of the instruction ledger posting shared by the transaction screens (branches and internal accounts are
+-- in GEN_Tables.sql): product types, operations and their GL heads, the ledger with its amounts and its history, report parameters.
 CREATE TABLE IF NOT EXISTS SAM_tPrdt (
     PrdID TEXT PRIMARY KEY,
     PrdName TEXT,
@@ -42,20 +42,6 @@ CREATE TABLE IF NOT EXISTS SAM_tPrdChrg (
 CREATE TABLE IF NOT EXISTS GEN_tCurrency (
     CyID TEXT PRIMARY KEY,
     CyName TEXT
-);
-
-CREATE TABLE IF NOT EXISTS GEN_tBranch (
-    BrID TEXT PRIMARY KEY,
-    BrName TEXT
-);
-
-CREATE TABLE IF NOT EXISTS INT_tAcctMst (
-    BrID TEXT NOT NULL,
-    PrdID TEXT NOT NULL,
-    AcctID TEXT NOT NULL,
-    AcctName TEXT,
-    AcctStatus TEXT,
-    PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
 CREATE TABLE IF NOT EXISTS INT_tInstLdgr (
@@ -103,5 +89,20 @@ CREATE TABLE IF NOT EXISTS INV_tShareEntry (
     EntryType TEXT NOT NULL,
     BrID TEXT, PrdID TEXT, AcctID TEXT NOT NULL, OprID TEXT, InsGrpID INTEGER, BusnDt TEXT,
     Units REAL NOT NULL DEFAULT 0, UnitVal REAL NOT NULL DEFAULT 0, Amount REAL NOT NULL DEFAULT 0,
+    Buyid TEXT, BuyDate TEXT, Quantity TEXT, DividendAmount TEXT, NAVPrice TEXT, Brokerageamt TEXT, NetRate TEXT, STT TEXT, TotalValue TEXT,
+    BrokerCode TEXT, IncomeCode TEXT, FundType TEXT, LockInType TEXT, InvestmentType TEXT, VoucherDate TEXT, VoucherNo TEXT, BankAccount TEXT,
     Status TEXT NOT NULL DEFAULT 'U', CrtdBy TEXT
+);
+
+-- Debentures and bonds held on an investment account: units held, face value, units sold (approved and pending), interest.
+CREATE TABLE IF NOT EXISTS INV_tBondHolding (
+    AcctID TEXT PRIMARY KEY,
+    NoOfUnits REAL NOT NULL DEFAULT 0,
+    FaceValue REAL NOT NULL DEFAULT 0,
+    UnitsSold REAL NOT NULL DEFAULT 0,
+    UnitVal REAL NOT NULL DEFAULT 0,
+    PendUnits REAL NOT NULL DEFAULT 0,
+    PendUnitVal REAL NOT NULL DEFAULT 0,
+    IntRate REAL NOT NULL DEFAULT 0,
+    LastIntDt TEXT
 );
