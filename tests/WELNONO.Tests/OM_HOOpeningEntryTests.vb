@@ -221,6 +221,19 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub InitPageFromTheLoanMaster_TakesTheDisbursingOperationAndItsPendingGroup()
+        TestDb.Execute("INSERT INTO LON_tPrdMnu (PrdID, ParentMnuID, DisbOprID) VALUES ('LP1', 'LM1', 'OP1')")
+        Dim objScreen As New OM_HOOpeningEntry With {.ParentMnuId = "LM1", .ParentXML = "<D><LON_tInstEnt><PrdID>LP1</PrdID><AcctID>L100</AcctID></LON_tInstEnt></D>"}
+        Dim arrRet() As String = objScreen.FnInitPage(Req("N", "MAKER", 0, "1", "LS42"))
+        Assert.Equal("Loan posting", TestDb.Field(arrRet(1), "DOprID"))
+        Assert.Equal("N", TestDb.Field(arrRet(1), "evOprtnTag"))
+        TestDb.RequireApproval("LM30")
+        Save()
+        objScreen = New OM_HOOpeningEntry With {.ParentMnuId = "LM1", .ParentXML = "<D><LON_tInstEnt><PrdID>LP1</PrdID><AcctID>L100</AcctID></LON_tInstEnt></D>"}
+        Assert.Equal("1", TestDb.Field(objScreen.FnInitPage(Req("N", "MAKER", 0, "1", "LS42"))(1), "LON_tInstLdgrHdr/InsGrpID"))
+    End Sub
+
+    <Fact>
     Public Sub ListItem_GivesTheMenusOperations()
         Dim strRet As String = New OM_HOOpeningEntry().FnRtnListItem("BSOPR", Req("N", "MAKER"))
         Assert.Equal("OP1", TestDb.Field(strRet, "OprID"))
