@@ -154,6 +154,16 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub SaveWithoutApproval_DiminishingBalanceStartingLaterBeginsWithAZeroRow()
+        TestDb.Execute("UPDATE LON_tInstEnt SET RepayMethod = 'DBM', EffectDt = '2027-01-01'")
+        Dim strReq As String = LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", "<DmdStarted>Y</DmdStarted>")
+        Assert.Equal("P020,P023", TestDb.MsgIds(New OM_HOOpeningEntry().FnSetToDB(strReq, False)(1)))
+        Dim dtSchd As DataTable = TestDb.Query("SELECT EffectDt, PrinAmt, IntAmt, InstAmt FROM LON_tRepaySchd ORDER BY SchdID")
+        Assert.Equal({"2026-12-14", "0", "0", "0"}, dtSchd.Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal({"2027-01-01", "4166.67", "0", "4166.67"}, dtSchd.Rows(1).ItemArray.Select(Function(o) CStr(o)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub SaveWithoutApproval_BadRepaymentTermsPostNothing()
         TestDb.Execute("UPDATE LON_tInstEnt SET TenureYears = 0")
         Dim strReq As String = LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", "<DmdStarted>Y</DmdStarted>")
