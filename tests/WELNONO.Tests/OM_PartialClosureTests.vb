@@ -140,6 +140,18 @@ Public Class OM_PartialClosureTests
     End Sub
 
     <Fact>
+    Public Sub RepayAmountEvent_ReckonsWhatIsPendingAndMovesToTheOption()
+        Save()
+        Dim strApp As String = TestDb.Field(New OM_PartialClosure().FnCallFrmUIEvent(Req("N", "MAKER"), "TXTAcctID", "Change")(1), "ActualApp")
+        Dim strReq As String = Req("N", "MAKER").Replace("<ActualApp></ActualApp>", "<ActualApp>" & Security.SecurityElement.Escape(strApp) & "</ActualApp>")
+        Dim arrRet() As String = New OM_PartialClosure().FnCallFrmUIEvent(strReq, "TTNRepayAmt", "Change")
+        Assert.Equal("-1", arrRet(0))
+        Dim drAppr As DataRow = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(TestDb.Field(arrRet(1), "ActualApp")).Tables("ApprRec").Rows(0)
+        Assert.Equal({"12000", "12000"}, {CStr(drAppr("PendAmt")), CStr(drAppr("CurrPendingAmt"))})
+        Assert.Equal("TTBBusnOprtn_TXTOption", TestDb.Field(arrRet(1), "TBLOMTASK/FOCUSTOCTRL"))
+    End Sub
+
+    <Fact>
     Public Sub TaskGroup_OverwritesTheLastRow()
         Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
         Call New OM_PartialClosure().FnTaskGroup(ds, "TXTAcctID", , , , , "Y"c, "TXTAcctID")
