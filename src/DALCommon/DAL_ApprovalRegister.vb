@@ -6,13 +6,8 @@ Namespace DALCommon
     Public Class DAL_ApprovalRegister
         Inherits DAL_Register
 
-        Protected ReadOnly strTbl As String
-        Protected ReadOnly strKey As String
-
         Public Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
             MyBase.New(strTableName, strKeyColumn)
-            strTbl = strTableName
-            strKey = strKeyColumn
         End Sub
 
         ''' <summary>Sets Approve ("Y" approved, "R" rejected): "1" when done, "-1" when there is no such entry.</summary>
@@ -25,13 +20,6 @@ Namespace DALCommon
             Return FnResult(If(FnDelete(strUnqID, strKeyVal) > 0, "1", "-1"))
         End Function
 
-        ''' <summary>"-1" when the entry exists and was not rejected, so it may be modified; else "0".</summary>
-        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKeyVal As String) As String
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTbl & " WHERE " & strKey & " = @Key AND Approve <> 'R'", "@Key", strKeyVal)
-            Return If(CLng(objCount) > 0, "-1", "0")
-        End Function
-
-
         ''' <summary>
         ''' Adds (blnModify False; the key must be free) or changes the entry from the screen's
         ''' TBLCONTROL row, completed with the columns of the screen's first table: "-1" when done, else "0".
@@ -43,9 +31,9 @@ Namespace DALCommon
                 If Not dt.Columns.Contains(dc.ColumnName) Then dt.Columns.Add(dc.ColumnName, GetType(String))
                 dt.Rows(0)(dc.ColumnName) = ds.Tables(0).Rows(0)(dc)
             Next
-            If blnModify Then Return FnResult(If(objCon.FnUpdateTable(strUnqID, strTbl, dt, strKey) > 0, "-1", "0"))
-            If FnExists(strUnqID, dt.Rows(0)(strKey).ToString()) = "-1" Then Return FnResult("0")
-            Return FnResult(If(objCon.FnInsertTable(strUnqID, strTbl, dt) > 0, "-1", "0"))
+            If blnModify Then Return FnResult(If(objCon.FnUpdateTable(strUnqID, strTable, dt, strKeyCol) > 0, "-1", "0"))
+            If FnExists(strUnqID, dt.Rows(0)(strKeyCol).ToString()) = "-1" Then Return FnResult("0")
+            Return FnResult(If(objCon.FnInsertTable(strUnqID, strTable, dt) > 0, "-1", "0"))
         End Function
 
     End Class

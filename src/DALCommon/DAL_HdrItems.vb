@@ -19,19 +19,19 @@ Namespace DALCommon
         ''' "-1" from these calls as failure.
         ''' </summary>
         Protected Function FnSaveHdrItems(ByVal strUnqID As String, ByVal dtHdr As DataTable, ByVal dtItems As DataTable, ByVal blnModify As Boolean) As String()
-            Dim strKeyVal As String = dtHdr.Rows(0)(strKey).ToString()
+            Dim strKeyVal As String = dtHdr.Rows(0)(strKeyCol).ToString()
             Dim intRows As Integer
             If blnModify Then
-                intRows = objCon.FnUpdateTable(strUnqID, strTbl, dtHdr, strKey)
+                intRows = objCon.FnUpdateTable(strUnqID, strTable, dtHdr, strKeyCol)
             ElseIf FnExists(strUnqID, strKeyVal) = "0" Then
-                intRows = objCon.FnInsertTable(strUnqID, strTbl, dtHdr)
+                intRows = objCon.FnInsertTable(strUnqID, strTable, dtHdr)
             End If
             If intRows = 0 Then Return FnResult("-1")
             FnDeleteItems(strUnqID, strKeyVal)
             Dim dtNew As DataTable = dtItems.Copy()
-            If Not dtNew.Columns.Contains(strKey) Then dtNew.Columns.Add(strKey, GetType(String))
+            If Not dtNew.Columns.Contains(strKeyCol) Then dtNew.Columns.Add(strKeyCol, GetType(String))
             For Each dr As DataRow In dtNew.Rows
-                dr(strKey) = strKeyVal
+                dr(strKeyCol) = strKeyVal
             Next
             objCon.FnInsertTable(strUnqID, strItemTbl, dtNew)
             Return FnResult("0")
@@ -39,9 +39,9 @@ Namespace DALCommon
 
         ''' <summary>"-1" with the header (table "Table") and its items (table "Table1"), "0" when there is no such entry.</summary>
         Protected Function FnSelHdrItems(ByVal strUnqID As String, ByVal strKeyVal As String) As String()
-            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal)
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strTable & " WHERE " & strKeyCol & " = @Key", "@Key", strKeyVal)
             If ds.Tables(0).Rows.Count = 0 Then Return FnResult("0")
-            Dim dtItems As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strItemTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal).Tables(0).Copy()
+            Dim dtItems As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strItemTbl & " WHERE " & strKeyCol & " = @Key", "@Key", strKeyVal).Tables(0).Copy()
             dtItems.TableName = "Table1"
             ds.Tables.Add(dtItems)
             Return New String() {"-1", ds.GetXml(), ""}
@@ -64,7 +64,7 @@ Namespace DALCommon
         End Function
 
         Private Sub FnDeleteItems(ByVal strUnqID As String, ByVal strKeyVal As String)
-            objCon.FnExecNonQuery(strUnqID, "DELETE FROM " & strItemTbl & " WHERE " & strKey & " = @Key", "@Key", strKeyVal)
+            objCon.FnExecNonQuery(strUnqID, "DELETE FROM " & strItemTbl & " WHERE " & strKeyCol & " = @Key", "@Key", strKeyVal)
         End Sub
 
     End Class

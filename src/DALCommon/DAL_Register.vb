@@ -9,8 +9,8 @@ Namespace DALCommon
 
         Protected ReadOnly objCon As New DAComCon
         Protected ReadOnly objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private ReadOnly strTable As String
-        Private ReadOnly strKeyCol As String
+        Protected ReadOnly strTable As String
+        Protected ReadOnly strKeyCol As String
 
         Public Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
             strTable = strTableName
@@ -54,6 +54,17 @@ Namespace DALCommon
         ''' <summary>Deletes the entry of the key; the number of entries deleted.</summary>
         Protected Function FnDelete(ByVal strUnqID As String, ByVal strKey As String) As Integer
             Return objCon.FnExecNonQuery(strUnqID, "DELETE FROM " & strTable & " WHERE " & strKeyCol & " = @Key", "@Key", strKey)
+        End Function
+
+        ''' <summary>"-1" when the entry exists and was not rejected, so it may be modified; else "0".</summary>
+        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKey As String) As String
+            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKeyCol & " = @Key AND Approve <> 'R'", "@Key", strKey)
+            Return If(CLng(objCount) > 0, "-1", "0")
+        End Function
+
+        ''' <summary>True when the branch is in the branch master (GEN_tBranch).</summary>
+        Protected Function FnIsBranch(ByVal strUnqID As String, ByVal strBrID As String) As Boolean
+            Return CLng(objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM GEN_tBranch WHERE BrID = @BrID", "@BrID", strBrID)) > 0
         End Function
 
         Protected Shared Function FnResult(ByVal strStatus As String) As String()

@@ -9,8 +9,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>"-1" when the branch exists; "0" makes the screen refuse the record with V012.</summary>
         Public Function FunCRT_sBranchval(ByVal strUnqID As String, ByVal strBrID As String) As String()
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM GEN_tBranch WHERE BrID = @BrID", "@BrID", strBrID)
-            Return FnResult(If(CLng(objCount) > 0, "-1", "0"))
+            Return FnResult(If(FnIsBranch(strUnqID, strBrID), "-1", "0"))
         End Function
 
         ''' <summary>"0" when the record in the XML is approved, "-1" (shown as E001) when there is none.</summary>

@@ -7,18 +7,13 @@ Namespace DAL_INTACCTS
     Public MustInherit Class DAL_CreditRegister
         Inherits DALCommon.DAL_Register
 
-        Private ReadOnly strTable As String
-        Private ReadOnly strKey As String
-
         Protected Sub New(ByVal strTableName As String, ByVal strKeyColumn As String)
             MyBase.New(strTableName, strKeyColumn)
-            strTable = strTableName
-            strKey = strKeyColumn
         End Sub
 
         ''' <summary>The key of the record in the first table of the XML.</summary>
         Protected Function FnXmlKey(ByVal strXml As String) As String
-            Return Convert.ToString(objTDll.FnXMLToDS(strXml).Tables(0).Rows(0)(strKey))
+            Return Convert.ToString(objTDll.FnXMLToDS(strXml).Tables(0).Rows(0)(strKeyCol))
         End Function
 
         ''' <summary>"-1" when the entry whose key is in the XML's first table is changed to it, "0" when there is none.</summary>
@@ -34,12 +29,6 @@ Namespace DAL_INTACCTS
         ''' <summary>Approves the XML's record: "0" when done, "-1" (shown as E001) when there is none.</summary>
         Protected Function FnApproveByXml(ByVal strUnqID As String, ByVal strXml As String) As String()
             Return FnErrResult(FnSetApprove(strUnqID, FnXmlKey(strXml), "Y"))
-        End Function
-
-        ''' <summary>"-1" when the entry exists and was not rejected, so it may be opened for modification; else "0".</summary>
-        Protected Function FnModifiable(ByVal strUnqID As String, ByVal strKeyVal As String) As String
-            Dim objCount As Object = objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKey & " = @Key AND Approve <> 'R'", "@Key", strKeyVal)
-            Return If(CLng(objCount) > 0, "-1", "0")
         End Function
 
         ''' <summary>True when a branch of that id or name is in the branch master GEN_tBranch.</summary>

@@ -8,10 +8,6 @@ Public Class OM_AMCForProductServiceTests
             "</PartsReplaced><DateOfReplacement>2026-12-01</DateOfReplacement><OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -27,7 +23,7 @@ Public Class OM_AMCForProductServiceTests
     <Fact>
     Public Sub InitPageStampsTheOperatingBranch()
         TestDb.Fresh()
-        Assert.Equal("011", Ctl(New Screen().FnInitPage(TestDb.Request("", "U1", Service("PR1"), strBr:="011"))(1), "OprBrID"))
+        Assert.Equal("011", TestDb.Field(New Screen().FnInitPage(TestDb.Request("", "U1", Service("PR1"), strBr:="011"))(1), "TBLCONTROL/OprBrID"))
     End Sub
 
     <Fact>
@@ -53,7 +49,7 @@ Public Class OM_AMCForProductServiceTests
         TestDb.Execute("INSERT INTO CUS_tAMCForProduct (ProductCode, PartyCode, PartyName, AMCEndDate) VALUES ('PR1', 'PTY9', 'Globex', '2029-06-30')")
         Dim strReply As String = Fetch("N", Service("PR1", "", ""))(1)
         Assert.Equal("2029-06-30", XElement.Parse(strReply).Descendants("CUS_tAMCPrdService").First().Element("ExpiryDate").Value)
-        Assert.Equal("PTY9|Globex|2026-12-14", Ctl(strReply, "PartyCode") & "|" & Ctl(strReply, "PartyName") & "|" & Ctl(strReply, "DateOfReplacement"))
+        Assert.Equal("PTY9|Globex|2026-12-14", TestDb.Field(strReply, "TBLCONTROL/PartyCode") & "|" & TestDb.Field(strReply, "TBLCONTROL/PartyName") & "|" & TestDb.Field(strReply, "TBLCONTROL/DateOfReplacement"))
     End Sub
 
     <Fact>
@@ -62,7 +58,7 @@ Public Class OM_AMCForProductServiceTests
         Save("NC", "U1", Service("PR1", "Compressor"))
         Dim arrRet() As String = Fetch("M", Service("PR1", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Compressor", Ctl(arrRet(1), "PartsReplaced"))
+        Assert.Equal("Compressor", TestDb.Field(arrRet(1), "TBLCONTROL/PartsReplaced"))
     End Sub
 
     <Fact>
@@ -100,7 +96,7 @@ Public Class OM_AMCForProductServiceTests
     Public Sub ViewShowsTheServiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Service("PR1", "Belt"))
-        Assert.Equal("Belt", Ctl(Fetch("V", Service("PR1", ""))(1), "PartsReplaced"))
+        Assert.Equal("Belt", TestDb.Field(Fetch("V", Service("PR1", ""))(1), "TBLCONTROL/PartsReplaced"))
         Dim arrRet() As String = Fetch("V", Service("PR404"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
@@ -110,7 +106,7 @@ Public Class OM_AMCForProductServiceTests
     Public Sub PendingEntryIsLoadedFromTheQueue()
         TestDb.Fresh()
         Save("NC", "U1", Service("PR1", "Queued"))
-        Assert.Equal("Queued", Ctl(Fetch("U", Service("", "", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "PartsReplaced"))
+        Assert.Equal("Queued", TestDb.Field(Fetch("U", Service("", "", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "TBLCONTROL/PartsReplaced"))
     End Sub
 
     <Fact>
@@ -134,7 +130,7 @@ Public Class OM_AMCForProductServiceTests
         TestDb.Fresh()
         Dim arrRet() As String = New Screen().FnCallFrmUIEvent(TestDb.Request("", "U1", Service("PR1")), "TXTProductCode", "onblur")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Fan", Ctl(arrRet(1), "PartsReplaced"))
+        Assert.Equal("Fan", TestDb.Field(arrRet(1), "TBLCONTROL/PartsReplaced"))
     End Sub
 
     <Fact>

@@ -8,10 +8,6 @@ Public Class OM_AMCForProductTests
             "<PartsInAMC>Fan</PartsInAMC><Amount>" & strAmount & "</Amount><Remarks>None</Remarks><OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -27,7 +23,7 @@ Public Class OM_AMCForProductTests
     <Fact>
     Public Sub InitPageStampsTheOperatingBranch()
         TestDb.Fresh()
-        Assert.Equal("010", Ctl(New Screen().FnInitPage(TestDb.Request("", "U1", Contract("PR1"), strBr:="010"))(1), "OprBrID"))
+        Assert.Equal("010", TestDb.Field(New Screen().FnInitPage(TestDb.Request("", "U1", Contract("PR1"), strBr:="010"))(1), "TBLCONTROL/OprBrID"))
     End Sub
 
     <Fact>
@@ -53,7 +49,7 @@ Public Class OM_AMCForProductTests
         TestDb.Fresh()
         Dim arrRet() As String = Fetch("N", Contract("PR1"))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("2", Ctl(arrRet(1), "AMCPeriod"))
+        Assert.Equal("2", TestDb.Field(arrRet(1), "TBLCONTROL/AMCPeriod"))
         Save("NC", "U1", Contract("PR1"))
         arrRet = Fetch("N", Contract("PR1"))
         Assert.Equal("0", arrRet(0))
@@ -66,7 +62,7 @@ Public Class OM_AMCForProductTests
         Save("NC", "U1", Contract("PR1", "3400"))
         Dim arrRet() As String = Fetch("M", Contract("PR1", "0"))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("3400", Ctl(arrRet(1), "Amount"))
+        Assert.Equal("3400", TestDb.Field(arrRet(1), "TBLCONTROL/Amount"))
     End Sub
 
     <Fact>
@@ -105,7 +101,7 @@ Public Class OM_AMCForProductTests
     Public Sub ViewShowsTheContractAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Contract("PR1", "777"))
-        Assert.Equal("777", Ctl(Fetch("V", Contract("PR1", "0"))(1), "Amount"))
+        Assert.Equal("777", TestDb.Field(Fetch("V", Contract("PR1", "0"))(1), "TBLCONTROL/Amount"))
         Dim arrRet() As String = Fetch("V", Contract("PR404"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
@@ -115,7 +111,7 @@ Public Class OM_AMCForProductTests
     Public Sub PendingEntryIsLoadedFromTheQueue()
         TestDb.Fresh()
         Save("NC", "U1", Contract("PR1", "555"))
-        Assert.Equal("555", Ctl(Fetch("U", Contract("", "0", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "Amount"))
+        Assert.Equal("555", TestDb.Field(Fetch("U", Contract("", "0", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "TBLCONTROL/Amount"))
     End Sub
 
     <Fact>
@@ -139,7 +135,7 @@ Public Class OM_AMCForProductTests
         TestDb.Fresh()
         Dim arrRet() As String = New Screen().FnCallFrmUIEvent(TestDb.Request("", "U1", Contract("PR1")), "TXTAmount", "onblur")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1200", Ctl(arrRet(1), "Amount"))
+        Assert.Equal("1200", TestDb.Field(arrRet(1), "TBLCONTROL/Amount"))
     End Sub
 
     <Fact>

@@ -7,10 +7,6 @@ Public Class OM_StationeryMasterCreationTests
             "</NameOfItem><OptionType>Bound</OptionType><BrID>001</BrID><OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -22,7 +18,7 @@ Public Class OM_StationeryMasterCreationTests
     <Fact>
     Public Sub InitPageStampsTheBranch()
         TestDb.Fresh()
-        Assert.Equal("005", Ctl(New Screen().FnInitPage(TestDb.Request("", "U1", Item("C1"), strBr:="005"))(1), "BrID"))
+        Assert.Equal("005", TestDb.Field(New Screen().FnInitPage(TestDb.Request("", "U1", Item("C1"), strBr:="005"))(1), "TBLCONTROL/BrID"))
     End Sub
 
     <Fact>
@@ -99,7 +95,7 @@ Public Class OM_StationeryMasterCreationTests
         Save("NC", "U1", Item("C1", "First"))
         Dim arrRet() As String = Fetch("M", Item("", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("C1|First", Ctl(arrRet(1), "Code") & "|" & Ctl(arrRet(1), "NameOfItem"))
+        Assert.Equal("C1|First", TestDb.Field(arrRet(1), "TBLCONTROL/Code") & "|" & TestDb.Field(arrRet(1), "TBLCONTROL/NameOfItem"))
     End Sub
 
     <Fact>
@@ -113,7 +109,7 @@ Public Class OM_StationeryMasterCreationTests
         TestDb.Fresh()
         Save("NC", "U1", Item("C1", "Queued"))
         Dim arrRet() As String = Fetch("U", Item("C1", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))
-        Assert.Equal("Queued", Ctl(arrRet(1), "NameOfItem"))
+        Assert.Equal("Queued", TestDb.Field(arrRet(1), "TBLCONTROL/NameOfItem"))
         Assert.Equal("U", TestDb.Field(arrRet(1), "evRecStatus"))
     End Sub
 
@@ -125,7 +121,7 @@ Public Class OM_StationeryMasterCreationTests
         Dim strId As String = New WELNONOFRW.FRW.TTDraft.DAL_Draft().FnInsertDraft("DRAFT", "M1", "C1", "001", "", "<DETAIL>" & Item("C1", "Drafted") & "</DETAIL>", "U1", "")(1)
         objCon.FuncCloseConnection("DRAFT")
         Dim arrRet() As String = Fetch("G", Item("", "", strId))
-        Assert.Equal("Drafted", Ctl(arrRet(1), "NameOfItem"))
+        Assert.Equal("Drafted", TestDb.Field(arrRet(1), "TBLCONTROL/NameOfItem"))
     End Sub
 
     <Fact>

@@ -8,10 +8,6 @@ Public Class OM_StationeryMasterTests
         Return "<INT_tStationeryMst>" & strRow & "</INT_tStationeryMst><TBLCONTROL>" & strRow & "<OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -54,7 +50,7 @@ Public Class OM_StationeryMasterTests
         TestDb.Fresh()
         Dim arrRet() As String = Fetch("N", Item(""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", Ctl(arrRet(1), "Product"))
+        Assert.Equal("1", TestDb.Field(arrRet(1), "TBLCONTROL/Product"))
     End Sub
 
     <Fact>
@@ -117,7 +113,7 @@ Public Class OM_StationeryMasterTests
         Save("NC", "U1", Item("P1", "R1", "Ink"))
         Dim arrRet() As String = Fetch("V", Item("P1", "", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Ink", Ctl(arrRet(1), "ItemName"))
+        Assert.Equal("Ink", TestDb.Field(arrRet(1), "TBLCONTROL/ItemName"))
     End Sub
 
     <Fact>

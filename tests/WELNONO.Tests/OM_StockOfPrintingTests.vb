@@ -8,10 +8,6 @@ Public Class OM_StockOfPrintingTests
             "<TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -23,7 +19,7 @@ Public Class OM_StockOfPrintingTests
     <Fact>
     Public Sub InitPageStampsTheBranch()
         TestDb.Fresh()
-        Assert.Equal("006", Ctl(New Screen().FnInitPage(TestDb.Request("", "U1", Stock("C1"), strBr:="006"))(1), "BrID"))
+        Assert.Equal("006", TestDb.Field(New Screen().FnInitPage(TestDb.Request("", "U1", Stock("C1"), strBr:="006"))(1), "TBLCONTROL/BrID"))
     End Sub
 
     <Fact>
@@ -90,7 +86,7 @@ Public Class OM_StockOfPrintingTests
         Save("NC", "U1", Stock("C1", "42"))
         Dim arrRet() As String = Fetch("M", Stock("C1", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("42", Ctl(arrRet(1), "NoOfItem"))
+        Assert.Equal("42", TestDb.Field(arrRet(1), "TBLCONTROL/NoOfItem"))
     End Sub
 
     <Fact>
@@ -103,7 +99,7 @@ Public Class OM_StockOfPrintingTests
     Public Sub PendingEntryIsLoaded()
         TestDb.Fresh()
         Save("NC", "U1", Stock("C1", "77"))
-        Assert.Equal("77", Ctl(Fetch("U", Stock("C1", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "NoOfItem"))
+        Assert.Equal("77", TestDb.Field(Fetch("U", Stock("C1", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))(1), "TBLCONTROL/NoOfItem"))
     End Sub
 
     <Fact>

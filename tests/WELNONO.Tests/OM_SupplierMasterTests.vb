@@ -7,10 +7,6 @@ Public Class OM_SupplierMasterTests
         Return "<INT_tSupplierMst>" & strRow & "</INT_tSupplierMst><TBLCONTROL>" & strRow & "<OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -26,7 +22,7 @@ Public Class OM_SupplierMasterTests
     <Fact>
     Public Sub InitPageStampsTheOperatingBranch()
         TestDb.Fresh()
-        Assert.Equal("009", Ctl(New Screen().FnInitPage(TestDb.Request("", "U1", Supplier("S1"), strBr:="009"))(1), "OprBrID"))
+        Assert.Equal("009", TestDb.Field(New Screen().FnInitPage(TestDb.Request("", "U1", Supplier("S1"), strBr:="009"))(1), "TBLCONTROL/OprBrID"))
     End Sub
 
     <Fact>
@@ -52,7 +48,7 @@ Public Class OM_SupplierMasterTests
     <Fact>
     Public Sub NewNumberIsTheNextSupplierCode()
         TestDb.Fresh()
-        Assert.Equal("1", Ctl(Fetch("N", Supplier(""))(1), "SupplierCode"))
+        Assert.Equal("1", TestDb.Field(Fetch("N", Supplier(""))(1), "TBLCONTROL/SupplierCode"))
     End Sub
 
     <Fact>
@@ -61,7 +57,7 @@ Public Class OM_SupplierMasterTests
         Save("NC", "U1", Supplier("S1", "Globex"))
         Dim arrRet() As String = Fetch("M", Supplier("S1", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Globex", Ctl(arrRet(1), "SupplierName"))
+        Assert.Equal("Globex", TestDb.Field(arrRet(1), "TBLCONTROL/SupplierName"))
     End Sub
 
     <Fact>
@@ -117,7 +113,7 @@ Public Class OM_SupplierMasterTests
     Public Sub ViewShowsTheSupplierAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supplier("S1", "Umbrella"))
-        Assert.Equal("Umbrella", Ctl(Fetch("V", Supplier("S1", ""))(1), "SupplierName"))
+        Assert.Equal("Umbrella", TestDb.Field(Fetch("V", Supplier("S1", ""))(1), "TBLCONTROL/SupplierName"))
         Dim arrRet() As String = Fetch("V", Supplier("S404"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
@@ -128,7 +124,7 @@ Public Class OM_SupplierMasterTests
         TestDb.Fresh()
         Save("NC", "U1", Supplier("S1", "Queued"))
         Dim arrRet() As String = Fetch("U", Supplier("", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))
-        Assert.Equal("Queued", Ctl(arrRet(1), "SupplierName"))
+        Assert.Equal("Queued", TestDb.Field(arrRet(1), "TBLCONTROL/SupplierName"))
     End Sub
 
     <Fact>

@@ -8,10 +8,6 @@ Public Class OM_SupplytoBranchTests
             "<SupplyDt /><OprBrID /><GrIDSupply_GrdXml /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         TestDb.Execute("INSERT OR IGNORE INTO INT_tStationeryMst (Product, RCB, ItemName) VALUES ('P1', 'R1', 'Pen')")
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
@@ -29,8 +25,8 @@ Public Class OM_SupplytoBranchTests
     Public Sub InitPageStampsBranchAndSupplyDate()
         TestDb.Fresh()
         Dim arrRet() As String = New Screen().FnInitPage(TestDb.Request("", "U1", Supply("T1"), strBr:="003"))
-        Assert.Equal("003", Ctl(arrRet(1), "OprBrID"))
-        Assert.Equal("2026-12-14", Ctl(arrRet(1), "SupplyDt"))
+        Assert.Equal("003", TestDb.Field(arrRet(1), "TBLCONTROL/OprBrID"))
+        Assert.Equal("2026-12-14", TestDb.Field(arrRet(1), "TBLCONTROL/SupplyDt"))
     End Sub
 
     <Fact>
@@ -64,7 +60,7 @@ Public Class OM_SupplytoBranchTests
     <Fact>
     Public Sub NewNumberIsTheNextSupplyValue()
         TestDb.Fresh()
-        Assert.Equal("1", Ctl(Fetch("N", Supply(""))(1), "TxnID"))
+        Assert.Equal("1", TestDb.Field(Fetch("N", Supply(""))(1), "TBLCONTROL/TxnID"))
     End Sub
 
     <Fact>
@@ -73,8 +69,8 @@ Public Class OM_SupplytoBranchTests
         Save("NC", "U1", Supply("T1", "R1", "IND7"))
         Dim arrRet() As String = Fetch("M", Supply("T1", "R1", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("IND7", Ctl(arrRet(1), "BranchIndent"))
-        Assert.Contains("RCB=""R1""", Ctl(arrRet(1), "GrIDSupply_GrdXml"))
+        Assert.Equal("IND7", TestDb.Field(arrRet(1), "TBLCONTROL/BranchIndent"))
+        Assert.Contains("RCB=""R1""", TestDb.Field(arrRet(1), "TBLCONTROL/GrIDSupply_GrdXml"))
     End Sub
 
     <Fact>
@@ -116,7 +112,7 @@ Public Class OM_SupplytoBranchTests
     Public Sub ViewShowsTheSupplyAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supply("T1", "R1", "IND5"))
-        Assert.Equal("IND5", Ctl(Fetch("V", Supply("T1", "R1", ""))(1), "BranchIndent"))
+        Assert.Equal("IND5", TestDb.Field(Fetch("V", Supply("T1", "R1", ""))(1), "TBLCONTROL/BranchIndent"))
         Assert.Equal("P019", TestDb.MsgIds(Fetch("V", Supply("T404"))(1)))
     End Sub
 
@@ -125,7 +121,7 @@ Public Class OM_SupplytoBranchTests
         TestDb.Fresh()
         Save("NC", "U1", Supply("T1", "R1", "QUEUED"))
         Dim arrRet() As String = Fetch("U", Supply("", "", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))
-        Assert.Equal("QUEUED", Ctl(arrRet(1), "BranchIndent"))
+        Assert.Equal("QUEUED", TestDb.Field(arrRet(1), "TBLCONTROL/BranchIndent"))
     End Sub
 
     <Fact>

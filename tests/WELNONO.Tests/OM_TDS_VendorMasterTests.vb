@@ -7,10 +7,6 @@ Public Class OM_TDS_VendorMasterTests
             "</VendorID><VendorName>" & strName & "</VendorName><OprBrID /></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         Return New Screen().FnSetToDB(TestDb.Request(strTag, strUser, strTables), "")
     End Function
@@ -28,7 +24,7 @@ Public Class OM_TDS_VendorMasterTests
         TestDb.Fresh()
         Dim strReq As String = TestDb.Request("", "U1", Vendor("V1").Replace("<OprBrID />", "<OprBrID /><DBrID />"), strBr:="008").Replace("<evBrId>", "<evBrName>Harbour</evBrName><evBrId>")
         Dim arrRet() As String = New Screen().FnInitPage(strReq)
-        Assert.Equal("008|008|Harbour", Ctl(arrRet(1), "OprBrID") & "|" & Ctl(arrRet(1), "BrID") & "|" & Ctl(arrRet(1), "DBrID"))
+        Assert.Equal("008|008|Harbour", TestDb.Field(arrRet(1), "TBLCONTROL/OprBrID") & "|" & TestDb.Field(arrRet(1), "TBLCONTROL/BrID") & "|" & TestDb.Field(arrRet(1), "TBLCONTROL/DBrID"))
     End Sub
 
     <Fact>
@@ -103,14 +99,14 @@ Public Class OM_TDS_VendorMasterTests
         Assert.Equal("P005", TestDb.MsgIds(Save("NF", "U1", Vendor("V1", "Draft1"))(1)))
         Dim strId As String = CStr(TestDb.Query("SELECT DRAFTID FROM FRW_tDraft").Rows(0)(0))
         Assert.Equal("P005", TestDb.MsgIds(Save("GF", "U1", Vendor("V1", "Draft2", strId))(1)))
-        Assert.Equal("Draft2", Ctl(Fetch("G", Vendor("V1", "", strId))(1), "VendorName"))
+        Assert.Equal("Draft2", TestDb.Field(Fetch("G", Vendor("V1", "", strId))(1), "TBLCONTROL/VendorName"))
     End Sub
 
     <Fact>
     Public Sub FetchForModifyLoadsThePendingEntry()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Pending"))
-        Assert.Equal("Pending", Ctl(Fetch("M", Vendor("V1", ""))(1), "VendorName"))
+        Assert.Equal("Pending", TestDb.Field(Fetch("M", Vendor("V1", ""))(1), "TBLCONTROL/VendorName"))
     End Sub
 
     <Fact>
@@ -126,14 +122,14 @@ Public Class OM_TDS_VendorMasterTests
     <Fact>
     Public Sub NewNumberIsTheNextVendorId()
         TestDb.Fresh()
-        Assert.Equal("1", Ctl(Fetch("N", Vendor(""))(1), "VendorID"))
+        Assert.Equal("1", TestDb.Field(Fetch("N", Vendor(""))(1), "TBLCONTROL/VendorID"))
     End Sub
 
     <Fact>
     Public Sub PendingEntryAndItsVendorAreLoaded()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Queued"))
-        Assert.Equal("Queued", Ctl(Fetch("U", Vendor("V1", "", QueueId()))(1), "VendorName"))
+        Assert.Equal("Queued", TestDb.Field(Fetch("U", Vendor("V1", "", QueueId()))(1), "TBLCONTROL/VendorName"))
         Dim strHist As String = Fetch("H", Vendor("V1", "", QueueId()))(1)
         Assert.Equal("Queued", XElement.Parse(strHist).Descendants("SAM_tInstrType").First().Element("VendorName").Value)
     End Sub
@@ -142,7 +138,7 @@ Public Class OM_TDS_VendorMasterTests
     Public Sub ViewShowsTheVendor()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Hooli"))
-        Assert.Equal("Hooli", Ctl(Fetch("V", Vendor("V1", ""))(1), "VendorName"))
+        Assert.Equal("Hooli", TestDb.Field(Fetch("V", Vendor("V1", ""))(1), "TBLCONTROL/VendorName"))
     End Sub
 
     <Fact>

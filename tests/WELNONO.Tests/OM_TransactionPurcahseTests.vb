@@ -9,10 +9,6 @@ Public Class OM_TransactionPurcahseTests
             "<TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    Private Shared Function Ctl(ByVal strReply As String, ByVal strName As String) As String
-        Return XElement.Parse(strReply).Descendants("TBLCONTROL").First().Element(strName).Value
-    End Function
-
     Private Shared Function Save(ByVal strTag As String, ByVal strUser As String, ByVal strTables As String) As String()
         TestDb.Execute("INSERT OR IGNORE INTO INT_tStationeryMst (Product, RCB, ItemName, MaximumStock) VALUES ('P1', 'R1', 'Pen', '100')")
         TestDb.Execute("INSERT OR IGNORE INTO INT_tSupplierMst (SupplierCode, SupplierName) VALUES ('S1', 'Acme')")
@@ -32,7 +28,7 @@ Public Class OM_TransactionPurcahseTests
         TestDb.Fresh()
         Dim arrRet() As String = New Screen().FnInitPage(TestDb.Request("", "U1", Invoice("I1"), strBr:="004"))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("004", Ctl(arrRet(1), "OprBrID"))
+        Assert.Equal("004", TestDb.Field(arrRet(1), "TBLCONTROL/OprBrID"))
     End Sub
 
     <Fact>
@@ -78,7 +74,7 @@ Public Class OM_TransactionPurcahseTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal("V023", TestDb.MsgIds(arrRet(1)))
         Save("NC", "U1", Invoice("I1"))
-        Assert.Equal("1", Ctl(Fetch("N", Invoice(""))(1), "InvoiceNo"))
+        Assert.Equal("1", TestDb.Field(Fetch("N", Invoice(""))(1), "TBLCONTROL/InvoiceNo"))
     End Sub
 
     <Fact>
@@ -87,9 +83,9 @@ Public Class OM_TransactionPurcahseTests
         Save("NC", "U1", Invoice("I1"))
         Dim arrRet() As String = Fetch("M", Invoice("I1", "", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("400", Ctl(arrRet(1), "InvoiceAMT"))
-        Assert.Equal("10", Ctl(arrRet(1), "DisValue"))
-        Assert.Contains("Quantity=""40""", Ctl(arrRet(1), "TxnGridDet_GrdXml"))
+        Assert.Equal("400", TestDb.Field(arrRet(1), "TBLCONTROL/InvoiceAMT"))
+        Assert.Equal("10", TestDb.Field(arrRet(1), "TBLCONTROL/DisValue"))
+        Assert.Contains("Quantity=""40""", TestDb.Field(arrRet(1), "TBLCONTROL/TxnGridDet_GrdXml"))
     End Sub
 
     <Fact>
@@ -113,7 +109,7 @@ Public Class OM_TransactionPurcahseTests
     Public Sub ViewShowsTheInvoiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Invoice("I1"))
-        Assert.Equal("Cheque", Ctl(Fetch("V", Invoice("I1", "", ""))(1), "PaymentDET"))
+        Assert.Equal("Cheque", TestDb.Field(Fetch("V", Invoice("I1", "", ""))(1), "TBLCONTROL/PaymentDET"))
         Assert.Equal("P019", TestDb.MsgIds(Fetch("V", Invoice("I404"))(1)))
     End Sub
 
@@ -122,7 +118,7 @@ Public Class OM_TransactionPurcahseTests
         TestDb.Fresh()
         Save("NC", "U1", Invoice("I1", "40", "123"))
         Dim arrRet() As String = Fetch("U", Invoice("", "", "", CStr(TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0))))
-        Assert.Equal("123", Ctl(arrRet(1), "InvoiceAMT"))
+        Assert.Equal("123", TestDb.Field(arrRet(1), "TBLCONTROL/InvoiceAMT"))
     End Sub
 
     <Fact>

@@ -6,12 +6,10 @@ Namespace INTACCTS.DAL
     ''' </summary>
     Public MustInherit Class DAL_WelfareRecord
         Inherits DALCommon.DAL_Register
-        Private ReadOnly strTable As String
         Private ReadOnly strSeqPurpose As String
 
         Protected Sub New(ByVal strTableName As String, ByVal strPurpose As String)
             MyBase.New(strTableName, "Slno")
-            strTable = strTableName
             strSeqPurpose = strPurpose
         End Sub
 
@@ -81,11 +79,6 @@ Namespace INTACCTS.DAL
         Protected Function FnRecDS(ByVal strUnqID As String, ByVal strSlNo As String) As DataSet
             Dim ds As DataSet = FnRows(strUnqID, "SELECT * FROM " & strTable & " WHERE Slno=@Slno", "@Slno", strSlNo)
             Return If(ds.Tables(0).Rows.Count = 0, Nothing, ds)
-        End Function
-
-        ''' <summary>True when the branch is in the branch master (GEN_tBranch).</summary>
-        Protected Function FnIsBranch(ByVal strUnqID As String, ByVal strBrID As String) As Boolean
-            Return CLng(objCon.FnExecScalar(strUnqID, "SELECT COUNT(*) FROM GEN_tBranch WHERE BrID=@BrID", "@BrID", strBrID)) > 0
         End Function
 
         ''' <summary>
