@@ -121,9 +121,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>"-1" and the record's XML, or "0" when there is none.</summary>
         Protected Function FnFetchRec(ByVal strUnqID As String, ByVal strSlNo As String) As String()
-            Dim ds As DataSet = FnRecDS(strUnqID, strSlNo)
-            If ds Is Nothing Then Return New String() {"0", ""}
-            Return New String() {"-1", objTDll.FnDSToXML(ds)}
+            Return DALReply.FnRows(objCon.FnGetDataSet(strUnqID, "SELECT * FROM " & strTable & " WHERE Slno=@Slno", "@Slno", strSlNo))
         End Function
     End Class
 End Namespace
