@@ -7,6 +7,8 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
 
         Protected ReadOnly objCon As New DAComCon
         Private Const PENDING As String = "MNUID = @MNUID AND SCRMNVAL = @SCRMNVAL AND STATUS = 'U'"
+        ' The id of the entry that the last FnReject by menu and key rejected, Nothing when it rejected none.
+        Private objRejected As Object
 
         Public Sub FuncInitComp()
         End Sub
@@ -61,17 +63,15 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>
         ''' "-1" when the pending entry of the menu and key is marked rejected, "0" when nothing is pending.
         ''' Called with the screen XML in place of the menu, it keeps that XML (with the reject remark) on the
-        ''' entry of the screen's menu rejected last: "-1", or "0" when there is none.
+        ''' entry that this object's last call by menu and key rejected: "-1", or "0" when that call rejected none.
         ''' </summary>
         Public Function FnReject(ByVal strUnqID As String, ByVal strMnuID As Object, ByVal strScrMnVal As String, ByVal strOprBrID As String) As String()
             Dim intRows As Integer
             If Convert.ToString(strMnuID).TrimStart().StartsWith("<") Then
-                Dim xEnt As XElement = XElement.Parse(CStr(strMnuID)).Element("ENTVAR")
-                Dim strMenu As String = If(xEnt Is Nothing, "", CStr(xEnt.Element("evMnuId")))
-                intRows = objCon.FnExecNonQuery(strUnqID, "UPDATE FRW_tUnAuth SET SCRXML = @SCRXML WHERE UNAUTHID = (SELECT MAX(UNAUTHID) FROM FRW_tUnAuth WHERE MNUID = @MNUID AND STATUS = 'R')",
-                    "@SCRXML", strMnuID, "@MNUID", strMenu)
+                intRows = objCon.FnExecNonQuery(strUnqID, "UPDATE FRW_tUnAuth SET SCRXML = @SCRXML WHERE UNAUTHID = @UNAUTHID", "@SCRXML", strMnuID, "@UNAUTHID", objRejected)
             Else
-                intRows = objCon.FnExecNonQuery(strUnqID, "UPDATE FRW_tUnAuth SET STATUS = 'R' WHERE " & PENDING, "@MNUID", strMnuID, "@SCRMNVAL", strScrMnVal)
+                objRejected = objCon.FnExecScalar(strUnqID, "UPDATE FRW_tUnAuth SET STATUS = 'R' WHERE " & PENDING & " RETURNING UNAUTHID", "@MNUID", strMnuID, "@SCRMNVAL", strScrMnVal)
+                intRows = If(objRejected Is Nothing, 0, 1)
             End If
             Return FnResult(If(intRows > 0, "-1", "0"), "")
         End Function

@@ -278,8 +278,12 @@ Public MustInherit Class QueueRegisterTests
     End Sub
 
     <Fact>
-    Public Sub Reject_WithNothingPendingAnswersWithError()
+    Public Sub Reject_WithNothingPendingAnswersWithErrorAndLeavesOtherEntries()
+        Save("NC", "MAKER")
+        Save("R", "CHECKER")
+        Dim strXml As String = CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth").Rows(0)(0))
         Assert.Equal("E002", TestDb.MsgIds(Save("R", "CHECKER", "9")(1)))
+        Assert.Equal(strXml, CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth").Rows(0)(0)))
     End Sub
 
     <Fact>
