@@ -154,6 +154,20 @@ Public Class OM_PanelLawyerTests
     End Sub
 
     <Fact>
+    Public Sub HostExample_GivesTheWordAfterTheRequestFileToThePurpose()
+        Dim strFile As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(strFile, Req("V", "MAKER"))
+        Dim objOut As New IO.StringWriter, objStdOut As IO.TextWriter = Console.Out
+        Console.SetOut(objOut)
+        Try
+            WELNONO.Example.Program.Main({"WELNONO.OM_INTACCTS.OM_PanelLawyer", "FnRtnListItem", strFile, "ACS"})
+        Finally
+            Console.SetOut(objStdOut)
+        End Try
+        Assert.Equal("Open", TestDb.Field(objOut.ToString(), "AcctStatus"))
+    End Sub
+
+    <Fact>
     Public Sub SeqNoGen_StartsANewSequenceAtOne()
         Assert.Equal("1", New OM_PanelLawyer().FnSeqNoGen("TESTSEQ", "PNLSEQ", ""))
     End Sub
