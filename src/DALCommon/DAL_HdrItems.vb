@@ -16,9 +16,9 @@ Namespace DALCommon
         ''' <summary>
         ''' Writes the header (new, or changed when blnModify) and replaces its items. "0" when the
         ''' header was written, "-1" when it was not (key taken, or no such entry): the screens read
-        ''' "-1" from these calls as failure.
+        ''' "-1" from these calls as failure. A new header's key is then taken from the sequence strSeqPurpose.
         ''' </summary>
-        Protected Function FnSaveHdrItems(ByVal strUnqID As String, ByVal dtHdr As DataTable, ByVal dtItems As DataTable, ByVal blnModify As Boolean) As String()
+        Protected Function FnSaveHdrItems(ByVal strUnqID As String, ByVal dtHdr As DataTable, ByVal dtItems As DataTable, ByVal blnModify As Boolean, Optional ByVal strSeqPurpose As String = "") As String()
             Dim strKeyVal As String = dtHdr.Rows(0)(strKeyCol).ToString()
             Dim intRows As Integer
             If blnModify Then
@@ -27,6 +27,7 @@ Namespace DALCommon
                 intRows = objCon.FnInsertTable(strUnqID, strTable, dtHdr)
             End If
             If intRows = 0 Then Return FnResult("-1")
+            If strSeqPurpose <> "" Then DAL_SeqNo.FnTakeNo(strUnqID, strSeqPurpose, "", strKeyVal)
             FnDeleteItems(strUnqID, strKeyVal)
             Dim dtNew As DataTable = dtItems.Copy()
             If Not dtNew.Columns.Contains(strKeyCol) Then dtNew.Columns.Add(strKeyCol, GetType(String))

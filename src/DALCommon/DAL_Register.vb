@@ -17,14 +17,19 @@ Namespace DALCommon
             strKeyCol = strKeyColumn
         End Sub
 
-        ''' <summary>"-1" when the first table's rows are added, "0" when the key is taken already.</summary>
-        Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String) As String()
+        ''' <summary>
+        ''' "-1" when the first table's rows are added, "0" when the key is taken already. With strSeqPurpose
+        ''' (a register that numbers its records) the first row's key is then taken from that sequence.
+        ''' </summary>
+        Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
+            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
             Try
-                objCon.FnInsertTable(strUnqID, strTable, objTDll.FnXMLToDS(strXml).Tables(0))
-                Return FnResult("-1")
+                objCon.FnInsertTable(strUnqID, strTable, dt)
             Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
                 Return FnResult("0")
             End Try
+            If strSeqPurpose <> "" Then DAL_SeqNo.FnTakeNo(strUnqID, strSeqPurpose, strSeqLoc, dt.Rows(0)(strKeyCol).ToString())
+            Return FnResult("-1")
         End Function
 
         ''' <summary>"-1" when the entry of the key is changed to the first table's row, "0" when there is no such entry.</summary>

@@ -13,7 +13,7 @@ Namespace DAL_CustInfo
 
         ''' <summary>"-1" when added, "0" when the ledger number is taken already.</summary>
         Public Function FuncHO_sMasterCreation(ByVal strUnqID As String, ByVal strCrtdBy As String, ByVal strXml As String, ByVal strErrMsg As String, ByVal strSchema As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "PP")
         End Function
 
         ''' <summary>"-1" when modified, "0" when there is no such ledger number.</summary>

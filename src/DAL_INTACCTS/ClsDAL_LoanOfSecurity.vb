@@ -9,7 +9,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>"-1" when stored (P006); "0" when nothing was written (E001).</summary>
         Public Function FuncHO_sMasterCreation(ByVal strUnqID As String, ByVal strCrtdBy As String, ByVal strXml As String, ByVal strErrMsg As String, ByVal strSchema As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "LOS")
         End Function
 
         ''' <summary>"-1" when the entry was changed (P001); "0" when there was none (E001).</summary>

@@ -13,7 +13,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>"-1" when added, "0" when the SI_No is taken already.</summary>
         Public Function FunCRT_sInsARCPerReg(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SINOARC")
         End Function
 
         Public Function FuncCRT_smodARCPerReg(ByVal strXml As String, ByVal strUnqID As String) As String()

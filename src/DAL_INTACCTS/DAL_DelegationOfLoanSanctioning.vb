@@ -13,7 +13,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FuncINT_sDelegatioOfLoanSanctioning(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SINODEL")
         End Function
 
         Public Function FuncINT_sModDelegatioOfLoanSanctioning(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXml As String) As String()

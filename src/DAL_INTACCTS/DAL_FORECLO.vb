@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsForeclosure(ByVal strXml As String, ByVal strUnqID As String, ByVal strCrtdBy As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SINOFC")
         End Function
 
         Public Function FuncCRT_smodForeclosure(ByVal strXml As String, ByVal strUnqID As String, ByVal strCrtdBy As String) As String()

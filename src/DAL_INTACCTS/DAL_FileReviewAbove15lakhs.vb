@@ -25,7 +25,7 @@ Namespace DAL_INTACCTS
 
         Public Function FunIINT_sFileReviewAbove15lakhs_INS(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
             Dim strRecXml As String = FnCtlXml(strXml, "SLNo", strSlNo)
-            Dim StrRet() As String = FnInsert(strUnqID, strRecXml)
+            Dim StrRet() As String = FnInsert(strUnqID, strRecXml, "SerNo")
             If StrRet(0) = "-1" Then objCon.FnInsertTable(strUnqID, TBLFIN, objTDll.FnXMLToDS(strRecXml).Tables(0))
             Return StrRet
         End Function

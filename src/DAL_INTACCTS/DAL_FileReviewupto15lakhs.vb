@@ -21,7 +21,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FuncINT_sINSFileReviewupto15lakhs(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, FnCtlXml(strXml, "SLNo", strSlNo))
+            Return FnInsert(strUnqID, FnCtlXml(strXml, "SLNo", strSlNo), "SeirallNumber")
         End Function
 
         Public Function FnModFileReviewupto15lakhs(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXml As String) As String()

@@ -12,8 +12,9 @@ Namespace DAL_INTACCTS
             MyBase.New("INT_tFixedDepOtrBanks", "AcctNo")
         End Sub
 
+        ''' <summary>Adds the deposit; its AcctNo is then taken from the sequence AcctNo of the branch the screen stamps in TBLCONTROL.OprBrID.</summary>
         Public Function FuncINT_sFixedDepOtrBanks(ByVal strXml As String, ByVal strAcctNo As String, ByVal strUnqID As String, ByVal strCrtdBy As String) As String()
-            Return FnInsert(strUnqID, FnCtlXml(strXml, "AcctNo", strAcctNo, "CrtdBy", strCrtdBy))
+            Return FnInsert(strUnqID, FnCtlXml(strXml, "AcctNo", strAcctNo, "CrtdBy", strCrtdBy), "AcctNo", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(strXml, "OprBrID"))
         End Function
 
         Public Function FuncINT_sModFixedDepOtrBanks(ByVal strXml As String, ByVal strUnqID As String, ByVal strAcctNo As String, ByVal strCrtdBy As String) As String()

@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsGrireg(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SINOGR")
         End Function
 
         Public Function FuncCRT_smodGrireg(ByVal strUnqID As String, ByVal strSINo As String, ByVal strXml As String) As String()

@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsPenWaiReg(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnErrResult(FnInsert(strUnqID, strXml))
+            Return FnErrResult(FnInsert(strUnqID, strXml, "SINOPWR"))
         End Function
 
         Public Function FuncCRT_sModPenWaiReg(ByVal strXml As String, ByVal strUnqID As String) As String()

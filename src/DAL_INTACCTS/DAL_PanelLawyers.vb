@@ -8,7 +8,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FuncINT_sPanelLawyer(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SLNo")
         End Function
 
         Public Function FuncINT_sModPanelLawyer(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXml As String) As String()

@@ -8,7 +8,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FuncINT_sPanelValuers(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SlNumber")
         End Function
 
         Public Function FuncINT_sModPanelValuer(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXml As String) As String()

@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsRephaseReg(ByVal strNo As String, ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SINORREG")
         End Function
 
         Public Function FuncCRT_smodRephaseReg(ByVal strNo As String, ByVal strXml As String, ByVal strUnqID As String) As String()

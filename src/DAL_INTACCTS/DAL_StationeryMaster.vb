@@ -20,7 +20,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>"-1" when the item is added, "0" when the Product is taken.</summary>
         Public Function FunINT_sInsStationery(ByVal strUnqID As String, ByVal strStatPrdId As String, ByVal strXml As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "Product")
         End Function
 
         ''' <summary>"-1" when the item is changed, "0" when there is no such item.</summary>

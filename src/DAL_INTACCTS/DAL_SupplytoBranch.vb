@@ -21,7 +21,7 @@ Namespace DAL_INTACCTS
         ''' <summary>Saves a new supply waiting for approval; "0" when saved, "-1" when the TxnID is taken.</summary>
         Public Function FunINT_sUPDSupplytoBranch(ByVal strXml As String, ByVal strUnqID As String) As String()
             Dim ds As DataSet = objTDll.FnXMLToDS(strXml)
-            Return FnSaveHdrItems(strUnqID, ds.Tables("TBLCONTROL"), ds.Tables(0), False)
+            Return FnSaveHdrItems(strUnqID, ds.Tables("TBLCONTROL"), ds.Tables(0), False, "Supply")
         End Function
 
         ''' <summary>Changes the supply and replaces its items; "0" when done, "-1" when there is no such supply.</summary>

@@ -20,9 +20,17 @@ Namespace DAL_INTACCTS
                 "@BrID", strBrID, "@VendorID", strVendorID).GetXml(), ""}
         End Function
 
-        ''' <summary>Adds the vendor of the screen's TBLCONTROL row, waiting for approval; "-1" when added.</summary>
+        ''' <summary>
+        ''' Adds the vendor of the screen's TBLCONTROL row, waiting for approval; "-1" when added. Its VendorID is then
+        ''' taken from the sequence IntAcct of no location and of the branch: the screen proposes from the first
+        ''' until that exists, then from the second.
+        ''' </summary>
         Public Function FnInsAcctMst(ByVal strUnqID As String, ByVal strBrID As String, ByVal strVendorID As String, ByVal strXml As String, ByVal strCrtdBy As String) As String()
-            Return FnResult(If(objCon.FnInsertTable(strUnqID, "INT_tTDSVendorMst", objTDll.FnXMLToDS(strXml).Tables("TBLCONTROL")) > 0, "-1", "0"))
+            If objCon.FnInsertTable(strUnqID, "INT_tTDSVendorMst", objTDll.FnXMLToDS(strXml).Tables("TBLCONTROL")) = 0 Then Return FnResult("0")
+            For Each strLoc As String In {"", strBrID}
+                DALCommon.DAL_SeqNo.FnTakeNo(strUnqID, "IntAcct", strLoc, strVendorID)
+            Next
+            Return FnResult("-1")
         End Function
 
         ''' <summary>Changes the vendor to the screen's TBLCONTROL row; "-1" when changed, "0" when there is no such vendor.</summary>

@@ -19,7 +19,7 @@ Namespace DAL_INTACCTS
 
         Public Function FunCRT_sInsTranIndent(ByVal strUnqID As String, ByVal strXml As String, ByVal strIndentNo As String) As String()
             Dim ds As DataSet = objTDll.FnXMLToDS(strXml)
-            Dim arrRet() As String = FnInsert(strUnqID, FnMasterXml(ds))
+            Dim arrRet() As String = FnInsert(strUnqID, FnMasterXml(ds), "INOTRAI")
             If arrRet(0) = "-1" Then FnInsertItems(strUnqID, ds, strIndentNo)
             Return arrRet
         End Function

@@ -13,7 +13,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>"-1" when the supplier is added, "0" when the code is taken.</summary>
         Public Function FunINT_sSupplierMaster(ByVal strXml As String, ByVal strUnqID As String, ByVal strCode As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SupplierCode")
         End Function
 
         Public Function FuncINS_sUPSupplierMaster(ByVal strXml As String, ByVal strUnqID As String, ByVal strCode As String) As String()

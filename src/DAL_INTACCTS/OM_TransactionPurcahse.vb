@@ -32,7 +32,7 @@ Namespace DAL_INTACCTS
 
         ''' <summary>Saves a new invoice waiting for approval; "0" when saved, "-1" when the InvoiceNo is taken.</summary>
         Public Function FunINT_sInsPurcahseTransaction(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnSave(strXml, strUnqID, False)
+            Return FnSave(strXml, strUnqID, False, "TRANXID")
         End Function
 
         ''' <summary>Changes the invoice and replaces its items; "0" when done, "-1" when there is no such invoice.</summary>
@@ -40,11 +40,11 @@ Namespace DAL_INTACCTS
             Return FnSave(strXml, strUnqID, True)
         End Function
 
-        Private Function FnSave(ByVal strXml As String, ByVal strUnqID As String, ByVal blnModify As Boolean) As String()
+        Private Function FnSave(ByVal strXml As String, ByVal strUnqID As String, ByVal blnModify As Boolean, Optional ByVal strSeqPurpose As String = "") As String()
             Dim ds As DataSet = objTDll.FnXMLToDS(strXml)
             Dim dtHdr As DataTable = ds.Tables("TBLCONTROL")
             If dtHdr.Columns.Contains("DisValue") Then dtHdr.Columns("DisValue").ColumnName = "DiscountAmt"
-            Return FnSaveHdrItems(strUnqID, dtHdr, ds.Tables(0), blnModify)
+            Return FnSaveHdrItems(strUnqID, dtHdr, ds.Tables(0), blnModify, strSeqPurpose)
         End Function
 
         Public Function ApproveStatTrans(ByVal strUnqID As String, ByVal strInvNo As String, ByVal strXml As String) As String()

@@ -13,7 +13,7 @@ Namespace INTACCTS
 
         ''' <summary>Saves the main table of the screen XML as a new relaxation: "-1" done, "0" when SlNo is taken.</summary>
         Public Function FuncCrd_sInstRelaxationLSO(ByVal strXml As String, ByVal strUnqID As String, ByVal strSlNo As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "RLSOSLNO")
         End Function
 
         ''' <summary>Writes the main table of the screen XML over relaxation SlNo: "-1" done, "0" when there is none.</summary>

@@ -10,11 +10,13 @@ Namespace INTACCTS_DAL
             MyBase.New("INT_tStatMstCreation", "Code")
         End Sub
 
-        ''' <summary>"-1" when the item is added, "0" when the code is taken.</summary>
+        ''' <summary>"-1" when the item is added, its code then taken from the sequence STACODE of the session branch; "0" when the code is taken.</summary>
         Public Function FnInsMasterDetails(ByVal strUnqID As String, ByVal strXml As String, ByVal allowoverride As String) As String()
             Dim dt As DataTable = FnItemRow(strXml)
             If FnExists(strUnqID, dt.Rows(0)("Code").ToString()) = "-1" Then Return FnResult("0")
-            Return FnResult(If(objCon.FnInsertTable(strUnqID, "INT_tStatMstCreation", dt) > 0, "-1", "0"))
+            If objCon.FnInsertTable(strUnqID, "INT_tStatMstCreation", dt) = 0 Then Return FnResult("0")
+            DALCommon.DAL_SeqNo.FnTakeNo(strUnqID, "STACODE", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(strXml, "evBrId"), dt.Rows(0)("Code").ToString())
+            Return FnResult("-1")
         End Function
 
         ''' <summary>"-1" when the item is changed, "0" when there is no such item.</summary>

@@ -149,6 +149,14 @@ Public MustInherit Class WelfareRegisterTests
         Assert.Equal("N", Col("Approve"))
     End Sub
 
+    ''' <summary>A free number below the last one taken is saved too; the next number proposed stays above both.</summary>
+    <Fact> Public Sub LowerFreeNumber()
+        Run("FnSetToDB", TestDb.Request("NC", "maker", Tables("2")), False)
+        SetToDB("NC", "maker")
+        Assert.Equal("first", Col("Remarks"))
+        Assert.Equal("3", TestDb.Field(Fetch("N", "")(1), "Slno"))
+    End Sub
+
     ''' <summary>A second save under a used number leaves the first record as it was.</summary>
     <Fact> Public Sub NumberUsedTwice()
         SetToDB("NC", "maker")

@@ -45,9 +45,10 @@ Public Class OM_LoanMasterEntryTests
         TestDb.Fresh()
         RateSlab()
         TestDb.Execute("INSERT INTO HO_tLoanType (LonType, LonTypeDesc, SeqPurpose) VALUES ('VL', 'VEHICLE LOAN', 'VLNO')")
+        Save("NC", "MAKER", Loan("1"))
         Dim arrRet() As String = Fetch("N", Loan(""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), "LonId"))
+        Assert.Equal("2", TestDb.Field(arrRet(1), "LonId"))
         Assert.Contains("NetRoI=""12""", TestDb.Field(arrRet(1), "ROI"))
         Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tSeq WHERE Purpose = 'VLNO'").Rows.Count)
     End Sub

@@ -31,10 +31,13 @@ Public Class OM_PanelLawyerTests
     End Sub
 
     <Fact>
-    Public Sub NewRecord_ShowsTheNextSerialNumber()
+    Public Sub NewRecord_ShowsTheNumberAfterTheLastSaved()
+        Save("NC", "MAKER", "1")
+        Save("NC", "MAKER", "2")
         Dim arrRet() As String = New OM_PanelLawyer().FnFetchFrmDB(Req("N", "MAKER", ""))
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), "TBLCONTROL/SLNo"))
+        Assert.Equal("3", TestDb.Field(arrRet(1), "TBLCONTROL/SLNo"))
+        Assert.Equal("3", New OM_PanelLawyer().FnSeqNoGen("TESTSEQ", "SLNo", ""))
     End Sub
 
     <Fact>

@@ -38,11 +38,12 @@ Public MustInherit Class RegisterScreenTests
     End Sub
 
     <Fact>
-    Public Sub NewFetchProposesTheNextSerialNumber()
+    Public Sub NewFetchProposesTheNumberAfterTheLastSaved()
         TestDb.Fresh()
+        Save("NC", "MAKER", Tables("5"))
         Dim arrRet() As String = Fetch("N", "")
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("1", TestDb.Field(arrRet(1), KeyCol))
+        Assert.Equal("6", TestDb.Field(arrRet(1), KeyCol))
     End Sub
 
     <Fact>

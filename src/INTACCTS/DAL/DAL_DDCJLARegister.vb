@@ -9,7 +9,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>Stores a new entry: "-1".</summary>
         Public Function FuncCrd_sDDCJLARegister(ByVal strXml As String, ByVal strUnqID As String, ByVal strSlNo As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "DDCJLASLNo")
         End Function
 
         ''' <summary>"0" when the entry was changed (the screen shows P001); "-1" when there was none (E001).</summary>

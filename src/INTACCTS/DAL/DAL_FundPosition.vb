@@ -45,7 +45,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>Saves the main table of the screen XML as a new fund position: "0" done, "-1" when SlNo is taken.</summary>
         Public Function FnInsertEduAid(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXMLDS As String) As String()
-            Return DALReply.FnDone(FnInsert(strUnqID, strXMLDS)(0) = "-1", "0", "-1")
+            Return DALReply.FnDone(FnInsert(strUnqID, strXMLDS, "FPSno")(0) = "-1", "0", "-1")
         End Function
 
         ''' <summary>Writes the main table of the screen XML over fund position SlNo: "0" done, "-1" when there is none.</summary>

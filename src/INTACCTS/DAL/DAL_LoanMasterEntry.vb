@@ -22,14 +22,19 @@ Namespace INTACCTS.DAL
             Return New String() {IIf(intCnt = 0, "-1", "0"), ""}
         End Function
 
-        ''' <summary>Stores the loan of the screen XML: "-1" when written, "0" when the loan id of the type is taken.</summary>
+        ''' <summary>
+        ''' Stores the loan of the screen XML: "-1" when written, "0" when the loan id of the type is taken. The loan id
+        ''' is then taken from the sequence of the loan type's purpose at the branch.
+        ''' </summary>
         Public Function FunINT_sHOLoanMstEnt(ByVal strXml As String, ByVal strUnqID As String, ByVal strBrID As String) As String()
+            Dim drLoan As DataRow = LoanRow(strXml)
             Try
-                objDA.FnInsertTable(strUnqID, "HO_tLoanMstEnt", LoanRow(strXml).Table)
-                Return New String() {"-1", ""}
+                objDA.FnInsertTable(strUnqID, "HO_tLoanMstEnt", drLoan.Table)
             Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
                 Return New String() {"0", ""}
             End Try
+            DALCommon.DAL_SeqNo.FnTakeNo(strUnqID, FnGetPurpose(strUnqID, drLoan("LonType").ToString(), False), strBrID, drLoan("LonId").ToString())
+            Return New String() {"-1", ""}
         End Function
 
         ''' <summary>Writes the modified loan: "-1" when the loan was found and changed.</summary>

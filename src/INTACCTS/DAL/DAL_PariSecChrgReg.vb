@@ -9,7 +9,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>"0" when stored (P006); "-1" when nothing was written (E001).</summary>
         Public Function FuncCrd_sINTPariSecChrgReg(ByVal strXml As String, ByVal strSlNo As String, ByVal strUnqID As String) As String()
-            Return FnResult(If(FnInsert(strUnqID, strXml)(0) = "-1", "0", "-1"))
+            Return FnResult(If(FnInsert(strUnqID, strXml, "PPSNo")(0) = "-1", "0", "-1"))
         End Function
 
         ''' <summary>"-1" when the entry was changed (P001); "0" when there was none (E001).</summary>

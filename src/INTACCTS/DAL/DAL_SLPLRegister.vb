@@ -8,7 +8,7 @@ Namespace INTACCTS.DAL
         End Sub
 
         Public Function FuncCrd_sINTSLPLRegister(ByVal strXml As String, ByVal strUnqID As String, ByVal strSlNo As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, "SLPLSLNo")
         End Function
 
         ''' <summary>"0" when the entry was changed (P001); "-1" when there was none (E001).</summary>

@@ -7,7 +7,7 @@ Namespace INTACCTS.DAL
         Inherits clsDAL_Arbitration
 
         Public Sub New()
-            MyBase.New("FAM_tSarfaesi")
+            MyBase.New("FAM_tSarfaesi", "SARF")
         End Sub
 
         Protected Overrides ReadOnly Property CaseCols As String

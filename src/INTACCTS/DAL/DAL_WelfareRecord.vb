@@ -36,12 +36,11 @@ Namespace INTACCTS.DAL
 
         ''' <summary>
         ''' Saves a new record (the screen's first table, TBLCONTROL) waiting for approval and takes its
-        ''' number from the register's sequence. False when the number is already used.
+        ''' number from the register's sequence once it is stored. False when the number is already used.
         ''' </summary>
         Protected Function FnInsertRec(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strXML As String) As Boolean
             If FnExists(strUnqID, strSlNo) = "-1" Then Return False
-            Dim dsSeq As DataSet = objTDll.FnXMLToDS(New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator().SetNextValue(strUnqID, strSlNo, strSeqPurpose))
-            Return CStr(dsSeq.Tables(0).Rows(0)("Changed")) = "0" AndAlso FnInsert(strUnqID, strXML)(0) = "-1"
+            Return FnInsert(strUnqID, strXML, strSeqPurpose)(0) = "-1"
         End Function
 
         ''' <summary>Writes the modified record, which then waits for approval again. False when there is none.</summary>

@@ -11,15 +11,17 @@ Namespace INTACCTS.DAL
 
         Private Const AcctKey As String = " WHERE BrID = @BrID AND PrdID = @PrdID AND AcctID = @AcctID"
         Private ReadOnly strCaseTable As String
+        Private ReadOnly strSeqPurpose As String
 
         Public Sub New()
-            Me.New("FAM_tArbitation")
+            Me.New("FAM_tArbitation", "ARB")
         End Sub
 
-        ''' <summary>Cases kept in strTable, keyed by OPNo.</summary>
-        Protected Sub New(ByVal strTable As String)
+        ''' <summary>Cases kept in strTable, keyed by OPNo, numbered from the sequence strPurpose.</summary>
+        Protected Sub New(ByVal strTable As String, ByVal strPurpose As String)
             MyBase.New(strTable, "OPNo")
             strCaseTable = strTable
+            strSeqPurpose = strPurpose
         End Sub
 
         ''' <summary>A case as the screen reads it back: its field names turned into the names the screen's fetch reads.</summary>
@@ -85,7 +87,7 @@ Namespace INTACCTS.DAL
 
         ''' <summary>Saves the TBLCONTROL row of the screen XML as case OPNo (not yet approved): "-1" done, "0" when OPNo is taken.</summary>
         Public Function FuncINV_sArbitation(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strOPNo As String, ByVal strXml As String) As String()
-            Return FnInsert(strUnqID, strXml)
+            Return FnInsert(strUnqID, strXml, strSeqPurpose)
         End Function
 
         ''' <summary>Writes the TBLCONTROL row of the screen XML over case OPNo: "-1" done, "0" when there is none.</summary>
