@@ -352,7 +352,7 @@ Namespace OM_INTACCTS
                     If strLclRet(0) = "-1" Then
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                        objtxn.FuncCommitTransaction(strUnqID)
+                        objtxn.FuncRollbackTransaction(strUnqID)
 
 
                     Else
@@ -360,7 +360,7 @@ Namespace OM_INTACCTS
 
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
-                        objtxn.FuncRollbackTransaction(strUnqID)
+                        objtxn.FuncCommitTransaction(strUnqID)
 
                     End If
 

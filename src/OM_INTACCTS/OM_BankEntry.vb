@@ -393,18 +393,18 @@ Public Class OM_BankEntry
                     strLclRet = objDAL.FnHO_sApproveBankMst(strUnqID, BnkID, strAddsXml)
 
 
-                    ' A "-1" result is reported with E001 and committed here. Any other result
-                    ' removes the pending records, reports P003 and rolls back.
+                    ' A "-1" result is reported with E001 and rolled back here. Any other result
+                    ' removes the pending records, reports P003 and commits.
                     If strLclRet(0) = "-1" Then
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                        objtxn.FuncCommitTransaction(strUnqID)
+                        objtxn.FuncRollbackTransaction(strUnqID)
 
                     Else
                         strLclRet = objApp.FnDelUnAuthRecs(strUnqID, StrMnuId, strScrMnVal, strlang)
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P003", "Process", objTDll.FNReadResource("P003", strlang, "MSG"), "")
-                        objtxn.FuncRollbackTransaction(strUnqID)
+                        objtxn.FuncCommitTransaction(strUnqID)
                     End If
 
 

@@ -318,11 +318,11 @@ Public Class OM_CCLEXPREG
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
-                    objtxn.FuncCommitTransaction(strUnqID)
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 Else
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
-                    objtxn.FuncRollbackTransaction(strUnqID)
+                    objtxn.FuncCommitTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet

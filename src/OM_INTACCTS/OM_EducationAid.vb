@@ -363,11 +363,11 @@ Namespace OM_INTACCTS
                         If arrVarRet(0) = "-1" Then
                             arrValues(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
-                            objTxn.FuncCommitTransaction(strUnqID)
+                            objTxn.FuncRollbackTransaction(strUnqID)
                         Else
                             arrValues(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
-                            objTxn.FuncRollbackTransaction(strUnqID)
+                            objTxn.FuncCommitTransaction(strUnqID)
                         End If
                         arrValues(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return arrValues

@@ -326,11 +326,11 @@ Public Class OM_Educationlon
                         If strLclRet(0) = "-1" Then
                             retArr(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
-                            objTxn.FuncCommitTransaction(strUnqID)
+                            objTxn.FuncRollbackTransaction(strUnqID)
                         Else
                             retArr(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "Process", objTDll.FNReadResource("P006", strLang, "MSG"))
-                            objTxn.FuncRollbackTransaction(strUnqID)
+                            objTxn.FuncCommitTransaction(strUnqID)
 
                         End If
                     Else
@@ -448,11 +448,11 @@ Public Class OM_Educationlon
                         If strLclRet(0) = "-1" Then
                             retArr(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
-                            objTxn.FuncCommitTransaction(strUnqID)
+                            objTxn.FuncRollbackTransaction(strUnqID)
                         Else
                             retArr(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "Process", objTDll.FNReadResource("P001", strLang, "MSG"))
-                            objTxn.FuncRollbackTransaction(strUnqID)
+                            objTxn.FuncCommitTransaction(strUnqID)
                         End If
                         retArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return retArr

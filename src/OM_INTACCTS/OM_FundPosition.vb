@@ -362,6 +362,7 @@ Public Class OM_FundPosition
                         strRetArry(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "Amount Does not Tally", "Process", "Amount Does not Tally", "")
                         strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                         Return strRetArry
                     End If
 
@@ -373,11 +374,11 @@ Public Class OM_FundPosition
                         strRetArry(0) = "-1"
 
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
-                        objTxn.FuncCommitTransaction(strUnqID)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                     Else
                         strRetArry(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
-                        objTxn.FuncRollbackTransaction(strUnqID)
+                        objTxn.FuncCommitTransaction(strUnqID)
                     End If
                     strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return strRetArry
@@ -434,6 +435,7 @@ Public Class OM_FundPosition
                         strRetArry(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "Amount Does not Tally", "Process", "Amount Does not Tally", "")
                         strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                         Return strRetArry
                     End If
 
@@ -443,11 +445,11 @@ Public Class OM_FundPosition
 
                         strRetArry(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
-                        objTxn.FuncCommitTransaction(strUnqID)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                     Else
                         strRetArry(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
-                        objTxn.FuncRollbackTransaction(strUnqID)
+                        objTxn.FuncCommitTransaction(strUnqID)
                     End If
                     strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return strRetArry

@@ -377,16 +377,16 @@ Public Class OM_MarkToMarketOfGOI
                     End If
                 End If
                 strLclRet = objdal.FuncINV_sMarkToMarketGOIMod(object_DSrtn, strUnqID, strName)
-                ' A DAL result of "-1" appends E001 and commits; any other result appends P001 and
-                ' rolls back. Either way the status is "-1" and the method returns here.
+                ' A DAL result of "-1" appends E001 and rolls back; any other result appends P001 and
+                ' commits. Either way the status is "-1" and the method returns here.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    objtxn.FuncCommitTransaction(strUnqID)
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 Else
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
-                    objtxn.FuncRollbackTransaction(strUnqID)
+                    objtxn.FuncCommitTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet

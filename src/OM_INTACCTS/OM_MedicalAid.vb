@@ -376,11 +376,11 @@ Public Class OM_MedicalAid
                     If strLclRet(0) = "-1" Then
                         strRtnVal(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
-                        objTxn.FuncCommitTransaction(strUnqID)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                     Else
                         strRtnVal(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "Process", objTDll.FNReadResource("P004", strLang, "MSG"), "")
-                        objTxn.FuncRollbackTransaction(strUnqID)
+                        objTxn.FuncCommitTransaction(strUnqID)
                     End If
                     strRtnVal(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return strRtnVal

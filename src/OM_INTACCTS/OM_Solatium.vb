@@ -366,11 +366,11 @@ Public Class OM_Solatium
                     If strLclRet(0) = "-1" Then
                         arrStrOPCode(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"))
-                        objTxn.FuncCommitTransaction(strUnqID)
+                        objTxn.FuncRollbackTransaction(strUnqID)
                     Else
                         arrStrOPCode(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "Process", objTDll.FNReadResource("P004", strLang, "MSG"))
-                        objTxn.FuncRollbackTransaction(strUnqID)
+                        objTxn.FuncCommitTransaction(strUnqID)
                     End If
 
                     arrStrOPCode(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)

@@ -337,12 +337,12 @@ Public Class OM_SLPLRegister
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                        objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    objtxn.FuncCommitTransaction(strUnqID)
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 Else
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", _
                        objTDll.FNReadResource("P001", strlang, "MSG"), "")
-                    objtxn.FuncRollbackTransaction(strUnqID)
+                    objtxn.FuncCommitTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
