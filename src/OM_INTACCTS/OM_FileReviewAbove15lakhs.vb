@@ -356,10 +356,10 @@ Namespace OM_INTACCTS
             Catch ex As Exception
                 Throw
             Finally
-                ' Runs after any commit or rollback in the branches above. It commits only when
-                ' StrCommitFld is "-1" and otherwise rolls back what is still open under strUnqID.
+                ' Runs after any commit or rollback in the branches above. It rolls back what is
+                ' still open under strUnqID only when StrCommitFld is "0" and otherwise commits it.
                 ' The connection is closed on every path, including after an exception.
-                If StrCommitFld = "-1" Then
+                If StrCommitFld <> "0" Then
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
                     objtxn.FuncRollbackTransaction(strUnqID)

@@ -369,10 +369,10 @@ Public Class OM_FileReviewupto15lakhs
             Throw
         Finally
             ' This reads the local StrCommitFld declared in this method, not the class field. Only
-            ' "-1" commits; any other value, including Nothing, rolls back. It runs after any
+            ' "0" rolls back; any other value, including Nothing, commits. It runs after any
             ' branch-level commit or rollback, and the connection is closed last on every path,
             ' including exceptions.
-            If (StrCommitFld = "-1") Then
+            If (StrCommitFld <> "0") Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
                 objtxn.FuncRollbackTransaction(strUnqID)
