@@ -27,48 +27,45 @@ Namespace TTDataAccess.FRW.TTDataAccess
         Private Class Session
             Public Connection As SqliteConnection
             Public Transaction As SqliteTransaction
+            Public Connected As Boolean
         End Class
 
         Private Shared ReadOnly Sessions As New Dictionary(Of String, Session)
         Private Shared ReadOnly SyncRoot As New Object
 
+        ''' <summary>
+        ''' Opens the connection of the unique id. From then on the id's writes run in a transaction begun before
+        ''' the first of them; an id used without this call writes straight through.
+        ''' </summary>
         Public Function FuncCreateConnection(ByVal strUnqID As String, ByVal strConn As String) As Boolean
-            strUnqID = If(strUnqID, "")
-            If String.IsNullOrEmpty(strConn) Then strConn = New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr()
-            SyncLock SyncRoot
-                Dim objSession As Session = Nothing
-                If Sessions.TryGetValue(strUnqID, objSession) Then
-                    If objSession.Connection.ConnectionString = strConn Then Return True
-                    FuncCloseConnection(strUnqID)
-                End If
-                Dim objCon As New SqliteConnection(strConn)
-                objCon.Open()
-                FnCreateTables(objCon)
-                Sessions(strUnqID) = New Session With {.Connection = objCon}
-                Return True
-            End SyncLock
+            FnSession(strUnqID, strConn).Connected = True
+            Return True
         End Function
 
+        ''' <summary>Begins the id's transaction now, unless one is open already.</summary>
         Public Function FuncBeginTransaction(ByVal strUnqID As String, Optional ByVal udtLevel As UdtTransactionLevel = UdtTransactionLevel.ReadCommitted) As Boolean
             Dim objSession As Session = FnSession(strUnqID)
             If objSession.Transaction Is Nothing Then objSession.Transaction = objSession.Connection.BeginTransaction()
             Return True
         End Function
 
+        ''' <summary>Keeps what the id wrote since it connected or last committed.</summary>
         Public Sub FuncCommitTransaction(ByVal strUnqID As String)
             FnEndTransaction(strUnqID, True)
         End Sub
 
+        ''' <summary>Undoes what the id wrote since it connected or last committed.</summary>
         Public Sub FuncRollbackTransaction(ByVal strUnqID As String)
             FnEndTransaction(strUnqID, False)
         End Sub
 
+        ''' <summary>Keeps what the id wrote, closes its connection and forgets the id.</summary>
         Public Sub FuncCloseConnection(ByVal strUnqID As String)
             strUnqID = If(strUnqID, "")
             SyncLock SyncRoot
                 Dim objSession As Session = Nothing
                 If Sessions.TryGetValue(strUnqID, objSession) Then
-                    If objSession.Transaction IsNot Nothing Then objSession.Transaction.Dispose()
+                    FnEndTransaction(strUnqID, True)
                     objSession.Connection.Dispose()
                     Sessions.Remove(strUnqID)
                 End If
@@ -95,7 +92,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
         End Function
 
         Public Function FnExecNonQuery(ByVal strUnqID As String, ByVal strSQL As String, ByVal ParamArray arrParam() As Object) As Integer
-            Return FnCommand(strUnqID, strSQL, arrParam).ExecuteNonQuery()
+            Return FnCommand(strUnqID, strSQL, arrParam, True).ExecuteNonQuery()
         End Function
 
         Public Function FnExecScalar(ByVal strUnqID As String, ByVal strSQL As String, ByVal ParamArray arrParam() As Object) As Object
@@ -128,7 +125,7 @@ Namespace TTDataAccess.FRW.TTDataAccess
                     arrParam.Add("@" & strCol)
                     arrParam.Add(If(dt.Columns.Contains(strCol), dr(strCol), DBNull.Value))
                 Next
-                intCount += FnCommand(strUnqID, strSQL, arrParam.ToArray()).ExecuteNonQuery()
+                intCount += FnCommand(strUnqID, strSQL, arrParam.ToArray(), True).ExecuteNonQuery()
             Next
             Return intCount
         End Function
@@ -138,8 +135,9 @@ Namespace TTDataAccess.FRW.TTDataAccess
             Return dsCols.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).Where(Function(c) dt.Columns.Contains(c)).ToList()
         End Function
 
-        Private Function FnCommand(ByVal strUnqID As String, ByVal strSQL As String, ByVal arrParam() As Object) As SqliteCommand
+        Private Function FnCommand(ByVal strUnqID As String, ByVal strSQL As String, ByVal arrParam() As Object, Optional ByVal blnWrite As Boolean = False) As SqliteCommand
             Dim objSession As Session = FnSession(strUnqID)
+            If blnWrite AndAlso objSession.Connected AndAlso objSession.Transaction Is Nothing Then objSession.Transaction = objSession.Connection.BeginTransaction(True)
             Dim objCmd As SqliteCommand = objSession.Connection.CreateCommand()
             objCmd.CommandText = strSQL
             objCmd.Transaction = objSession.Transaction
@@ -149,11 +147,21 @@ Namespace TTDataAccess.FRW.TTDataAccess
             Return objCmd
         End Function
 
-        Private Function FnSession(ByVal strUnqID As String) As Session
+        Private Function FnSession(ByVal strUnqID As String, Optional ByVal strConn As String = "") As Session
             strUnqID = If(strUnqID, "")
+            If String.IsNullOrEmpty(strConn) Then strConn = New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr()
             SyncLock SyncRoot
-                FuncCreateConnection(strUnqID, "")
-                Return Sessions(strUnqID)
+                Dim objSession As Session = Nothing
+                If Sessions.TryGetValue(strUnqID, objSession) Then
+                    If objSession.Connection.ConnectionString = strConn Then Return objSession
+                    FuncCloseConnection(strUnqID)
+                End If
+                Dim objCon As New SqliteConnection(strConn)
+                objCon.Open()
+                FnCreateTables(objCon)
+                objSession = New Session With {.Connection = objCon}
+                Sessions(strUnqID) = objSession
+                Return objSession
             End SyncLock
         End Function
 

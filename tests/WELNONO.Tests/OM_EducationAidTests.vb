@@ -149,11 +149,12 @@ Public MustInherit Class WelfareRegisterTests
         Assert.Equal("N", Col("Approve"))
     End Sub
 
-    ''' <summary>A second save under a used number leaves the first record as it was.</summary>
+    ''' <summary>A second save under a used number leaves the first record as it was and queues nothing.</summary>
     <Fact> Public Sub NumberUsedTwice()
-        SetToDB("NC", "maker")
+        SaveApproved()
         Assert.Equal(arrMsgs(2), TestDb.MsgIds(SetToDB("NC", "other", "second")(1)))
         Assert.Equal("first", Col("Remarks"))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
     End Sub
 
     <Fact> Public Sub Delete()

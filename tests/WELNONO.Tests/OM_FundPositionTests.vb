@@ -56,6 +56,7 @@ Public Class OM_FundPositionTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal("Amount Does not Tally", TestDb.MsgIds(arrRet(1)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM HO_tFundPosition").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>

@@ -46,11 +46,13 @@ Public Class OM_PanelLawyerTests
     End Sub
 
     <Fact>
-    Public Sub SaveNew_TakenSerialNumberIsNotSaved()
+    Public Sub SaveNew_TakenSerialNumberIsNotSavedNorQueued()
         Save("NC", "MAKER")
+        Save("A", "CHECKER")
         Dim arrRet() As String = Save("NC", "MAKER", "1", "Other")
         Assert.Equal(New WELNONOFRW.FRW.TTDeveloper.StrManip().FNReadResource("P006"), TestDb.Field(arrRet(1), "MSGTEXT"))
         Assert.Equal("R. Menon", CStr(TestDb.Query("SELECT PanelLawyersEngaged FROM INT_tPanelLawyer").Rows(0)(0)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
     End Sub
 
     <Fact>

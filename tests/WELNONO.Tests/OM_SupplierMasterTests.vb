@@ -82,6 +82,7 @@ Public Class OM_SupplierMasterTests
     Public Sub ModifyOfAnUnknownSupplierIsAnError()
         TestDb.Fresh()
         Assert.Equal("E001", TestDb.MsgIds(Save("MC", "U1", Supplier("S404"))(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>

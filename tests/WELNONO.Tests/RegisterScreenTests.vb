@@ -53,10 +53,10 @@ Public MustInherit Class RegisterScreenTests
         objCon.FuncCreateConnection("SEQ", New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr())
         Try
             Assert.Equal("1", CStr(objScr.FnSeqNoGen("SEQ", "SEQTEST", "")))
-            Assert.Equal("1", TestDb.Query("SELECT Incr FROM FRW_tSeq WHERE Purpose = 'SEQTEST'").Rows(0)(0).ToString())
         Finally
             objCon.FuncCloseConnection("SEQ")
         End Try
+        Assert.Equal("1", TestDb.Query("SELECT Incr FROM FRW_tSeq WHERE Purpose = 'SEQTEST'").Rows(0)(0).ToString())
     End Sub
 
     <Fact>
