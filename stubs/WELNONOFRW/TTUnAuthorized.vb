@@ -70,8 +70,8 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
             If Convert.ToString(strMnuID).TrimStart().StartsWith("<") Then
                 intRows = objCon.FnExecNonQuery(strUnqID, "UPDATE FRW_tUnAuth SET SCRXML = @SCRXML WHERE UNAUTHID = @UNAUTHID", "@SCRXML", strMnuID, "@UNAUTHID", objRejected)
             Else
-                objRejected = objCon.FnExecScalar(strUnqID, "UPDATE FRW_tUnAuth SET STATUS = 'R' WHERE " & PENDING & " RETURNING UNAUTHID", "@MNUID", strMnuID, "@SCRMNVAL", strScrMnVal)
-                intRows = If(objRejected Is Nothing, 0, 1)
+                objRejected = objCon.FnExecScalar(strUnqID, "SELECT UNAUTHID FROM FRW_tUnAuth WHERE " & PENDING, "@MNUID", strMnuID, "@SCRMNVAL", strScrMnVal)
+                intRows = objCon.FnExecNonQuery(strUnqID, "UPDATE FRW_tUnAuth SET STATUS = 'R' WHERE UNAUTHID = @UNAUTHID", "@UNAUTHID", objRejected)
             End If
             Return FnResult(If(intRows > 0, "-1", "0"), "")
         End Function
