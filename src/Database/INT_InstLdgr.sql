@@ -74,6 +74,10 @@ CREATE TABLE IF NOT EXISTS GEN_tRptParam (
     ParamValue TEXT,
     PRIMARY KEY (RptCode, ParamOrder)
 );
+INSERT OR IGNORE INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParamTblName, ParameterField, ParamSection) VALUES
+    ('VCH_Int', 1, 'InsGrpID', 'INT_tInstLdgrHdr', 'InsGrpID', 'D'), ('VCH_Int', 2, 'ITEMDET', NULL, NULL, 'X'),
+    ('VCH', 1, 'InsGrpID', 'LON_tInstLdgrHdr', 'InsGrpID', 'D'), ('VCH', 2, 'ITEMDET', NULL, NULL, 'X'),
+    ('CHP', 1, 'ITEMDET', NULL, NULL, 'X'), ('DISP', 1, 'ITEMDET', NULL, NULL, 'X');
 
 INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('BSOPR', 'SELECT o.OprID, o.OprtnName FROM SAM_tMnuOprtn m JOIN SAM_tOprtn o ON o.OprID = m.OprID WHERE m.MnuID = @p_MnuID AND m.BrID = @p_BrID AND (@p_OprID = '''' OR o.OprID = @p_OprID) ORDER BY o.OprID');
 INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('CY', 'SELECT CyID, CyName FROM GEN_tCurrency ORDER BY CyID');

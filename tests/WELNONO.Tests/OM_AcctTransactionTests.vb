@@ -18,10 +18,11 @@ Public Class OM_AcctTransactionTests
 
     <Fact>
     Public Sub Print_GivesTheVoucherReportAddress()
-        TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParamTblName, ParameterField, ParamSection, ParamValue) VALUES ('VCH_Int', 1, 'Acct', 'INT_tInstLdgrHdr', 'AcctID', 'D', ''), ('VCH_Int', 2, 'Copy', '', '', 'V', 'Office')")
-        Dim arrRet() As String = Screen().FnSetToDB(Req("P"), False)
+        Dim arrRet() As String = Screen().FnSetToDB(Req("P", intGrp:=1), False)
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Reports/VCH_Int.aspx?User=MAKER&Acct=A1&Copy=Office", TestDb.Field(arrRet(1), "URL"))
+        Dim strUrl As String = TestDb.Field(arrRet(1), "URL")
+        Assert.StartsWith("Reports/VCH_Int.aspx?User=MAKER&InsGrpID=1&ITEMDET=", strUrl)
+        Assert.Contains("AcctID=""A1""", Uri.UnescapeDataString(strUrl))
     End Sub
 
 End Class

@@ -221,12 +221,11 @@ Public Class OM_HOOpeningEntryTests
 
     <Fact>
     Public Sub PrintChallan_PostsTheGroupAndGivesTheChallanAddress()
-        TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParamSection, ParamValue) VALUES ('CHP', 1, 'Copies', 'V', '2')")
-        TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParameterField, ParamSection) VALUES ('CHP', 2, 'Menu', 'evMnuId', 'H')")
         Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("P", "MAKER", 1, "50000", "LS85"), False)
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("P020,P023", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal("Reports/CHP.aspx?User=MAKER&Copies=2&Menu=LM30", TestDb.Field(arrRet(1), "URL"))
+        Assert.StartsWith("Reports/CHP.aspx?User=MAKER&ITEMDET=", TestDb.Field(arrRet(1), "URL"))
+        Assert.Contains("<InsGrpId>1</InsGrpId>", Uri.UnescapeDataString(TestDb.Field(arrRet(1), "URL")))
         Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tInstLdgr WHERE InsGrpID = 1 AND Status = 'U'").Rows.Count)
     End Sub
 

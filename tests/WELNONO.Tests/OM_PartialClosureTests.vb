@@ -109,10 +109,9 @@ Public Class OM_PartialClosureTests
 
     <Fact>
     Public Sub Print_GivesTheVoucherReportAddress()
-        TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParamTblName, ParameterField, ParamSection, ParamValue) VALUES ('VCH', 1, 'Acct', 'LON_tInstLdgrHdr', 'AcctID', 'D', '')")
         Dim arrRet() As String = New OM_PartialClosure().FnSetToDB(Req("P", "MAKER", 1), False)
         Assert.Equal("-1", arrRet(0))
-        Assert.Equal("Reports/VCH.aspx?User=MAKER&Acct=L100", TestDb.Field(arrRet(1), "URL"))
+        Assert.StartsWith("Reports/VCH.aspx?User=MAKER&InsGrpID=1&ITEMDET=", TestDb.Field(arrRet(1), "URL"))
     End Sub
 
     <Fact>
