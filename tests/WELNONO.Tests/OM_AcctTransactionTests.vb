@@ -16,15 +16,6 @@ Public Class OM_AcctTransactionTests
         Assert.Equal("1", CStr(TestDb.Query("SELECT DISTINCT FASTxnID FROM INT_tInstLdgr WHERE InsGrpID = 1").Rows(0)(0)))
     End Sub
 
-    <Fact>
-    Public Sub Print_GivesTheVoucherReportAddress()
-        Dim arrRet() As String = Screen().FnSetToDB(Req("P", intGrp:=1), False)
-        Assert.Equal("-1", arrRet(0))
-        Dim strUrl As String = TestDb.Field(arrRet(1), "URL")
-        Assert.StartsWith("Reports/VCH_Int.aspx?User=MAKER&InsGrpID=1&ITEMDET=", strUrl)
-        Assert.Contains("AcctID=""A1""", Uri.UnescapeDataString(strUrl))
-    End Sub
-
 End Class
 
 ''' <summary>
@@ -79,6 +70,15 @@ Public MustInherit Class AcctTransactionScreenTests
     Protected Function SaveNew() As String()
         Return Screen().FnSetToDB(Req("NC"), False)
     End Function
+
+    <Fact>
+    Public Sub Print_GivesTheVoucherReportAddress()
+        Dim arrRet() As String = Screen().FnSetToDB(Req("P", intGrp:=1), False)
+        Assert.Equal("-1", arrRet(0))
+        Dim strUrl As String = TestDb.Field(arrRet(1), "URL")
+        Assert.StartsWith("Reports/VCH_Int.aspx?User=MAKER&InsGrpID=1&ITEMDET=", strUrl)
+        Assert.Contains("AcctID=""A1""", Uri.UnescapeDataString(strUrl))
+    End Sub
 
     <Fact>
     Public Sub InitPage_TakesTheSessionDateAndBranch()

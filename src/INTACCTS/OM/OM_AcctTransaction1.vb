@@ -2300,8 +2300,7 @@ Public Class OM_AcctTransaction1
                 xmlstr = xmlstr.Replace("&gt;", ">")
                 xmlstr = xmlstr.Replace("&amp;gt;", ">")
                 xmlstr = xmlstr.Replace("&amp;lt;", "<")
-                ' BR validation receives the unescaped screen XML under one MAINTAG root, and its
-                ' result rows are the report parameters.
+                ' BR validation receives the unescaped screen XML under one MAINTAG root.
                 Dim slct As String = "<MAINTAG>" + xmlstr + "</MAINTAG>"
                 StrRet = objBRVld.FnBrValidation(strMnuId, slct, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
 
@@ -2321,6 +2320,7 @@ Public Class OM_AcctTransaction1
                     End If
 
                     If StrRptCode <> "" Then
+                        StrRet = New DAL_Reports.DAL_Report().FnGetParamByOrder(strUniqueID, StrRptCode)
 
                         If StrRet(0) = "-1" Then
                             ds = objTdll.FnXMLToDS(StrRet(1), "")
@@ -2352,6 +2352,7 @@ Public Class OM_AcctTransaction1
 
                             StrRet(0) = "-1"
 
+                            strURL = New OM_Reports.Report().ViewReport(strUniqueID, StrRptCode, strUserID, ptypenm)
                             dsDep.Tables("TBLCONTROLDEF").Rows(0)("URL") = strURL
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, strerrmsg)
                         Else

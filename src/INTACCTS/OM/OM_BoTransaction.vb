@@ -1777,7 +1777,7 @@ Public Class OM_BoTransaction
 
     ''' <summary>
     ''' Prepares voucher print parameters for operation P. BR validation receives the unescaped
-    ''' screen XML wrapped in MAINTAG. Its result rows say where each parameter value comes from.
+    ''' screen XML wrapped in MAINTAG. The report's rows say where each parameter value comes from.
     ''' </summary>
     Private Function Fnprint(ByVal strXML As String, ByVal AllowOverride As Boolean)
         Dim TBSDDs, dsDe As DataSet
@@ -1843,6 +1843,7 @@ Public Class OM_BoTransaction
                     ' StrRptCode is a class field and is never cleared here, so a code set by an
                     ' earlier call on this instance still counts. An empty code reports V245.
                     If StrRptCode <> "" Then
+                        strValidate = New DAL_Reports.DAL_Report().FnGetParamByOrder(strUniqueID, StrRptCode)
                         If strValidate(0) = "-1" Then
                             BRSRecmecDs = objTdll.FnXMLToDS(strValidate(1), "")
 
@@ -1872,6 +1873,7 @@ Public Class OM_BoTransaction
                             objTxn.FuncCloseConnection(strUniqueID)
                             strValidate(0) = "-1"
 
+                            redurl = New OM_Reports.Report().ViewReport(strUniqueID, StrRptCode, strUserID, strvali)
                             dsDep.Tables("TBLCONTROLDEF").Rows(0)("URL") = redurl
                             strValidate(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
                         Else

@@ -2116,6 +2116,7 @@ Public Class OM_DebenAndBondsSelling
 
 
                     If StrRptCode <> "" Then
+                        StrRtnVal = New DAL_Reports.DAL_Report().FnGetParamByOrder(strUniqueID, StrRptCode)
 
                         If StrRtnVal(0) = "-1" Then
 
@@ -2151,6 +2152,7 @@ Public Class OM_DebenAndBondsSelling
                             objTxn.FuncCloseConnection(strUniqueID)
 
                             StrRtnVal(0) = "-1"
+                            strUrl = New OM_Reports.Report().ViewReport(strUniqueID, StrRptCode, strUserID, StrParamName)
                             dsDep.Tables("TBLCONTROLDEF").Rows(0).Item("URL") = strUrl
                             StrRtnVal(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
                         Else

@@ -1806,6 +1806,7 @@ Public Class OM_GOIAccuredInterest
                     End If
 
                     If Not StrRptCode = "" Then
+                        strResult = New DAL_Reports.DAL_Report().FnGetParamByOrder(strUniqueID, StrRptCode)
                         If strResult(0) = "-1" Then
                             DsparamVal = objTdll.FnXMLToDS(strResult(1), "")
 
@@ -1837,6 +1838,7 @@ Public Class OM_GOIAccuredInterest
 
                             objTxn.FuncCloseConnection(strUniqueID)
                             strResult(0) = "-1"
+                            strDisplay = New OM_Reports.Report().ViewReport(strUniqueID, StrRptCode, strUserID, StrFParams)
                             dsDep.Tables("TBLCONTROLDEF").Rows(0)("URL") = strDisplay
                             strResult(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
                         Else
