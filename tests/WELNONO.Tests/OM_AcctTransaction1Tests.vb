@@ -37,4 +37,22 @@ Public Class OM_AcctTransaction1Tests
         Assert.Equal("A", CStr(TestDb.Query("SELECT Status FROM INV_tShareEntry").Rows(0)(0)))
     End Sub
 
+    <Fact>
+    Public Sub ShareSale_AboveTheHoldingIsRefusedAndAnApprovedOneLowersIt()
+        TestDb.RequireApproval("SHCLO")
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES ('SHCLO', '001', 'OP1')")
+        TestDb.Execute("INSERT INTO INV_tShareEntry (EntryType, AcctID, InsGrpID, BusnDt, Units, Status) VALUES ('B', 'A1', 9, '2026-12-01', 120, 'A')")
+        Dim arrRet() As String = Screen().FnSetToDB(SaleReq("NC", "MAKER", 0).Replace("<Quantity>40<", "<Quantity>500<"), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("-1", CStr(Screen().FnSetToDB(SaleReq("NC", "MAKER", 0), False)(0)))
+        Call Screen().FnSetToDB(SaleReq("A", "CHECKER", 1), False)
+        Assert.Equal(80.0, CDbl(TestDb.Query("SELECT SUM(CASE EntryType WHEN 'B' THEN Units ELSE -Units END) FROM INV_tShareEntry WHERE Status = 'A'").Rows(0)(0)))
+    End Sub
+
+    ''' <summary>A request of the sale menu SHCLO on the share screen PSH.</summary>
+    Private Function SaleReq(ByVal strTag As String, ByVal strUser As String, ByVal intGrp As Integer) As String
+        Return Req(strTag, strUser, intGrp).Replace(">" & Menu & "<", ">PSH<").Replace("<evMnuId>PSH<", "<evMnuId>SHCLO<")
+    End Function
+
 End Class

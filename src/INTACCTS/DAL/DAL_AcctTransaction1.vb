@@ -10,7 +10,8 @@ Namespace INTACCTS.DAL
         Private Shared ReadOnly BuyCols() As String = {"Buyid", "BuyDate", "Quantity", "DividendAmount", "NAVPrice", "Brokerageamt", "NetRate", "STT", "TotalValue",
             "BrokerCode", "IncomeCode", "FundType", "LockInType", "InvestmentType", "VoucherDate", "VoucherNo", "BankAccount"}
 
-        Private Const ENTRY_KEY As String = " WHERE AcctID = @AcctID AND InsGrpID = @InsGrpID AND BusnDt = @BusnDt AND EntryType = @Type"
+        Private Const GROUP_KEY As String = " WHERE AcctID = @AcctID AND InsGrpID = @InsGrpID AND BusnDt = @BusnDt"
+        Private Const ENTRY_KEY As String = GROUP_KEY & " AND EntryType = @Type"
 
         ''' <summary>The 5-value form (with the operation) of the account's purchases and sales.</summary>
         Public Overloads Function Fn_INT_sSelShareSale(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strOprID As String, ByVal strAcctID As String) As String()
@@ -22,14 +23,15 @@ Namespace INTACCTS.DAL
             Return FnRows(objCon.FnGetDataSet(strUnqID, "SELECT COALESCE(MAX(CAST(Buyid AS INTEGER)), 0) + 1 AS Buyid FROM INV_tShareEntry WHERE AcctID = @AcctID AND EntryType = 'B'", "@AcctID", strAcctID))
         End Function
 
-        ''' <summary>Keeps the purchase of the screen (header account, TBLCONTROL figures) for the group: "-1".</summary>
+        ''' <summary>Keeps the share figures of the screen (header account, TBLCONTROL figures) for the group as a purchase, which the selling entry makes a sale: "-1".</summary>
         Public Function Func_INV_sBuyingEntry1(ByVal strInsGrpID As String, ByVal strXml As String, ByVal strUserID As String, ByVal strUnqID As String) As String()
             Return FnAddEntry(strUnqID, "B", strInsGrpID, strXml, strUserID)
         End Function
 
-        ''' <summary>Keeps the sale of the screen for the group: "-1", or "0" with the message V002 when more are sold than the account holds.</summary>
+        ''' <summary>Makes the group's entry the sale of the screen: "-1", or "0" with the message V002 when more are sold than the account holds.</summary>
         Public Function Func_INV_sSellingEntry1(ByVal strInsGrpID As String, ByVal strXml As String, ByVal strUserID As String, ByVal strUnqID As String) As String()
             Dim drScr As DataRow = FnEntryRow(strXml, strInsGrpID)
+            FnDelEntry(strUnqID, "B", drScr("AcctID"), drScr("InsGrpID"), drScr("BusnDt"))
             If Val(drScr("Quantity")) > CDbl(objCon.FnExecScalar(strUnqID, HOLDING, "@AcctID", drScr("AcctID"))) Then
                 Return New String() {"0", New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncAppendMessage("", "V002", "VALIDATION",
                     WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam("Quantity", objTDll.FNReadResource("V002", "", "MSG"))), ""}
@@ -37,8 +39,9 @@ Namespace INTACCTS.DAL
             Return FnAddEntry(strUnqID, "S", strInsGrpID, strXml, strUserID)
         End Function
 
+        ''' <summary>Changes the share figures of the group's pending purchase or sale: "-1", or "0" when it has none.</summary>
         Public Function Func_INV_sBuyingEntry1MOD(ByVal strXml As String, ByVal strUserID As String, ByVal strUnqID As String) As String()
-            Return FnModEntry(strUnqID, "B", strXml)
+            Return FnModEntry(strUnqID, "", strXml)
         End Function
 
         Public Function Func_INV_sSellingEntry1MOD(ByVal strXml As String, ByVal strUserID As String, ByVal strUnqID As String) As String()
@@ -53,11 +56,11 @@ Namespace INTACCTS.DAL
             Return FnDelEntry(strUnqID, "S", strAcctID, strInsGrpID, strBusnDt)
         End Function
 
-        ''' <summary>"-1" with the purchase figures of the group (one row; empty when there is no purchase).</summary>
+        ''' <summary>"-1" with the share figures of the group's purchase or sale (one row; empty when it has none).</summary>
         Public Function Func_INV_sBuyingEntry1SEL(ByVal strAcctID As Object, ByVal strPrdID As Object, ByVal strBrID As Object, ByVal intInsGrp As Integer, ByVal strOprID As Object,
                                                   ByVal strBusnDt As String, ByVal strUnqID As String, ByVal strOperation As String) As String()
             Return FnRows(objCon.FnGetDataSet(strUnqID, "SELECT " & String.Join(", ", BuyCols.Select(Function(c) "COALESCE(e." & c & ", '') AS " & c)) &
-                " FROM (SELECT 1) k LEFT JOIN INV_tShareEntry e ON e.AcctID = @AcctID AND e.InsGrpID = @InsGrpID AND e.BusnDt = @BusnDt AND e.EntryType = 'B'",
+                " FROM (SELECT 1) k LEFT JOIN INV_tShareEntry e ON e.AcctID = @AcctID AND e.InsGrpID = @InsGrpID AND e.BusnDt = @BusnDt",
                 "@AcctID", Convert.ToString(strAcctID), "@InsGrpID", intInsGrp, "@BusnDt", clsInstLdgrPosting.FnDt(strBusnDt)))
         End Function
 
@@ -116,7 +119,7 @@ Namespace INTACCTS.DAL
             For Each strCol As String In lstSet
                 lstParam.Add("@" & strCol) : lstParam.Add(dr(strCol))
             Next
-            Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INV_tShareEntry SET " & String.Join(", ", lstSet.Select(Function(c) c & " = @" & c)) & ENTRY_KEY & " AND Status = 'U'", lstParam.ToArray())
+            Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INV_tShareEntry SET " & String.Join(", ", lstSet.Select(Function(c) c & " = @" & c)) & If(strType = "", GROUP_KEY, ENTRY_KEY) & " AND Status = 'U'", lstParam.ToArray())
             Return New String() {If(intRows > 0, "-1", "0"), "", ""}
         End Function
 

@@ -1059,7 +1059,7 @@ Public Class OM_AcctTransaction1
                             StrBuySelEntry = FnInsertSellingEntryDet(StrInstOpr(1), strXML, AllowOverride)
                             If StrBuySelEntry(0) = "0" Then
                                 StrLclRet(0) = "0"
-                                StrLclRet(1) = StrBuySelEntry(1)
+                                strerrmsg = StrBuySelEntry(1)
                             End If
                         End If
 
