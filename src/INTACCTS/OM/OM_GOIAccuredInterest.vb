@@ -440,7 +440,7 @@ Public Class OM_GOIAccuredInterest
                 ' On menu GOIACC the accrued interest of the account is shown in the SoldUnt
                 ' field.
                 If strMnuId = "GOIACC" Then
-                    strResult = objDal.FnAccrued_int(strUniqueID, strAcctID)
+                    strResult = objDal.FnAccrued_int(strUniqueID, strAcctID, strBusnDt)
                     If strResult(0) = "-1" Then
                         dsDum1 = objTdll.FnXMLToDS(strResult(1), "")
                         If dsDum1.Tables.Count > 0 Then
