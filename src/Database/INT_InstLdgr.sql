@@ -94,15 +94,20 @@ CREATE TABLE IF NOT EXISTS INV_tShareEntry (
     Status TEXT NOT NULL DEFAULT 'U', CrtdBy TEXT
 );
 
--- Debentures and bonds held on an investment account: units held, face value, units sold (approved and pending), interest.
+-- Debentures and bonds held on an investment account: units held, face value, units sold (approved) and their unit value, interest.
 CREATE TABLE IF NOT EXISTS INV_tBondHolding (
     AcctID TEXT PRIMARY KEY,
     NoOfUnits REAL NOT NULL DEFAULT 0,
     FaceValue REAL NOT NULL DEFAULT 0,
     UnitsSold REAL NOT NULL DEFAULT 0,
     UnitVal REAL NOT NULL DEFAULT 0,
-    PendUnits REAL NOT NULL DEFAULT 0,
-    PendUnitVal REAL NOT NULL DEFAULT 0,
     IntRate REAL NOT NULL DEFAULT 0,
     LastIntDt TEXT
+);
+
+-- The units a pending ledger group (group key of INT_tInstLdgr) sells from an account's bond holding.
+CREATE TABLE IF NOT EXISTS INV_tBondSale (
+    OprBrID TEXT NOT NULL, BusnDt TEXT NOT NULL, InsGrpID INTEGER NOT NULL,
+    AcctID TEXT NOT NULL, Units REAL NOT NULL DEFAULT 0, UnitVal REAL NOT NULL DEFAULT 0,
+    PRIMARY KEY (OprBrID, BusnDt, InsGrpID)
 );

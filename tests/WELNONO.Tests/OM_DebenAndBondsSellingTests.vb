@@ -21,23 +21,33 @@ Public Class OM_DebenAndBondsSellingTests
         TestDb.Execute("INSERT INTO INV_tBondHolding (AcctID, NoOfUnits, FaceValue, UnitsSold, UnitVal) VALUES ('A1', 100, 1000, 20, 990), ('A9', 5, 1000, 0, 0)")
     End Sub
 
+    Private Function Free() As String
+        Return TestDb.Field(Screen().FnCallFrmUIEvent(Req("N"), "TXTAcctID", "LostFocus", False)(1), "RemainUts")
+    End Function
+
     <Fact>
-    Public Sub Sale_KeepsTheUnitsPendingUntilApproval()
+    Public Sub Sale_KeepsEachGroupsUnitsPendingUntilTheCheckerApprovesIt()
         TestDb.RequireApproval(Menu)
-        Dim arrRet() As String = Screen().FnSetToDB(Req("NC", intSold:=30), False)
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal(30.0, CDbl(Holding()("PendUnits")))
-        Call Screen().FnSetToDB(Req("A", "CHECKER", 1), False)
-        Assert.Equal(50.0, CDbl(Holding()("UnitsSold")))
-        Assert.Equal(0.0, CDbl(Holding()("PendUnits")))
+        For Each intSold As Integer In {30, 20, 5}
+            Screen().FnSetToDB(Req("NC", intSold:=intSold), False)
+        Next
+        Assert.Equal("P014", TestDb.MsgIds(Screen().FnSetToDB(Req("A", "MAKER", 1), False)(1)))
+        Screen().FnSetToDB(Req("MC", "MAKER", 1, intSold:=10), False)
+        Screen().FnSetToDB(Req("VR", "CHECKER", 2), False)
+        Screen().FnDeleteFrmDB(Req("D", "MAKER", 3), True)
+        Assert.Equal("70", Free())
+        Screen().FnSetToDB(Req("A", "CHECKER", 1), False)
+        Assert.Equal(30.0, CDbl(Holding()("UnitsSold")))
+        Assert.Equal("70", Free())
     End Sub
 
     <Fact>
-    Public Sub Sale_OfMoreUnitsThanAreFreeIsStopped()
+    Public Sub Sale_OfMoreUnitsThanAreFreeIsRefused()
         Dim arrRet() As String = Screen().FnSetToDB(Req("NC", intSold:=81), False)
+        Assert.Equal("0", arrRet(0))
         Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("81", TestDb.Field(arrRet(1), "SoldUnt"))
         Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count)
-        Assert.Equal(0.0, CDbl(Holding()("PendUnits")))
     End Sub
 
     <Fact>

@@ -12,7 +12,7 @@ Namespace INTACCTS.DAL
         Protected ReadOnly objCon As New DAComCon
         Protected ReadOnly objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
-        Private Const GROUP_KEY As String = "l.OprBrID = @OprBrID AND l.BusnDt = @BusnDt AND l.InsGrpID = @InsGrpID"
+        Protected Const GROUP_KEY As String = "l.OprBrID = @OprBrID AND l.BusnDt = @BusnDt AND l.InsGrpID = @InsGrpID"
         Private Const AMOUNTS As String = " l LEFT JOIN INT_tInstLdgrDtl{0} d ON d.OprBrID = l.OprBrID AND d.BusnDt = l.BusnDt AND d.InsGrpID = l.InsGrpID AND d.InsGrpSlNo = l.InsGrpSlNo"
 
         ''' <summary>Ledger columns read by the screens; all but SunRevTxnId (a number or empty) come as "" when empty.</summary>
@@ -173,7 +173,7 @@ Namespace INTACCTS.DAL
         End Function
 
         ''' <summary>Writes the group as it stands now into the history (replacing an earlier copy): "-1", or "0" when there is no such group.</summary>
-        Protected Function FnToHistory(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrp As Integer, ByVal strBusnDt As String) As String()
+        Protected Overridable Function FnToHistory(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrp As Integer, ByVal strBusnDt As String) As String()
             Const WHERE_KEY As String = " WHERE OprBrID = @OprBrID AND BusnDt = @BusnDt AND InsGrpID = @InsGrpID"
             For Each strTable As String In {"INT_tInstLdgr_H", "INT_tInstLdgrDtl_H"}
                 objCon.FnExecNonQuery(strUnqID, "DELETE FROM " & strTable & WHERE_KEY, FnKey(strOprBrID, intInsGrp, strBusnDt))

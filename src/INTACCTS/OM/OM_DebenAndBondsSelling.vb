@@ -367,6 +367,7 @@ Public Class OM_DebenAndBondsSelling
             strRtnVal = ObjILP.FnDeleteInstLdgrEntry(strUniqueID, strOprBrID, strBusnDt, intInsGrp, strAccttype, "Y")
 
             If strRtnVal(0) = "-1" Then
+                objDal.Fn_unitshr_release(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
                 objTxn.FuncCommitTransaction(strUniqueID)
                 strRtnVal1(0) = "-1"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objTdll.FNReadResource("P002", strLang, "MSG"), "")
@@ -758,7 +759,7 @@ Public Class OM_DebenAndBondsSelling
 
                     strResult = objDal.Fn_unitshr_update(strUniqueID, strAcctID, SoldUt, UnitVal)
                     If strResult(0) = "-1" Then
-                        Return strResult
+                        Return New String() {"0", objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, strResult(1)), ""}
                     End If
 
 
@@ -872,6 +873,7 @@ Public Class OM_DebenAndBondsSelling
 
                         StrErrMsg = ChkJnl(4)
                         intInsGrp = ChkJnl(1)
+                        If strOperation = "NC" And strMnuId = "DEBON" Then objDal.Fn_unitshr_update(strUniqueID, strAcctID, SoldUt, dsDep.Tables("Tblcontrol").Rows(0).Item("UnitVal"), strOprBrID, intInsGrp, strBusnDt)
 
                         If strAppTag = "Y" Then
                             If StrPrdType = "BRS" Then
@@ -1002,6 +1004,10 @@ Public Class OM_DebenAndBondsSelling
                 strConn = objBConfg.GetCnStr
 
                 objTxn.FuncCreateConnection(strUniqueID, strConn)
+                If strMnuId = "DEBON" Then
+                    strResult = objDal.Fn_unitshr_update(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), dsDep.Tables("Tblcontrol").Rows(0).Item("SoldUnt"), dsDep.Tables("Tblcontrol").Rows(0).Item("UnitVal"), strOprBrID, intInsGrp, strBusnDt)
+                    If strResult(0) = "-1" Then Return New String() {"0", objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, strResult(1)), ""}
+                End If
 
 
 
