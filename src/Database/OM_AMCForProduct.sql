@@ -12,4 +12,3 @@ CREATE TABLE IF NOT EXISTS CUS_tAMCForProduct (
     OprBrID TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('AMCProduct', 'SELECT ProductCode, PartyCode, AMCEndDate FROM CUS_tAMCForProduct ORDER BY ProductCode');

@@ -91,7 +91,3 @@ CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Coborrowers (BrID TEXT, PrdID TEXT, Acc
 CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Mortgagors (BrID TEXT, PrdID TEXT, AcctID TEXT, MortgagorName TEXT, PropertyDetl TEXT);
 CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Gurantors (BrID TEXT, PrdID TEXT, AcctID TEXT, GurantorName TEXT, Address TEXT);
 CREATE TABLE IF NOT EXISTS FAM_tLoanAppl_Disbursements (BrID TEXT, PrdID TEXT, AcctID TEXT, DisbDt TEXT, DisbAmt TEXT);
-
--- Charges that apply to a product, the LCharge pick list (@P_PrdID, "Manual" when the screen has no product).
-CREATE TABLE IF NOT EXISTS GEN_tPrdCharge (PrdID TEXT NOT NULL, ChargeID TEXT NOT NULL, ChargeDesc TEXT, PRIMARY KEY (PrdID, ChargeID));
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('LCharge', 'SELECT ChargeID, ChargeDesc FROM GEN_tPrdCharge WHERE PrdID = @P_PrdID');

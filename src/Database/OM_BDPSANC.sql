@@ -11,6 +11,3 @@ CREATE TABLE IF NOT EXISTS CRT_tBDPSanction (
     Remarks TEXT DEFAULT '',
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-
--- Pick list of the branches (GEN_tBranch) the register checks.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Branch', 'SELECT BrID, BrName FROM GEN_tBranch ORDER BY BrID');

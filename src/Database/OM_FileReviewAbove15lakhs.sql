@@ -53,5 +53,3 @@ CREATE TABLE IF NOT EXISTS INT_tLoanAcctDesc (
     TotDue TEXT,
     PRIMARY KEY (BrID, PrdID, AcctID)
 );
--- Pick list of the reviews.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FileReviewAbove15lakhs', 'SELECT SLNo, NameOfTheParty FROM INT_tFileReviewAbove15lakhs ORDER BY SLNo');

@@ -25,5 +25,3 @@ CREATE TABLE IF NOT EXISTS INT_tFileReviewupto15lakhs (
     NewReviewDateOn TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
--- Pick list of the reviews.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FileReviewupto15lakhs', 'SELECT SLNo, NameOfTheParty FROM INT_tFileReviewupto15lakhs ORDER BY SLNo');

@@ -18,5 +18,3 @@ CREATE TABLE IF NOT EXISTS INT_tFixedDepOtrBanks (
     CrtdBy TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
--- Pick list of the deposits.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FixedDepOtrBanks', 'SELECT AcctNo, NameOfBank FROM INT_tFixedDepOtrBanks ORDER BY AcctNo');

@@ -10,8 +10,6 @@ CREATE TABLE IF NOT EXISTS INV_tMarkToMarketGOI (
     JVNo TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
--- Pick list of the valuations.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('MarkToMarketGOI', 'SELECT Name, CurMrktVal FROM INV_tMarkToMarketGOI ORDER BY Name');
 -- Share products and their charges, read by the screen's product field event.
 CREATE TABLE IF NOT EXISTS CUS_tShrPrdMst (
     PrdID TEXT PRIMARY KEY,

@@ -17,7 +17,3 @@ CREATE TABLE IF NOT EXISTS CRT_tSARFPERREG (
     Remarks TEXT DEFAULT '',
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-
--- Pick lists of the branch (GEN_tBranch) and product (GEN_tProduct) the register checks.
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Branch', 'SELECT BrID, BrName FROM GEN_tBranch ORDER BY BrID');
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Product', 'SELECT PrdID, PrdDesc FROM GEN_tProduct ORDER BY PrdID');

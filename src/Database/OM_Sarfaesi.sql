@@ -66,7 +66,3 @@ CREATE TABLE IF NOT EXISTS FAM_tSarfaesi (
 
 -- The loan account details a new case starts from (FAM_tLoanAppl and its party and disbursement tables) are
 -- those of OM_Arbitration.sql; both screens read them through clsDAL_Arbitration.
-
--- Charges that apply to a product, the LCharge pick list (@P_PrdID, "Manual" when the screen has no product).
-CREATE TABLE IF NOT EXISTS GEN_tPrdCharge (PrdID TEXT NOT NULL, ChargeID TEXT NOT NULL, ChargeDesc TEXT, PRIMARY KEY (PrdID, ChargeID));
-INSERT OR IGNORE INTO GEN_tListItem (Purpose, ListSQL) VALUES ('LCharge', 'SELECT ChargeID, ChargeDesc FROM GEN_tPrdCharge WHERE PrdID = @P_PrdID');

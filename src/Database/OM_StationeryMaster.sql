@@ -9,4 +9,3 @@ CREATE TABLE IF NOT EXISTS INT_tStationeryMst (
     OprBrID TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('StationeryItem', 'SELECT Product, ItemName, RCB FROM INT_tStationeryMst ORDER BY Product');

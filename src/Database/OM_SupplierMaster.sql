@@ -6,4 +6,3 @@ CREATE TABLE IF NOT EXISTS INT_tSupplierMst (
     OprBrID TEXT,
     Approve TEXT NOT NULL DEFAULT 'N'
 );
-INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('Supplier', 'SELECT SupplierCode, SupplierName FROM INT_tSupplierMst ORDER BY SupplierCode');

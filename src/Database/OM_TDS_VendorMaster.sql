@@ -6,4 +6,3 @@ CREATE TABLE IF NOT EXISTS INT_tTDSVendorMst (
     Approve TEXT NOT NULL DEFAULT 'N',
     PRIMARY KEY (BrID, VendorID)
 );
-INSERT OR IGNORE INTO GEN_tListItem(Purpose, ListSQL) VALUES ('TDSVendor', 'SELECT VendorID, VendorName FROM INT_tTDSVendorMst ORDER BY VendorID');

@@ -121,6 +121,7 @@ Public Class OM_AMCForProductServiceTests
     <Fact>
     Public Sub ListOfContracts()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('AMCProduct', 'SELECT ProductCode, PartyCode, AMCEndDate FROM CUS_tAMCForProduct')")
         TestDb.Execute("INSERT INTO CUS_tAMCForProduct (ProductCode, PartyCode, AMCEndDate) VALUES ('PR1', 'PTY9', '2029-06-30')")
         Assert.Equal("PR1", TestDb.Field(New Screen().FnRtnListItem("AMCProduct", TestDb.Request("", "U1", Service(""))), "ProductCode"))
     End Sub

@@ -126,6 +126,7 @@ Public Class OM_AMCForProductTests
     <Fact>
     Public Sub ListOfContracts()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('AMCProduct', 'SELECT ProductCode, PartyCode, AMCEndDate FROM CUS_tAMCForProduct')")
         Save("NC", "U1", Contract("PR1"))
         Assert.Equal("2028-01-01", TestDb.Field(New Screen().FnRtnListItem("AMCProduct", TestDb.Request("", "U1", Contract(""))), "AMCEndDate"))
     End Sub

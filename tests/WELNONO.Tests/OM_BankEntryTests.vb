@@ -149,6 +149,7 @@ Public Class OM_BankEntryTests
     <Fact>
     Public Sub ListItem_ListsTheApprovedBanks()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('BankMst', 'SELECT BankCode, BankName FROM INT_tBankMst WHERE Approve = ''Y''')")
         Saved("B01", "State Bank")
         Saved("B02", "City Bank")
         Call New OM_BankEntry().FnSetToDB(Req("A", "U2", "B02", "City Bank"), "False")

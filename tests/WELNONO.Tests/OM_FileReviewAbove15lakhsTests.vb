@@ -155,6 +155,7 @@ Public Class OM_FileReviewAbove15lakhsTests
     <Fact>
     Public Sub ListItem_ListsTheReviews()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FileReviewAbove15lakhs', 'SELECT SLNo, NameOfTheParty FROM INT_tFileReviewAbove15lakhs')")
         Saved("7")
         Assert.Contains("Ravi Traders", New OM_FileReviewAbove15lakhs().FnRtnListItem("FileReviewAbove15lakhs", Req("N", "U1", "")))
     End Sub

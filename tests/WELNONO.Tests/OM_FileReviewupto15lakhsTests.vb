@@ -133,6 +133,7 @@ Public Class OM_FileReviewupto15lakhsTests
     <Fact>
     Public Sub ListItem_ListsTheReviews()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FileReviewupto15lakhs', 'SELECT SLNo, NameOfTheParty FROM INT_tFileReviewupto15lakhs')")
         Saved("3")
         Assert.Contains("Lakshmi Stores", New OM_FileReviewupto15lakhs().FnRtnListItem("FileReviewupto15lakhs", Req("N", "U1", "")))
     End Sub

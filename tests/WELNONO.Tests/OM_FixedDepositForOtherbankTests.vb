@@ -153,6 +153,7 @@ Public Class OM_FixedDepositForOtherbankTests
     <Fact>
     Public Sub ListItem_ListsTheDeposits()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('FixedDepOtrBanks', 'SELECT AcctNo, NameOfBank FROM INT_tFixedDepOtrBanks')")
         Saved("FD1")
         Assert.Contains("Canara Bank", New OM_FixedDepositForOtherbank().FnRtnListItem("FixedDepOtrBanks", Req("N", "U1", "")))
     End Sub

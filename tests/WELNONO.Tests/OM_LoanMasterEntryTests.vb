@@ -162,6 +162,7 @@ Public Class OM_LoanMasterEntryTests
     <Fact>
     Public Sub ListItemGivesTheLoanTypes()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('LoanType', 'SELECT LonType, LonTypeDesc FROM HO_tLoanType')")
         TestDb.Execute("INSERT INTO HO_tLoanType (LonType, LonTypeDesc) VALUES ('VL', 'VEHICLE LOAN')")
         Assert.Equal("VEHICLE LOAN", TestDb.Field(New OM_LoanMasterEntry().FnRtnListItem("LoanType", TestDb.Request("N", "MAKER", Loan(""))), "LonTypeDesc"))
     End Sub

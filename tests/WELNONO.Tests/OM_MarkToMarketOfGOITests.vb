@@ -136,6 +136,7 @@ Public Class OM_MarkToMarketOfGOITests
     <Fact>
     Public Sub ListItem_ListsTheValuations()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('MarkToMarketGOI', 'SELECT Name, CurMrktVal FROM INV_tMarkToMarketGOI')")
         Saved("GS2030")
         Assert.Contains("GS2030", New OM_MarkToMarketOfGOI().FnRtnListItem("MarkToMarketGOI", Req("N", "U1", "")))
     End Sub

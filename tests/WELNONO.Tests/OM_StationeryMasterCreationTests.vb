@@ -127,6 +127,7 @@ Public Class OM_StationeryMasterCreationTests
     <Fact>
     Public Sub ListOfCodes()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('StationeryCode', 'SELECT Code, ItemName FROM INT_tStatMstCreation')")
         Save("NC", "U1", Item("C1"))
         Assert.Equal("Ledger", TestDb.Field(New Screen().FnRtnListItem("StationeryCode", TestDb.Request("", "U1", Item(""))), "ItemName"))
     End Sub

@@ -139,6 +139,7 @@ Public Class OM_StationeryMasterTests
     <Fact>
     Public Sub ListOfItems()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('StationeryItem', 'SELECT Product, ItemName, RCB FROM INT_tStationeryMst')")
         Save("NC", "U1", Item("P1", "R1", "Pen"))
         Dim strList As String = New Screen().FnRtnListItem("StationeryItem", TestDb.Request("", "U1", Item("")))
         Assert.Equal("Pen", TestDb.Field(strList, "ItemName"))

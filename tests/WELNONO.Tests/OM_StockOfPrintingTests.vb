@@ -105,6 +105,7 @@ Public Class OM_StockOfPrintingTests
     <Fact>
     Public Sub ListOfCodes()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('StationeryCode', 'SELECT Code, ItemName FROM INT_tStatMstCreation')")
         TestDb.Execute("INSERT INTO INT_tStatMstCreation (Code, ItemName) VALUES ('C1', 'Ledger')")
         Assert.Equal("Ledger", TestDb.Field(New Screen().FnRtnListItem("StationeryCode", TestDb.Request("", "U1", Stock(""))), "ItemName"))
     End Sub

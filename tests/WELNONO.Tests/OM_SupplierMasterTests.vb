@@ -140,6 +140,7 @@ Public Class OM_SupplierMasterTests
     <Fact>
     Public Sub ListOfSuppliers()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Supplier', 'SELECT SupplierCode, SupplierName FROM INT_tSupplierMst')")
         Save("NC", "U1", Supplier("S1", "Hooli"))
         Assert.Equal("Hooli", TestDb.Field(New Screen().FnRtnListItem("Supplier", TestDb.Request("", "U1", Supplier(""))), "SupplierName"))
     End Sub

@@ -136,6 +136,7 @@ Public Class OM_SupplytoBranchTests
     <Fact>
     Public Sub ListOfStationeryItems()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('StationeryItem', 'SELECT Product, ItemName, RCB FROM INT_tStationeryMst')")
         Save("NC", "U1", Supply("T1"))
         Assert.Equal("R1", TestDb.Field(New Screen().FnRtnListItem("StationeryItem", TestDb.Request("", "U1", Supply(""))), "RCB"))
     End Sub

@@ -159,6 +159,7 @@ Public Class OM_TDS_VendorMasterTests
     <Fact>
     Public Sub ListOfVendors()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('TDSVendor', 'SELECT VendorID, VendorName FROM INT_tTDSVendorMst')")
         Save("NC", "U1", Vendor("V1", "Umbrella"))
         Assert.Equal("Umbrella", TestDb.Field(New Screen().FnRtnListItem("TDSVendor", TestDb.Request("", "U1", Vendor(""))), "VendorName"))
     End Sub

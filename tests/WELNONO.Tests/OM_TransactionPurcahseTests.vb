@@ -133,6 +133,7 @@ Public Class OM_TransactionPurcahseTests
     <Fact>
     Public Sub ListOfSuppliers()
         TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Supplier', 'SELECT SupplierCode, SupplierName FROM INT_tSupplierMst')")
         Save("NC", "U1", Invoice("I1"))
         Assert.Equal("S1", TestDb.Field(New Screen().FnRtnListItem("Supplier", TestDb.Request("", "U1", Invoice(""))), "SupplierCode"))
     End Sub
