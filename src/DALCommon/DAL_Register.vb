@@ -51,9 +51,12 @@ Namespace DALCommon
             Return FnSelect(strUnqID, strKey)(0)
         End Function
 
-        ''' <summary>Sets Approve of the entry of the key; the number of entries changed.</summary>
+        ''' <summary>
+        ''' Sets Approve of the entry of the key; the number of entries changed. An approval ("Y") leaves a rejected
+        ''' entry as it is: what waits for approval is a new entry or a modified one.
+        ''' </summary>
         Protected Function FnSetApprove(ByVal strUnqID As String, ByVal strKey As String, ByVal strApprove As String) As Integer
-            Return objCon.FnExecNonQuery(strUnqID, "UPDATE " & strTable & " SET Approve = @Approve WHERE " & strKeyCol & " = @Key", "@Approve", strApprove, "@Key", strKey)
+            Return objCon.FnExecNonQuery(strUnqID, "UPDATE " & strTable & " SET Approve = @Approve WHERE " & strKeyCol & " = @Key AND (@Approve <> 'Y' OR IFNULL(Approve, 'N') <> 'R')", "@Approve", strApprove, "@Key", strKey)
         End Function
 
         ''' <summary>Deletes the entry of the key; the number of entries deleted.</summary>

@@ -111,6 +111,16 @@ Public Class OM_RelaxationLSOTests
     End Sub
 
     <Fact>
+    Public Sub Approve_AfterReject_IsRefused()
+        TestDb.Fresh()
+        Save("1")
+        Call New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("1")), "False")
+        Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")
+        Assert.DoesNotContain("P003", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", CStr(TestDb.Query("SELECT Approve FROM HO_tRelaxationLSO").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub Delete_RemovesRelaxation()
         TestDb.Fresh()
         Save("1")
