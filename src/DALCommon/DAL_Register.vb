@@ -22,12 +22,20 @@ Namespace DALCommon
         ''' (a register that numbers its records) the first row's key is then taken from that sequence.
         ''' </summary>
         Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
-            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
             Try
-                objCon.FnInsertTable(strUnqID, strTable, dt)
+                Return FnAdd(strUnqID, strXml, strSeqPurpose, strSeqLoc)
             Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
                 Return FnResult("0")
             End Try
+        End Function
+
+        ''' <summary>
+        ''' As FnInsert for a screen that reads no answer of its insert: a key taken already fails the insert
+        ''' (SqliteException) as the database reports it, and nothing is added.
+        ''' </summary>
+        Protected Function FnAdd(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
+            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
+            objCon.FnInsertTable(strUnqID, strTable, dt)
             If strSeqPurpose <> "" Then DAL_SeqNo.FnTakeNo(strUnqID, strSeqPurpose, strSeqLoc, dt.Rows(0)(strKeyCol).ToString())
             Return FnResult("-1")
         End Function

@@ -16,7 +16,7 @@ Namespace DAL_INTACCTS
         End Function
 
         Public Function FunCRT_sInsBDPSanction(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "BDPS001")
+            Return FnAdd(strUnqID, strXml, "BDPS001")
         End Function
 
         Public Function FuncCRT_smodBDPSanction(ByVal strXml As String, ByVal strUnqID As String) As String()

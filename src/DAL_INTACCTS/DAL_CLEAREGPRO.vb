@@ -11,7 +11,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsCleaRegProposal(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SINOCRP1")
+            Return FnAdd(strUnqID, strXml, "SINOCRP1")
         End Function
 
         Public Function FuncCRT_smodCleaRegProposal(ByVal strXml As String, ByVal strUnqID As String) As String()

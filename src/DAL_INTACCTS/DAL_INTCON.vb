@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInterest_Concession(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SINOINTC")
+            Return FnAdd(strUnqID, strXml, "SINOINTC")
         End Function
 
         Public Function FuncCRT_smodIntConcession(ByVal strXml As String, ByVal strUnqID As String) As String()

@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sLoanAPPMaster(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SINOLAM")
+            Return FnAdd(strUnqID, strXml, "SINOLAM")
         End Function
 
         Public Function FuncCRT_smodLoanAPPMaster(ByVal strXml As String, ByVal strUnqID As String) As String()

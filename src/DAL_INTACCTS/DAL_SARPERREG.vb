@@ -22,7 +22,7 @@ Namespace DAL_INTACCTS
         End Function
 
         Public Function FunCRT_sInsSARFPERREG(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SINOSPR")
+            Return FnAdd(strUnqID, strXml, "SINOSPR")
         End Function
 
         Public Function FuncCRT_smodSARFPERREG(ByVal strXml As String, ByVal strUnqID As String) As String()

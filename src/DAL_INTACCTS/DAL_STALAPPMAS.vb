@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsStaff_Loan_App_Master(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SINOSLAM")
+            Return FnAdd(strUnqID, strXml, "SINOSLAM")
         End Function
 
         Public Function FuncCRT_smodStaff_Loan_App_Master(ByVal strXml As String, ByVal strUnqID As String) As String()

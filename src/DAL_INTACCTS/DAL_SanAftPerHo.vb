@@ -12,7 +12,7 @@ Namespace DAL_INTACCTS
         End Sub
 
         Public Function FunCRT_sInsSanPerFromHO(ByVal strXml As String, ByVal strUnqID As String) As String()
-            Return FnInsert(strUnqID, strXml, "SlNoSap")
+            Return FnAdd(strUnqID, strXml, "SlNoSap")
         End Function
 
         Public Function FuncCRT_smodSanctionafterPermissionFromHO(ByVal strXml As String, ByVal strUnqID As String) As String()

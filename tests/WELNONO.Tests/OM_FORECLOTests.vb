@@ -266,6 +266,14 @@ Public MustInherit Class QueueRegisterTests
     End Sub
 
     <Fact>
+    Public Sub SaveNew_TakenSerialNumberFailsAndKeepsTheQueuedCopy()
+        Save("NC", "MAKER")
+        Assert.ThrowsAny(Of Exception)(Function() Save("NC", "MAKER", "1", "second"))
+        Assert.Equal("first", Stored(strField))
+        Assert.DoesNotContain("second", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub Modify_UnknownSerialNumberIsNotReportedAsModified()
         Assert.Equal("", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
     End Sub
