@@ -38,8 +38,13 @@ Namespace DAL_INTACCTS
             Return FnResult(If(objCon.FnUpdateTable(strUnqID, "INT_tTDSVendorMst", objTDll.FnXMLToDS(strXml).Tables("TBLCONTROL"), "BrID", "VendorID") > 0, "-1", "0"))
         End Function
 
-        ''' <summary>Approves the branch's vendor; "-1" when done, "0" when there is no such vendor.</summary>
+        ''' <summary>
+        ''' Approves the branch's vendor with the values of its entry waiting in the approval queue (where a modify of a
+        ''' vendor waiting for approval goes); "-1" when done, "0" when there is no such vendor.
+        ''' </summary>
         Public Function FnAppIntAcctMst(ByVal strUnqID As String, ByVal strBrID As String, ByVal strVendorID As String, ByVal strCrtdBy As String) As String()
+            Dim objXml As Object = objCon.FnExecScalar(strUnqID, "SELECT SCRXML FROM FRW_tUnAuth WHERE SCRMNVAL = @Key AND STATUS = 'U' ORDER BY UNAUTHID DESC", "@Key", strBrID & "|" & strVendorID)
+            If objXml IsNot Nothing AndAlso Not IsDBNull(objXml) Then FuncBRS_sUpdInstrType(strUnqID, CStr(objXml), "")
             Return FnResult(If(objCon.FnExecNonQuery(strUnqID, "UPDATE INT_tTDSVendorMst SET Approve = 'Y'" & KEY, "@BrID", strBrID, "@VendorID", strVendorID) > 0, "-1", "0"))
         End Function
 

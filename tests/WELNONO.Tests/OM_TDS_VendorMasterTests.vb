@@ -61,13 +61,15 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
-    Public Sub ModifyUnderApprovalUpdatesThePendingEntry()
+    Public Sub ModifyUnderApprovalUpdatesThePendingEntryWhichTheApprovalStores()
         TestDb.Fresh()
         TestDb.RequireApproval("M1")
         Save("NC", "U1", Vendor("V1"))
         Assert.Equal("P001", TestDb.MsgIds(Save("MC", "U1", Vendor("V1", "Initech"))(1)))
         Assert.Contains("Initech", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
         Assert.Equal("Acme", CStr(TestDb.Query("SELECT VendorName FROM INT_tTDSVendorMst").Rows(0)(0)))
+        Assert.Equal("P003", TestDb.MsgIds(Save("A", "U2", Vendor("V1", "Acme", QueueId()))(1)))
+        Assert.Equal("Initech|Y", String.Join("|", TestDb.Query("SELECT VendorName, Approve FROM INT_tTDSVendorMst").Rows(0).ItemArray))
     End Sub
 
     <Fact>
