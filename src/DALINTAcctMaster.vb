@@ -48,29 +48,32 @@ Public Class DALINTAcctMaster
         Return New String() {"-1", objTDll.FnDSToXML(ds)}
     End Function
 
-    ''' <summary>Stores the account of the reply XML (with its approval columns).</summary>
+    ''' <summary>Stores the account of the reply XML (with its approval columns); its messages then end with P006.</summary>
     Public Function FuncInsIntAcctsMst(ByVal strXml As String, ByVal AllowOverride As Boolean) As String()
         Dim dt As DataTable = objTDll.FnXMLToDS(strXml, "").Tables("INT_tAcctMst")
-        Return Done(objDA.FnInsertTable(UnqID(strXml), "INT_tAcctMst", dt), dt)
+        Return Done(objDA.FnInsertTable(UnqID(strXml), "INT_tAcctMst", dt), dt, strXml, "P006")
     End Function
 
-    ''' <summary>Writes the reply XML's account over the stored one, keeping the replaced row in the history.</summary>
+    ''' <summary>
+    ''' Writes the reply XML's account over the stored one, keeping the replaced row in the history. For a modify (MC)
+    ''' its messages then end with P001.
+    ''' </summary>
     Public Function FuncUpdIntAcctsMst(ByVal strXml As String, ByVal AllowOverride As Boolean) As String()
         Dim strUnqID As String = UnqID(strXml)
         Dim dt As DataTable = objTDll.FnXMLToDS(strXml, "").Tables("INT_tAcctMst")
         Dim dr As DataRow = dt.Rows(0)
         Dim dtOld As DataTable = Sel(strUnqID, "*", dr("BrID"), dr("PrdID"), dr("AcctID")).Tables(0)
         If dtOld.Rows.Count > 0 Then objDA.FnInsertTable(strUnqID, "INT_tAcctMst_H", dtOld)
-        Return Done(objDA.FnUpdateTable(strUnqID, "INT_tAcctMst", dt, "BrID", "PrdID", "AcctID"), dt)
+        Return Done(objDA.FnUpdateTable(strUnqID, "INT_tAcctMst", dt, "BrID", "PrdID", "AcctID"), dt, strXml, If(Tag(strXml, "evOprtnTag") = "MC", "P001", ""))
     End Function
 
     ''' <summary>
     ''' "-1" with the stored account (table "Table"), or for history (H) the history entry whose
-    ''' HistID is strHduID; "0" when there is none.
+    ''' HistID is strHduID, with an empty DGLHeadId for the GL head's name; "0" when there is none.
     ''' </summary>
     Public Function FuncFetchIntAcctsMst(ByVal strUnqID As String, ByVal strOprtn As String, ByVal strMnuID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strHduID As String) As String()
-        If strOprtn = "H" Then Return Rtn(objDA.FnGetDataSet(strUnqID, "SELECT * FROM INT_tAcctMst_H WHERE HistID=@H", "@H", strHduID))
-        Return Rtn(Sel(strUnqID, "*", strBrID, strPrdID, strAcctID))
+        If strOprtn = "H" Then Return Rtn(objDA.FnGetDataSet(strUnqID, "SELECT *, '' AS DGLHeadId FROM INT_tAcctMst_H WHERE HistID=@H", "@H", strHduID))
+        Return Rtn(Sel(strUnqID, "*, '' AS DGLHeadId", strBrID, strPrdID, strAcctID))
     End Function
 
     Private Function Sel(ByVal strUnqID As String, ByVal strWhat As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object) As DataSet
@@ -86,14 +89,20 @@ Public Class DALINTAcctMaster
         Return New String() {"-1", objTDll.FnDSToXML(ds)}
     End Function
 
-    Private Shared Function Done(ByVal intRows As Integer, ByVal dt As DataTable) As String()
+    ''' <summary>The result of a write: the messages of the XML, with strMsgID added when a row was written.</summary>
+    Private Function Done(ByVal intRows As Integer, ByVal dt As DataTable, ByVal strXml As String, ByVal strMsgID As String) As String()
         Dim dr As DataRow = dt.Rows(0)
-        Return New String() {IIf(intRows > 0, "-1", "0"), "", dr("BrID") & "|" & dr("PrdID") & "|" & dr("AcctID")}
+        Dim strMsg As String = Tag(strXml, "MESSAGES")
+        If intRows > 0 And strMsgID <> "" Then strMsg = New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncAppendMessage(strMsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, Tag(strXml, "evUsrBrwLang"), "MSG"), "")
+        Return New String() {IIf(intRows > 0, "-1", "0"), strMsg, dr("BrID") & "|" & dr("PrdID") & "|" & dr("AcctID")}
     End Function
 
     ''' <summary>The connection id the screen works under, from the session values of its XML (user, menu and time, as the screen joins them).</summary>
     Private Shared Function UnqID(ByVal strXml As String) As String
-        Dim f As Func(Of String, String) = Function(t) WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(strXml, t)
-        Return f("evUsrId") & f("evMnuId") & f("evDateTime")
+        Return Tag(strXml, "evUsrId") & Tag(strXml, "evMnuId") & Tag(strXml, "evDateTime")
+    End Function
+
+    Private Shared Function Tag(ByVal strXml As String, ByVal strTag As String) As String
+        Return WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(strXml, strTag)
     End Function
 End Class
