@@ -40,9 +40,12 @@ Namespace DAL_INTACCTS
             Return FnSelect(strUnqID, strSlNo)
         End Function
 
-        ''' <summary>"-1" with the branch head's name (EmpLName), cadre (Desgn) and joining date (DOJ) as table "Table".</summary>
+        ''' <summary>
+        ''' "-1" with the branch head's name (EmpLName), cadre (Desgn) and joining date (DOJ) as table "Table": one row
+        ''' for a branch of GEN_tBranch, its fields empty when the branch has no head recorded.
+        ''' </summary>
         Public Function FnGetDescDelegation(ByVal strUnqID As String, ByVal strBrID As String) As String()
-            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT EmpLName, Desgn, DOJ FROM INT_tBrHead WHERE BrID = @BrID", "@BrID", strBrID)
+            Dim ds As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT IFNULL(h.EmpLName, '') AS EmpLName, IFNULL(h.Desgn, '') AS Desgn, IFNULL(h.DOJ, '') AS DOJ FROM GEN_tBranch b LEFT JOIN INT_tBrHead h ON h.BrID = b.BrID WHERE b.BrID = @BrID", "@BrID", strBrID)
             Return New String() {"-1", ds.GetXml(), ""}
         End Function
     End Class

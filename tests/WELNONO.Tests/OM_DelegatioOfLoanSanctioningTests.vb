@@ -32,6 +32,12 @@ Public Class OM_DelegatioOfLoanSanctioningTests
     End Sub
 
     <Fact>
+    Public Sub BranchEvent_BranchWithoutAHeadEmptiesTheHeadFields()
+        Dim arrRet() As String = Run("FnCallFrmUIEvent", Req("N", "MAKER", "1", "Old head"), "TXTBrID", "Change", False)
+        Assert.Equal("", TestDb.Field(arrRet(1), "BranchManagerName"))
+    End Sub
+
+    <Fact>
     Public Sub TaskAndTaskMember_LayOutTheMemberFieldsReadOnly()
         Dim ds As New DataSet
         ds.ReadXml(New IO.StringReader("<D><CUS_tShrAcctMst><WhetherRepatriate>No</WhetherRepatriate></CUS_tShrAcctMst><TBLOMTASK><CTLID>x</CTLID></TBLOMTASK></D>"))
