@@ -3,12 +3,9 @@ Namespace INTACCTS.DAL
     ''' Fund position of a financial year (HO_tFundPosition, keyed by SlNo): the fund allotted and its split into
     ''' education aid, medical aid and others; Approve "N" new, "Y" approved, "R" rejected.
     ''' To OM_FundPosition a write answers "-1" when it failed (the screen shows E001) and "0" when it was done.
-    ''' The account-status members are those of DAL_ChngAcctStatus.
     ''' </summary>
     Public Class DAL_FundPosition
-        Inherits DALCommon.DAL_Register
-
-        Private ReadOnly objAcct As New WELNONO.DAL_INTACCTS.DAL_ChngAcctStatus
+        Inherits DAL_AcctStatusRegister
 
         Public Sub New()
             MyBase.New("HO_tFundPosition", "SlNo")
@@ -66,18 +63,6 @@ Namespace INTACCTS.DAL
         ''' <summary>Deletes fund position SlNo: "0" done, "-1" when there is none.</summary>
         Public Function FnDeleteFundPosition(ByVal strUnqID As String, ByVal strSlNo As String, ByVal strTransferCode As String) As String()
             Return DALReply.FnDone(FnDelete(strUnqID, strSlNo) > 0, "0", "-1")
-        End Function
-
-        Public Function FnAcctStatus_Sel(ByVal strUnqID As String, ByVal strOprtn As String, ByVal strMnuID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strKeyID As String) As String()
-            Return objAcct.FnAcctStatus_Sel(strUnqID, strOprtn, strMnuID, strBrID, strPrdID, strAcctID, strKeyID)
-        End Function
-
-        Public Function FnChngAcctStatus_UPD(ByVal strXml As String, ByVal AllowOverride As Boolean) As String()
-            Return objAcct.FnChngAcctStatus_UPD(strXml, AllowOverride)
-        End Function
-
-        Public Function FnGetDescFld(ByVal strUnqID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strOther As String) As String()
-            Return objAcct.FnGetDescFld(strUnqID, strBrID, strPrdID, strOther)
         End Function
     End Class
 End Namespace
