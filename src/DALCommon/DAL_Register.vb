@@ -22,12 +22,20 @@ Namespace DALCommon
         ''' (a register that numbers its records) the first row's key is then taken from that sequence.
         ''' </summary>
         Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
-            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
             Try
-                objCon.FnInsertTable(strUnqID, strTable, dt)
+                Return FnAdd(strUnqID, strXml, strSeqPurpose, strSeqLoc)
             Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
                 Return FnResult("0")
             End Try
+        End Function
+
+        ''' <summary>
+        ''' As FnInsert for a screen that reads no answer of its insert: a key taken already fails the insert
+        ''' (SqliteException) as the database reports it, and nothing is added.
+        ''' </summary>
+        Protected Function FnAdd(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
+            Dim dt As DataTable = objTDll.FnXMLToDS(strXml).Tables(0)
+            objCon.FnInsertTable(strUnqID, strTable, dt)
             If strSeqPurpose <> "" Then DAL_SeqNo.FnTakeNo(strUnqID, strSeqPurpose, strSeqLoc, dt.Rows(0)(strKeyCol).ToString())
             Return FnResult("-1")
         End Function
@@ -51,9 +59,12 @@ Namespace DALCommon
             Return FnSelect(strUnqID, strKey)(0)
         End Function
 
-        ''' <summary>Sets Approve of the entry of the key; the number of entries changed.</summary>
+        ''' <summary>
+        ''' Sets Approve of the entry of the key; the number of entries changed. An approval ("Y") leaves a rejected
+        ''' entry as it is: what waits for approval is a new entry or a modified one.
+        ''' </summary>
         Protected Function FnSetApprove(ByVal strUnqID As String, ByVal strKey As String, ByVal strApprove As String) As Integer
-            Return objCon.FnExecNonQuery(strUnqID, "UPDATE " & strTable & " SET Approve = @Approve WHERE " & strKeyCol & " = @Key", "@Approve", strApprove, "@Key", strKey)
+            Return objCon.FnExecNonQuery(strUnqID, "UPDATE " & strTable & " SET Approve = @Approve WHERE " & strKeyCol & " = @Key AND (@Approve <> 'Y' OR IFNULL(Approve, 'N') <> 'R')", "@Approve", strApprove, "@Key", strKey)
         End Function
 
         ''' <summary>Deletes the entry of the key; the number of entries deleted.</summary>
