@@ -4,14 +4,17 @@ Imports TTDataAccess.FRW.TTDataAccess
 ''' Posts a screen's transaction group to the instruction ledger (INT_tInstLdgr, amounts in INT_tInstLdgrDtl):
 ''' one ledger row for each row of the business XML (TBLCONTROL.BOXML), one amount for each GL head of the
 ''' operation filled in that row. A group is keyed by operating branch, business date and group id (InsGrpID).
-''' Results are five strings: (0) "-1" done or "0" refused, (1) the group id (or, refused, "0" or the messages),
+''' Results are five strings: (0) "-1" done or "0" refused, (1) the group id (or, refused, the messages; a delete gives the message id),
 ''' (2) the voucher number made on approval ("0" for none), (3) unused, (4) messages to show with success.
+''' A group is posted pending; on a menu that needs no approval (see TTUnAuthorized.FnChkApprv) it is posted approved
+''' with its voucher number, as FnApproveInstLdgrEntry approves a pending one.
 ''' </summary>
 Public Class clsInstLdgrPosting
 
     Private ReadOnly objCon As New DAComCon
     Private ReadOnly objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Private ReadOnly objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Private ReadOnly objQueue As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
 
     Public Property ScrXmlCaption As String
 
@@ -23,32 +26,53 @@ Public Class clsInstLdgrPosting
 
     Private Const GROUP_KEY As String = "OprBrID = @OprBrID AND BusnDt = @BusnDt AND InsGrpID = @InsGrpID"
 
-    ''' <summary>Posts the group as a new one (a new group id unless the header brings one); status pending.</summary>
+    ''' <summary>Posts the group as a new one (a new group id unless the header brings one).</summary>
     Public Function FnInsertInstLdgrEntry(ByVal strUnqID As String, ByVal strXml As String, ByVal strType As String, ByVal strExtra As String, ByVal AllowOverride As Boolean, ByVal intMode As Integer) As String()
         Return FnPost(strUnqID, strXml, strType, False)
     End Function
 
-    ''' <summary>Replaces the pending group of the header's group id; "0","0" when no such group is pending.</summary>
+    ''' <summary>Replaces the pending group of the header's group id; "0" with the message V017 when no such group is pending.</summary>
     Public Function FnUpdateInstLdgrEntry(ByVal strUnqID As String, ByVal strXml As String, ByVal strType As String, ByVal strExtra As String, ByVal AllowOverride As Boolean, ByVal intMode As Integer) As String()
         Return FnPost(strUnqID, strXml, strType, True)
     End Function
 
-    ''' <summary>Approves the pending group of the header's group id and gives it the branch's next voucher number (FASTxnID), returned in (2).</summary>
+    ''' <summary>
+    ''' Approves the pending group of the header's group id and gives it the branch's next voucher number (FASTxnID),
+    ''' returned in (2); "0" with the message V017 when no such group is pending.
+    ''' </summary>
     Public Function FnApproveInstLdgrEntry(ByVal strUnqID As String, ByVal strXml As String, ByVal strType As String, ByVal strExtra As String, ByVal AllowOverride As Boolean, ByVal intMode As Integer) As String()
         Dim objKey As GroupKey = FnGroupKey(strXml)
-        Dim strVchNo As String = CStr(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(CAST(FASTxnID AS INTEGER)), 0) + 1 FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND Status = 'A'", FnKeyParams(objKey)))
-        Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INT_tInstLdgr SET Status = 'A', SendToEdit = 'N', FASTxnID = @Vch, LstModBy = @User, LstModDt = @Dt WHERE Status = 'U' AND " & GROUP_KEY,
-            FnKeyParams(objKey, "@Vch", strVchNo, "@User", objKey.User, "@Dt", objKey.LogDt))
-        If intRows = 0 Then Return FnResult("0", "0")
+        Dim strVchNo As String = FnApprove(strUnqID, objKey)
+        If strVchNo Is Nothing Then Return FnRefused("V017")
         Return New String() {"-1", CStr(objKey.InsGrpID), strVchNo, "", ""}
     End Function
 
-    ''' <summary>Deletes the pending group: "-1", or "0" with the message id V017 when no such group is pending.</summary>
+    ''' <summary>
+    ''' Deletes the pending group, with strFlag "Y" also its entry in the approval queue: "-1", or "0" with the message
+    ''' id V017 when no such group is pending.
+    ''' </summary>
     Public Function FnDeleteInstLdgrEntry(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strBusnDt As String, ByVal intInsGrp As Integer, ByVal strType As String, ByVal strFlag As String) As String()
         Dim objKey As New GroupKey With {.OprBrID = strOprBrID, .BusnDt = FnDt(strBusnDt), .InsGrpID = intInsGrp}
+        If strFlag = "Y" Then FnUnqueue(strUnqID, strOprBrID, strBusnDt, intInsGrp)
         objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgrDtl WHERE " & GROUP_KEY & " AND EXISTS (SELECT 1 FROM INT_tInstLdgr l WHERE l.Status = 'U' AND l.OprBrID = @OprBrID AND l.BusnDt = @BusnDt AND l.InsGrpID = @InsGrpID)", FnKeyParams(objKey))
         Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgr WHERE Status = 'U' AND " & GROUP_KEY, FnKeyParams(objKey))
         Return FnResult(If(intRows > 0, "-1", "0"), If(intRows > 0, "", "V017"))
+    End Function
+
+    ''' <summary>Removes the approval queue's entry of the pending group, found under the menu and operation its ledger rows keep.</summary>
+    Public Sub FnUnqueue(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strBusnDt As String, ByVal intInsGrp As Integer)
+        Dim objKey As New GroupKey With {.OprBrID = strOprBrID, .BusnDt = FnDt(strBusnDt), .InsGrpID = intInsGrp}
+        For Each dr As DataRow In objCon.FnGetDataSet(strUnqID, "SELECT DISTINCT MnuID, OprID FROM INT_tInstLdgr WHERE Status = 'U' AND " & GROUP_KEY, FnKeyParams(objKey)).Tables(0).Rows
+            objQueue.FnDeleteUnAuth(strUnqID, Convert.ToString(dr("MnuID")), WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized.FnTxnQueueKey(Convert.ToString(dr("OprID")), strOprBrID, CStr(intInsGrp), objKey.BusnDt), strOprBrID)
+        Next
+    End Sub
+
+    ''' <summary>Marks the pending group approved under the branch's next voucher number, which it returns; Nothing when no such group is pending.</summary>
+    Private Function FnApprove(ByVal strUnqID As String, ByVal objKey As GroupKey) As String
+        Dim strVchNo As String = CStr(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(CAST(FASTxnID AS INTEGER)), 0) + 1 FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND Status = 'A'", FnKeyParams(objKey)))
+        Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INT_tInstLdgr SET Status = 'A', SendToEdit = 'N', FASTxnID = @Vch, LstModBy = @User, LstModDt = @Dt WHERE Status = 'U' AND " & GROUP_KEY,
+            FnKeyParams(objKey, "@Vch", strVchNo, "@User", objKey.User, "@Dt", objKey.LogDt))
+        Return If(intRows = 0, Nothing, strVchNo)
     End Function
 
     Private Function FnPost(ByVal strUnqID As String, ByVal strXml As String, ByVal strType As String, ByVal blnReplace As Boolean) As String()
@@ -56,10 +80,10 @@ Public Class clsInstLdgrPosting
         Dim dsScr As DataSet = objTDll.FnXMLToDS(strXml)
         Dim dsBsns As DataSet = objTDll.FnXMLToDS(Convert.ToString(dsScr.Tables("TBLCONTROL").Rows(0)("BOXML")))
         If dsBsns.Tables.Count = 0 OrElse dsBsns.Tables(0).Rows.Count = 0 Then
-            Return FnResult("0", objXMLMsg.FuncAppendMessage("", "V001", "VALIDATION", objTDll.FNReadResource("V001", "", "MSG")))
+            Return FnRefused("V001")
         End If
         If blnReplace Then
-            If objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgr WHERE Status = 'U' AND " & GROUP_KEY, FnKeyParams(objKey)) = 0 Then Return FnResult("0", "0")
+            If objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgr WHERE Status = 'U' AND " & GROUP_KEY, FnKeyParams(objKey)) = 0 Then Return FnRefused("V017")
             objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgrDtl WHERE " & GROUP_KEY, FnKeyParams(objKey))
         ElseIf objKey.InsGrpID <= 0 Then
             objKey.InsGrpID = CInt(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(InsGrpID), 0) + 1 FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND BusnDt = @BusnDt", FnKeyParams(objKey)))
@@ -90,7 +114,9 @@ Public Class clsInstLdgrPosting
         Next
         objCon.FnInsertTable(strUnqID, "INT_tInstLdgr", dtLdgr)
         objCon.FnInsertTable(strUnqID, "INT_tInstLdgrDtl", dtAmt)
-        Return New String() {"-1", CStr(objKey.InsGrpID), "0", "", ""}
+        Dim strVchNo As String = "0"
+        If objQueue.FnChkApprv(strUnqID, objKey.MnuID)(0) = "0" Then strVchNo = FnApprove(strUnqID, objKey)
+        Return New String() {"-1", CStr(objKey.InsGrpID), strVchNo, "", ""}
     End Function
 
     ''' <summary>A ledger row from a grid row, each column under its ledger name.</summary>
@@ -138,6 +164,11 @@ Public Class clsInstLdgrPosting
 
     Private Shared Function FnResult(ByVal strStatus As String, ByVal strDetail As String) As String()
         Return New String() {strStatus, strDetail, "0", "", ""}
+    End Function
+
+    ''' <summary>"0" with the message of that id, in the form the screens show.</summary>
+    Private Function FnRefused(ByVal strMsgID As String) As String()
+        Return FnResult("0", objXMLMsg.FuncAppendMessage("", strMsgID, "VALIDATION", objTDll.FNReadResource(strMsgID, "", "MSG")))
     End Function
 
     ''' <summary>A business date as the ledger keeps it (yyyy-MM-dd), from the forms the screens send (yyyy-MM-dd, dd-MM-yyyy, ...).</summary>

@@ -76,9 +76,13 @@ Namespace DAL_Loans
             Return Func_INT_sInstLdgr_RJT(strUnqID, strOprBrID, intInsGrp, strBusnDt, AllowOverride)
         End Function
 
-        ''' <summary>Deletes the pending group with its history copy (the challan printed for it): "-1", or "0" with V017 when no such group is pending.</summary>
+        ''' <summary>
+        ''' Deletes the pending group with its history copy (the challan printed for it) and its entry in the approval queue:
+        ''' "-1", or "0" with V017 when no such group is pending.
+        ''' </summary>
         Public Function Fn_SAM_sIDHInstLdgr_ChalPrinDEL(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrp As Integer, ByVal strBusnDt As String) As String()
             Const WHERE_KEY As String = " WHERE OprBrID = @OprBrID AND BusnDt = @BusnDt AND InsGrpID = @InsGrpID"
+            Call New clsInstLdgrPosting().FnUnqueue(strUnqID, strOprBrID, strBusnDt, intInsGrp)
             Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "DELETE FROM INT_tInstLdgr" & WHERE_KEY & " AND Status = 'U'", FnKey(strOprBrID, intInsGrp, strBusnDt))
             If intRows = 0 Then Return New String() {"0", "V017", ""}
             For Each strTable As String In {"INT_tInstLdgrDtl", "INT_tInstLdgr_H", "INT_tInstLdgrDtl_H"}

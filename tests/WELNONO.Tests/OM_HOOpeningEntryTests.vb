@@ -79,6 +79,13 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub Modify_GroupNotPendingIsRefusedWithItsMessage()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("MC", "MAKER", 9), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Approve_ByAnotherUserApprovesTheGroup()
         TestDb.RequireApproval("LM30")
         Save()
@@ -114,7 +121,7 @@ Public Class OM_HOOpeningEntryTests
         Save()
         Dim arrRet() As String = New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))
         Assert.Equal("P002", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count + TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
         Assert.Equal("V017", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))(1)))
     End Sub
 
@@ -138,6 +145,13 @@ Public Class OM_HOOpeningEntryTests
         Assert.Equal("1", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/InsGrpID"))
         Assert.Equal("L100", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/AcctID"))
         Assert.Contains("50000", TestDb.Field(arrRet(1), "BOXML"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveWithoutApproval_PostsTheGroupApprovedWithItsVoucher()
+        Assert.Equal("P020,P023", TestDb.MsgIds(Save()(1)))
+        Assert.Equal({"A", "1"}, TestDb.Query("SELECT Status, FASTxnID FROM INT_tInstLdgr").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>
@@ -212,15 +226,16 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
-    Public Sub DeleteChallanEntry_RemovesTheGroupAndItsHistory()
+    Public Sub DeleteChallanEntry_RemovesTheGroupAndItsQueueEntry()
+        TestDb.RequireApproval("LM30")
         Save(, "LS85")
-        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tInstLdgr_H").Rows.Count)
         Assert.Equal("P002", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1, "1", "LS85"))(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr UNION ALL SELECT * FROM INT_tInstLdgr_H").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count + TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub PrintChallan_PostsTheGroupAndGivesTheChallanAddress()
+        TestDb.RequireApproval("LM30")
         TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParamSection, ParamValue) VALUES ('CHP', 1, 'Copies', 'V', '2')")
         TestDb.Execute("INSERT INTO GEN_tRptParam (RptCode, ParamOrder, ParameterName, ParameterField, ParamSection) VALUES ('CHP', 2, 'Menu', 'evMnuId', 'H')")
         Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("P", "MAKER", 1, "50000", "LS85"), False)
