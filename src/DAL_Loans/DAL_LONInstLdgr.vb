@@ -28,8 +28,9 @@ Namespace DAL_Loans
         ''' <summary>
         ''' The group's rows as the account transaction ledger gives them (strSQLType "V" view of any status, "Y" history,
         ''' else the pending group), each with the loan fields of its account (ExpiryDt, DmdStarted, DmdStrtMnth, DmdStrtYr,
-        ''' LnAmt, IsRepayDt, ChargeID), its BRS id (BRDID), the operation's type as option type (OptnTypeID) and the
-        ''' total of its serial number (RepayAmt); the amounts (TxnAmt, RepayAmt) as numbers.
+        ''' LnAmt, IsRepayDt, ChargeID; the demand start the group keeps for its approval, when it does), its BRS id (BRDID),
+        ''' the operation's option type (OptnTypeID, as clsDALAppropriation.FnOptnTypeID gives it) and the total of its
+        ''' serial number (RepayAmt); the amounts (TxnAmt, RepayAmt) as numbers.
         ''' </summary>
         Public Function Fn_LON_sInstLdgr_SEL(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strMnuID As String, ByVal strOprID As String, ByVal strBusnDt As String,
                                              ByVal intInsGrp As Integer, ByVal strSQLType As String, ByVal strJVNo As String, ByVal strIDHFetch As String) As String()
@@ -49,12 +50,12 @@ Namespace DAL_Loans
             Next
             dt.Columns.Remove("TxnAmtText")
             For Each dr As DataRow In dt.Rows
-                Dim drLoan As DataRow = FnLoan(strUnqID, dr("BrID"), dr("PrdID"), dr("AcctID"))
+                Dim drLoan As DataRow = FnLoan(strUnqID, dr("BrID"), dr("PrdID"), dr("AcctID"), strOprBrID, intInsGrp)
                 For Each strCol As String In arrLoan
                     dr(strCol) = If(drLoan Is Nothing, "", drLoan(strCol))
                 Next
                 dr("BRDID") = dr("BRSID")
-                dr("OptnTypeID") = FnOprtnType(strUnqID, dr("OprID"))
+                dr("OptnTypeID") = New DALAppropriation.clsDALAppropriation().FnOptnTypeID(strUnqID, dr("OprID"))
                 dr("RepayAmt") = dt.Rows.Cast(Of DataRow)().Where(Function(r) r("InsGrpSlNo") = dr("InsGrpSlNo")).Sum(Function(r) CDbl(r("TxnAmt")))
             Next
             Return New String() {"-1", FnXml(ds), ""}
@@ -286,15 +287,16 @@ Namespace DAL_Loans
             Return FnRows(objCon.FnGetDataSet(strUnqID, "SELECT " & strCols & " FROM LON_tInstEnt" & LOAN_KEY, FnLoanKey(strBrID, strPrdID, strAcctID)))
         End Function
 
-        ''' <summary>The loan row of the account, Nothing when it is no loan account.</summary>
-        Private Function FnLoan(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object) As DataRow
-            Dim dt As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT COALESCE(ExpiryDt, '') AS ExpiryDt, DmdStarted, COALESCE(DmdStrtMnth, '') AS DmdStrtMnth, COALESCE(DmdStrtYr, '') AS DmdStrtYr, " &
-                "LnAmt, IsRepayDt, COALESCE(ChargeID, '') AS ChargeID FROM LON_tInstEnt" & LOAN_KEY, FnLoanKey(strBrID, strPrdID, strAcctID)).Tables(0)
+        ''' <summary>
+        ''' The loan row of the account, Nothing when it is no loan account; its demand start (DmdStarted, DmdStrtMnth,
+        ''' DmdStrtYr, ExpiryDt when given) as the group of that branch and id keeps it for its approval, when it does.
+        ''' </summary>
+        Private Function FnLoan(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprBrID As String, ByVal intInsGrp As Integer) As DataRow
+            Dim dt As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT COALESCE(NULLIF(d.ExpiryDt, ''), l.ExpiryDt, '') AS ExpiryDt, COALESCE(d.DmdStarted, l.DmdStarted) AS DmdStarted, " &
+                "COALESCE(d.DmdStrtMnth, l.DmdStrtMnth, '') AS DmdStrtMnth, COALESCE(d.DmdStrtYr, l.DmdStrtYr, '') AS DmdStrtYr, l.LnAmt, l.IsRepayDt, COALESCE(l.ChargeID, '') AS ChargeID FROM LON_tInstEnt l " &
+                "LEFT JOIN LON_tDmdDetl d ON d.OprBrID = @OprBrID AND d.InsGrpID = @InsGrpID AND d.BrID = l.BrID AND d.PrdID = l.PrdID AND d.AcctID = l.AcctID " &
+                "WHERE l.BrID = @BrID AND l.PrdID = @PrdID AND l.AcctID = @AcctID", FnLoanKey(strBrID, strPrdID, strAcctID, "@OprBrID", strOprBrID, "@InsGrpID", intInsGrp)).Tables(0)
             Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
-        End Function
-
-        Private Function FnOprtnType(ByVal strUnqID As String, ByVal strOprID As Object) As String
-            Return Convert.ToString(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(OprtnType, '') FROM SAM_tOprtn WHERE OprID = @OprID", "@OprID", Convert.ToString(strOprID)))
         End Function
 
         Private Shared Function FnLoanKey(ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal ParamArray arrMore() As Object) As Object()

@@ -1,5 +1,6 @@
 -- Tables of the instruction ledger posting shared by the transaction screens (branches and internal accounts are
--- in GEN_Tables.sql): product types, operations and their GL heads, the ledger with its amounts and its history, report parameters.
+-- in GEN_Tables.sql): product types, operations (with the option type, a number, their amounts are appropriated
+-- to: OptnTypeID, 0 for none) and their GL heads, the ledger with its amounts and its history, report parameters.
 CREATE TABLE IF NOT EXISTS SAM_tPrdt (
     PrdID TEXT PRIMARY KEY,
     PrdName TEXT,
@@ -12,7 +13,8 @@ CREATE TABLE IF NOT EXISTS SAM_tOprtn (
     OprtnName TEXT,
     PrdID TEXT,
     ShowApprop TEXT NOT NULL DEFAULT 'N',
-    OprtnType TEXT
+    OprtnType TEXT,
+    OptnTypeID INTEGER NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS SAM_tMnuOprtn (

@@ -148,6 +148,17 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub ViewAndApproval_CarryTheMakersDemandStart()
+        TestDb.RequireApproval("LM30")
+        Dim strMore As String = "<DmdStarted>Y</DmdStarted><DmdStrtMnth>5</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr>"
+        Call New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", strMore), False)
+        Dim strView As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("V", "CHECKER", 1, "0", "LS42"))(1)
+        Assert.Equal({"Y", "5", "2027"}, {"DmdStarted", "DmdStrtMnth", "DmdStrtYr"}.Select(Function(c) TestDb.Field(strView, "LON_tInstEnt/" & c)).ToArray())
+        Assert.Equal("P003,P042", TestDb.MsgIds(New OM_HOOpeningEntry().FnSetToDB(strView.Replace(">V</evOprtnTag>", ">A</evOprtnTag>"), False)(1)))
+        Assert.Equal({"Y", "5"}, TestDb.Query("SELECT DmdStarted, DmdStrtMnth FROM LON_tInstEnt").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub SaveWithoutApproval_PostsTheGroupApprovedWithItsVoucher()
         Assert.Equal("P020,P023", TestDb.MsgIds(Save()(1)))
         Assert.Equal({"A", "1"}, TestDb.Query("SELECT Status, FASTxnID FROM INT_tInstLdgr").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
@@ -191,7 +202,8 @@ Public Class OM_HOOpeningEntryTests
     Public Sub View_AddsTheOperationsChargesToWhatIsDue()
         TestDb.RequireApproval("LM30")
         TestDb.Execute("UPDATE LON_tInstEnt SET LnAmt = 100000, FirstDisbDt = '2025-06-14'")
-        TestDb.Execute("INSERT INTO SAM_tPrdChrg (PrdID, PrdChrgID, ChrgRate, OptnTypeID) VALUES ('LP1', 'PC1', 2, 'Disbursement')")
+        TestDb.Execute("UPDATE SAM_tOprtn SET OptnTypeID = 2")
+        TestDb.Execute("INSERT INTO SAM_tPrdChrg (PrdID, PrdChrgID, ChrgRate, OptnTypeID) VALUES ('LP1', 'PC1', 2, '2')")
         TestDb.Execute("INSERT INTO LON_tOprChrg (OprID, SetlmntID, PrdChrgID) VALUES ('OP1', 'CSH', 'PC1')")
         Save()
         Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("M", "MAKER", 1))

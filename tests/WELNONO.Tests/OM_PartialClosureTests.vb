@@ -130,6 +130,14 @@ Public Class OM_PartialClosureTests
     End Sub
 
     <Fact>
+    Public Sub AccountEvent_ClosureGivesTheOperationsOptionType()
+        TestDb.Execute("UPDATE SAM_tOprtn SET OprtnType = 'Closure', OptnTypeID = 2")
+        Dim arrRet() As String = New OM_PartialClosure().FnCallFrmUIEvent(Req("N", "MAKER"), "TXTAcctID", "Change")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains("OptnTypeID=""2""", TestDb.Field(arrRet(1), "ActualApp"))
+    End Sub
+
+    <Fact>
     Public Sub AccountEvent_LoanWithoutDemandsHidesTheRepaymentAmount()
         TestDb.Execute("UPDATE LON_tInstEnt SET DmdFrq = 'N'")
         Dim arrRet() As String = New OM_PartialClosure().FnCallFrmUIEvent(Req("N", "MAKER"), "TXTAcctID", "Change")
