@@ -91,8 +91,8 @@ Partial Public Class OM_HOOpeningEntry
                         ' then from CurrPendingAmt. If it exceeds a bucket, that bucket is set to
                         ' 0. Example: OptnAmt 60, Prev 100, Curr 80 gives Prev 40, Curr 80 and
                         ' PendAmt 120.
-                        deletedValue = Math.Round(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt"), 2)
-                        dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt"), 2)
+                        deletedValue = Math.Round(CDbl(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt")), 2)
+                        dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(CDbl(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt")), 2)
                         If deletedValue <= Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) Then
                             dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) - deletedValue
                             deletedValue = 0.0

@@ -295,6 +295,13 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub ChallanRepayAmountEvent_ReckonsTheAppropriationTheAccountEventGave()
+        Dim strApp As String = TestDb.Field(New OM_HOOpeningEntry().FnCallFrmUIEvent(Req("N", "MAKER", 0, "5000", "LS85"), "TXTAcctID", "Change")(1), "ActualApp")
+        Dim strReq As String = Req("N", "MAKER", 0, "5000", "LS85").Replace("<ActualApp></ActualApp>", "<ActualApp>" & Security.SecurityElement.Escape(strApp) & "</ActualApp>")
+        Assert.Equal("-1", New OM_HOOpeningEntry().FnCallFrmUIEvent(strReq, "TTNRepayAmt", "Change")(0))
+    End Sub
+
+    <Fact>
     Public Sub TaskGroup_AppendsARowWhenAsked()
         Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
         Call New OM_HOOpeningEntry().FnTaskGroup(ds, "TTNRepayAmt", "N"c, "N"c, , "Y"c, , "", True)
