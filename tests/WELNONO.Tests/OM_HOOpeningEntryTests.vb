@@ -79,6 +79,13 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub Modify_GroupNotPendingIsRefusedWithItsMessage()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("MC", "MAKER", 9), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Approve_ByAnotherUserApprovesTheGroup()
         TestDb.RequireApproval("LM30")
         Save()
@@ -114,7 +121,7 @@ Public Class OM_HOOpeningEntryTests
         Save()
         Dim arrRet() As String = New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))
         Assert.Equal("P002", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count + TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
         Assert.Equal("V017", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1))(1)))
     End Sub
 
@@ -138,6 +145,24 @@ Public Class OM_HOOpeningEntryTests
         Assert.Equal("1", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/InsGrpID"))
         Assert.Equal("L100", TestDb.Field(arrRet(1), "LON_tInstLdgrHdr/AcctID"))
         Assert.Contains("50000", TestDb.Field(arrRet(1), "BOXML"))
+    End Sub
+
+    <Fact>
+    Public Sub ViewAndApproval_CarryTheMakersDemandStart()
+        TestDb.RequireApproval("LM30")
+        Dim strMore As String = "<DmdStarted>Y</DmdStarted><DmdStrtMnth>5</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr>"
+        Call New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", strMore), False)
+        Dim strView As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("V", "CHECKER", 1, "0", "LS42"))(1)
+        Assert.Equal({"Y", "5", "2027"}, {"DmdStarted", "DmdStrtMnth", "DmdStrtYr"}.Select(Function(c) TestDb.Field(strView, "LON_tInstEnt/" & c)).ToArray())
+        Assert.Equal("P003,P042", TestDb.MsgIds(New OM_HOOpeningEntry().FnSetToDB(strView.Replace(">V</evOprtnTag>", ">A</evOprtnTag>"), False)(1)))
+        Assert.Equal({"Y", "5"}, TestDb.Query("SELECT DmdStarted, DmdStrtMnth FROM LON_tInstEnt").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SaveWithoutApproval_PostsTheGroupApprovedWithItsVoucher()
+        Assert.Equal("P020,P023", TestDb.MsgIds(Save()(1)))
+        Assert.Equal({"A", "1"}, TestDb.Query("SELECT Status, FASTxnID FROM INT_tInstLdgr").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>
@@ -177,7 +202,8 @@ Public Class OM_HOOpeningEntryTests
     Public Sub View_AddsTheOperationsChargesToWhatIsDue()
         TestDb.RequireApproval("LM30")
         TestDb.Execute("UPDATE LON_tInstEnt SET LnAmt = 100000, FirstDisbDt = '2025-06-14'")
-        TestDb.Execute("INSERT INTO SAM_tPrdChrg (PrdID, PrdChrgID, ChrgRate, OptnTypeID) VALUES ('LP1', 'PC1', 2, 'Disbursement')")
+        TestDb.Execute("UPDATE SAM_tOprtn SET OptnTypeID = 2")
+        TestDb.Execute("INSERT INTO SAM_tPrdChrg (PrdID, PrdChrgID, ChrgRate, OptnTypeID) VALUES ('LP1', 'PC1', 2, '2')")
         TestDb.Execute("INSERT INTO LON_tOprChrg (OprID, SetlmntID, PrdChrgID) VALUES ('OP1', 'CSH', 'PC1')")
         Save()
         Dim arrRet() As String = New OM_HOOpeningEntry().FnFetchFrmDB(Req("M", "MAKER", 1))
@@ -212,15 +238,16 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
-    Public Sub DeleteChallanEntry_RemovesTheGroupAndItsHistory()
+    Public Sub DeleteChallanEntry_RemovesTheGroupAndItsQueueEntry()
+        TestDb.RequireApproval("LM30")
         Save(, "LS85")
-        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tInstLdgr_H").Rows.Count)
         Assert.Equal("P002", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1, "1", "LS85"))(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr UNION ALL SELECT * FROM INT_tInstLdgr_H").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tInstLdgr").Rows.Count + TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub PrintChallan_PostsTheGroupAndGivesTheChallanAddress()
+        TestDb.RequireApproval("LM30")
         Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("P", "MAKER", 1, "50000", "LS85"), False)
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("P020,P023", TestDb.MsgIds(arrRet(1)))
@@ -264,6 +291,13 @@ Public Class OM_HOOpeningEntryTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("Y", TestDb.Field(arrRet(1), "TBLOMTASK/CLEARCTL"))
+    End Sub
+
+    <Fact>
+    Public Sub ChallanRepayAmountEvent_ReckonsTheAppropriationTheAccountEventGave()
+        Dim strApp As String = TestDb.Field(New OM_HOOpeningEntry().FnCallFrmUIEvent(Req("N", "MAKER", 0, "5000", "LS85"), "TXTAcctID", "Change")(1), "ActualApp")
+        Dim strReq As String = Req("N", "MAKER", 0, "5000", "LS85").Replace("<ActualApp></ActualApp>", "<ActualApp>" & Security.SecurityElement.Escape(strApp) & "</ActualApp>")
+        Assert.Equal("-1", New OM_HOOpeningEntry().FnCallFrmUIEvent(strReq, "TTNRepayAmt", "Change")(0))
     End Sub
 
     <Fact>
