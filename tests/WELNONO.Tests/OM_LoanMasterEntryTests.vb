@@ -99,6 +99,14 @@ Public Class OM_LoanMasterEntryTests
     End Sub
 
     <Fact>
+    Public Sub ModifyFetchOfAnUnknownLoanIsRefusedV017()
+        TestDb.Fresh()
+        Dim arrRet() As String = Fetch("M", Loan("L9"))
+        Assert.Equal("1", arrRet(0))
+        Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewFetchLoadsTheStoredLoanAndRefusesAnUnknownOne()
         TestDb.Fresh()
         Save("NC", "MAKER", Loan("L1"))
@@ -164,6 +172,14 @@ Public Class OM_LoanMasterEntryTests
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO HO_tLoanType (LonType, LonTypeDesc) VALUES ('VL', 'VEHICLE LOAN')")
         Assert.Equal("VEHICLE LOAN", TestDb.Field(New OM_LoanMasterEntry().FnRtnListItem("LoanType", TestDb.Request("N", "MAKER", Loan(""))), "LonTypeDesc"))
+    End Sub
+
+    <Fact>
+    Public Sub ChargeListGivesTheChargesOfTheProduct()
+        TestDb.Fresh()
+        TestDb.Execute("INSERT INTO GEN_tPrdCharge (PrdID, ChargeID, ChargeDesc) VALUES ('SH', 'C1', 'Processing'), ('Manual', 'C9', 'Manual charge')")
+        Dim strList As String = New OM_LoanMasterEntry().FnRtnListItem("LCharge", TestDb.Request("N", "MAKER", Loan("") & "<CUS_tShrAcctMst><PrdID>SH</PrdID></CUS_tShrAcctMst>"))
+        Assert.Equal("C1", TestDb.Field(strList, "ChargeID"))
     End Sub
 
     Private Shared Function UIEvent(ByVal strTables As String, Optional ByVal strCtrl As String = "BTNInterestRate") As String()

@@ -649,7 +649,7 @@ Public Class OM_LoanMasterEntry
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strlang, "MSG"), "")
                             StrRet(0) = "1"
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
-                            Return strLclRet
+                            Return StrRet
                         Else
                             strLclRet(0) = "-1"
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -909,7 +909,7 @@ Public Class OM_LoanMasterEntry
                         If IsDBNull(ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")) = True Then
                             strPrdId(1) = "Manual"
                         Else
-                            strPrdId = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                            strPrdId(1) = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                         End If
 
                     Else
@@ -917,7 +917,7 @@ Public Class OM_LoanMasterEntry
                     End If
                 End If
                 Coln.Add("@P_PrdID")
-                ColnDBParaName.Add(strPrdId)
+                ColnDBParaName.Add(strPrdId(1))
             End If
 
             ObjWELNONO.FuncInitComp()
