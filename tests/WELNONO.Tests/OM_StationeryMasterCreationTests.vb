@@ -49,12 +49,14 @@ Public Class OM_StationeryMasterCreationTests
     End Sub
 
     <Fact>
-    Public Sub ModifyUnderApprovalWithNothingPendingIsRefused()
+    Public Sub ModifyUnderApprovalOfAnApprovedItemChangesItAndQueuesIt()
         TestDb.Fresh()
         TestDb.RequireApproval("M1")
-        Dim arrRet() As String = Save("MC", "U1", Item("C1"))
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("Err001", TestDb.MsgIds(arrRet(1)))
+        Save("NC", "U1", Item("C1"))
+        Save("A", "U2", Item("C1"))
+        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "U1", Item("C1", "Register"))(1)))
+        Assert.Equal("Register", CStr(TestDb.Query("SELECT ItemName FROM INT_tStatMstCreation").Rows(0)(0)))
+        Assert.Contains("Register", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
     End Sub
 
     <Fact>

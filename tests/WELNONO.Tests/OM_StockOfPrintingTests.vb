@@ -49,12 +49,14 @@ Public Class OM_StockOfPrintingTests
     End Sub
 
     <Fact>
-    Public Sub ModifyUnderApprovalWithNothingPendingIsRefused()
+    Public Sub ModifyUnderApprovalOfAnApprovedStockChangesItAndQueuesIt()
         TestDb.Fresh()
         TestDb.RequireApproval("M1")
-        Dim arrRet() As String = Save("MC", "U1", Stock("C1"))
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("Err001", TestDb.MsgIds(arrRet(1)))
+        Save("NC", "U1", Stock("C1"))
+        Save("A", "U2", Stock("C1"))
+        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "U1", Stock("C1", "750"))(1)))
+        Assert.Equal("750", CStr(TestDb.Query("SELECT NoOfItem FROM INT_tStockOfPrinting").Rows(0)(0)))
+        Assert.Contains("750", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows(0)(0)))
     End Sub
 
     <Fact>

@@ -202,7 +202,7 @@ Namespace INTACCTS.OM
                         strscreenxml = objTDll.FnDSToXML(ds)
                         StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, OprBrID)    ''''Used for Rejection.
 
-                        If StrRet(0) = "-1" Then
+                        If StrRet(0) = "0" Then
                             Dim updstatus As String = "Y"
                             Dim mkr_appr As String = "Y"
                             StrLclRet = objdal.FuncupdInsMasterDetails(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, updstatus, mkr_appr)

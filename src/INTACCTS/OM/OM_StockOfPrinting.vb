@@ -184,7 +184,7 @@ Partial Public Class OM_StockOfPrinting
                 Else
                     strscreenxml = objTDll.FnDSToXML(ds)
                     StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, OprBrID)
-                    If StrRet(0) = "-1" Then
+                    If StrRet(0) = "0" Then
 
                         OTSprnvlDet = "Y"
                         BRSprnvlDet = "Y"
