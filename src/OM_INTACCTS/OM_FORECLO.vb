@@ -639,6 +639,7 @@ Public Class OM_FORECLO
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("AccNo") = dsXml.Tables(0).Rows(0).Item("AccNo")
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("Nam_Of_Borrower") = dsXml.Tables(0).Rows(0).Item("Nam_Of_Borrower")
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("Amt_Sanctioned") = dsXml.Tables(0).Rows(0).Item("Amt_Sanctioned")
+                        dsRtn.Tables("CRT_tForeclosure").Rows(0)("Amt_OutStanding") = dsXml.Tables(0).Rows(0).Item("Amt_OutStanding")
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("As_On_Date") = dsXml.Tables(0).Rows(0).Item("As_On_Date")
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("Tot_OverDues") = dsXml.Tables(0).Rows(0).Item("Tot_OverDues")
                         dsRtn.Tables("CRT_tForeclosure").Rows(0)("Pri_Int_Penalty") = dsXml.Tables(0).Rows(0).Item("Pri_Int_Penalty")

@@ -434,7 +434,6 @@ Public Class OM_RephaseReg
                         dsAdd = New DataSet
                         dsAdd = objTDll.FnXMLToDS(strLclRet(1), "")
                         Dim dRow As DataRow = dsRtn.Tables("TBLCONTROL").Rows(0)
-                        ' This copy includes Rephase_Period; the copy in the V branch does not.
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("SI_No") = dsAdd.Tables("table").Rows(0)("SI_No")
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("LANo") = dsAdd.Tables("table").Rows(0)("LANo")
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Branch_Id") = dsAdd.Tables("table").Rows(0)("Branch_Id")
@@ -533,6 +532,7 @@ Public Class OM_RephaseReg
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Org_Repay_Period") = DsSel.Tables(0).Rows(0)("Org_Repay_Period")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Amt_Rephased") = DsSel.Tables(0).Rows(0)("Amt_Rephased")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Dat_Of_Rephasement") = DsSel.Tables(0).Rows(0)("Dat_Of_Rephasement")
+                            dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Rephase_Period") = DsSel.Tables(0).Rows(0)("Rephase_Period")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Rat_Of_Int_Rephase") = DsSel.Tables(0).Rows(0)("Rat_Of_Int_Rephase")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Int_Penalty_Chages_Paid") = DsSel.Tables(0).Rows(0)("Int_Penalty_Chages_Paid")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Reason_Rephase") = DsSel.Tables(0).Rows(0)("Reason_Rephase")

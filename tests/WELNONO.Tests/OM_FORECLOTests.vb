@@ -28,6 +28,11 @@ Public Class OM_FORECLOTests
     End Sub
 
     <Fact>
+    Public Sub View_ShowsTheAmountOutstanding()
+        Assert.Equal("120000", Viewed("Amt_OutStanding", "120000"))
+    End Sub
+
+    <Fact>
     Public Sub Approve_ClearsTheQueue()
         Save("NC", "MAKER")
         Save("A", "CHECKER")
@@ -92,6 +97,13 @@ Public MustInherit Class CreditRegisterTests
     ''' <summary>A column of record 1.</summary>
     Protected Function Stored(ByVal strCol As String) As String
         Return CStr(TestDb.Query("SELECT " & strCol & " FROM " & strTable & " WHERE " & strKey & " = '1'").Rows(0)(0))
+    End Function
+
+    ''' <summary>What a view of saved record 1 shows in that column, the request holding the column blank.</summary>
+    Protected Function Viewed(ByVal strCol As String, ByVal strSaved As String) As String
+        Save("NC", "MAKER")
+        Dim strReq As String = Req("V", "CHECKER", "1", "").Replace("<" & strCol & ">" & strSaved & "<", "<" & strCol & "><")
+        Return TestDb.Field(Run("FnFetchFrmDB", strReq, False)(1), strCol)
     End Function
 
     ''' <summary>The status and messages of a fetch for modification of an unknown serial number.</summary>

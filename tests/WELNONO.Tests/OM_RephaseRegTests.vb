@@ -31,6 +31,11 @@ Public Class OM_RephaseRegTests
     End Sub
 
     <Fact>
+    Public Sub View_ShowsTheRephasementPeriod()
+        Assert.Equal("24", Viewed("Rephase_Period", "24"))
+    End Sub
+
+    <Fact>
     Public Sub CustomerTypeEvent_LaysOutTheMemberFields()
         Assert.Contains("CBOEducation", CustomerTypeEvent())
     End Sub
