@@ -370,8 +370,8 @@ Namespace OM_INTACCTS
         End Function
 
         ''' <summary>
-        ''' Builds a one-row ledger detail table with the FnInitDetlDS layout. The strXML and
-        ''' strUnqID arguments are not read.
+        ''' Builds a one-row ledger detail table with the FnInitDetlDS layout, holding the values of
+        ''' the first row of strXML's first table (same columns). strUnqID is not read.
         ''' </summary>
         Public Function FnGenInsLdgrDet(ByVal strXML As String, ByVal strUnqID As String) As String
 
@@ -381,18 +381,17 @@ Namespace OM_INTACCTS
                 Dim CtrlDs As DataSet
 
                 Dim dsLdgr As New DataSet
-                Dim dsFetch As New DataSet
+                Dim dsFetch As DataSet = objTDll.FnXMLToDS(strXML)
 
                 CtrlDs = New DataSet
 
                 'Initialise the DataSet for Insert
-                FnInitDetlDS(dsFetch)
+                FnInitDetlDS(dsLdgr)
 
-                ' With a single row added, Rows.Count - 1 and Rows(0) are the same row.
-                drwLdgr = dsFetch.Tables(0).NewRow()
-                dsFetch.Tables(0).Rows.Add(drwLdgr)
+                drwLdgr = dsLdgr.Tables(0).NewRow()
+                dsLdgr.Tables(0).Rows.Add(drwLdgr)
 
-                With dsFetch.Tables(0).Rows(dsFetch.Tables(0).Rows.Count - 1)
+                With dsLdgr.Tables(0).Rows(dsLdgr.Tables(0).Rows.Count - 1)
                     .Item("TXTSlNo") = dsFetch.Tables(0).Rows(0).Item("TXTSlNo")
                     .Item("TTDDateOfReivew") = dsFetch.Tables(0).Rows(0).Item("TTDDateOfReivew")
                     .Item("TXTLoanReferenceNo") = dsFetch.Tables(0).Rows(0).Item("TXTLoanReferenceNo")
@@ -428,7 +427,7 @@ Namespace OM_INTACCTS
                     .Item("TXTGrossProfit") = dsFetch.Tables(0).Rows(0).Item("TXTGrossProfit")
                     .Item("TXTNetProfit") = dsFetch.Tables(0).Rows(0).Item("TXTNetProfit")
                 End With
-                Return objTDll.FnDSToXML(dsFetch)
+                Return objTDll.FnDSToXML(dsLdgr)
 
             Catch
                 Throw

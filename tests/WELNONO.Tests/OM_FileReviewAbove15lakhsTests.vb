@@ -178,9 +178,15 @@ Public Class OM_FileReviewAbove15lakhsTests
     End Sub
 
     <Fact>
-    Public Sub GenInsLdgrDet_GivesOneBlankDetailRow()
-        Dim xRoot As XElement = XElement.Parse(New OM_FileReviewAbove15lakhs().FnGenInsLdgrDet("", ""))
-        Assert.Single(xRoot.Elements("DetailLdgr"))
+    Public Sub GenInsLdgrDet_GivesTheRequestsDetailRow()
+        Dim arrCols() As String = ("TXTSlNo TTDDateOfReivew TXTLoanReferenceNo TXTBrID TXTPrdID TXTAcctID TXTNameOfTheParty TXTNameOfGuarantor TXTLineOfActivity TXTLSONo " &
+            "TTDDateOfAvailment TXTLoanAmount TTDAsOnDate TXTBalOs TXTToTalDue TXTGroupLiability TXTRepaymentPerformance CBOSubmissonBCSEUC TXTDateOfSubMission " &
+            "TXTComplianceOfLSOCondition TTDDateOfPostSanction TXTNameOfMortgagor MULDescriptionOfProperty TXTValue TXTTypeOfMortgage TXTCreditRating " &
+            "TXTPresentStatusTheProject TXTGeneralRemarks TXTNewReviewDateOn LTXTFinYear TXTSalesTurnOver TXTPurchases TXTGrossProfit TXTNetProfit").Split(" "c)
+        Dim strXml As String = "<D><DetailLdgr>" & String.Concat(arrCols.Select(Function(c) "<" & c & ">" & c & "=7</" & c & ">")) & "</DetailLdgr></D>"
+        Dim xRows = XElement.Parse(New OM_FileReviewAbove15lakhs().FnGenInsLdgrDet(strXml, "")).Elements("DetailLdgr").ToList()
+        Assert.Single(xRows)
+        Assert.All(arrCols, Sub(c) Assert.Equal(c & "=7", xRows(0).Element(c)?.Value))
     End Sub
 
     <Fact>
