@@ -550,9 +550,9 @@ Partial Public Class OM_BDPSANC
                 ' Key validation runs before the existence check and the view. The view is reached
                 ' only when both pass.
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If strOut(0) = "0" Then
-                    strOut(0) = Ret(0)
-                    strOut(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strOut(0) = strLclRet(0)
+                    strOut(1) = strLclRet(1)
                     Return strOut
                 End If
 

@@ -458,9 +458,9 @@ Partial Public Class OM_CLEARPRO
                 Dim strVal As String
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If strRet(0) = "0" Then
-                    strRet(0) = Ret(0)
-                    strRet(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strRet(0) = strLclRet(0)
+                    strRet(1) = strLclRet(1)
                     Return strRet
                 End If
                 If strLclRet(0) = "-1" Then

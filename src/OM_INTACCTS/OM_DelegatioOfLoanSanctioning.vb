@@ -541,10 +541,10 @@ Public Class OM_DelegatioOfLoanSanctioning
             ElseIf strOPRTN = "V" Then
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If StrRet(0) = "0" Then
+                If strLclRet(0) = "0" Then
                     'If the Record Exist Successfully it has to map the retval with value 0
-                    StrRet(0) = Ret(0)
-                    StrRet(1) = Ret(1)
+                    StrRet(0) = strLclRet(0)
+                    StrRet(1) = strLclRet(1)
                     Return StrRet
 
                 End If

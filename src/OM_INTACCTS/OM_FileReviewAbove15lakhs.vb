@@ -666,9 +666,9 @@ Namespace OM_INTACCTS
                     ' Validation runs on ds, the dataset parsed in FnAssgnEvToStr. Only "-1" from
                     ' FnKeyvaldtn leads on to the existence check and the view.
                     strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                    If StrRet(0) = "0" Then 'No Records
-                        StrRet(0) = Ret(0)
-                        StrRet(1) = Ret(1)
+                    If strLclRet(0) = "0" Then 'No Records
+                        StrRet(0) = strLclRet(0)
+                        StrRet(1) = strLclRet(1)
                         Return StrRet
                     ElseIf strLclRet(0) = "-1" Then
                         strLclRet = objBL.FnChkExists(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg))

@@ -528,9 +528,9 @@ Namespace OM_INTACCTS
                     objBL.ScrXmlSchema = _ScrXmlSchema
                     strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
 
-                    If StrReturn(0) = "0" Then
-                        StrReturn(0) = Ret(0)
-                        StrReturn(1) = Ret(1)
+                    If strLclRet(0) = "0" Then
+                        StrReturn(0) = strLclRet(0)
+                        StrReturn(1) = strLclRet(1)
                         Return StrReturn
                     End If
 

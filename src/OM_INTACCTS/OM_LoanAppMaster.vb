@@ -709,9 +709,9 @@ Partial Public Class OM_LoanAppMaster
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
 
-                If strrtn(0) = "0" Then
-                    strrtn(0) = Ret(0)
-                    strrtn(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strrtn(0) = strLclRet(0)
+                    strrtn(1) = strLclRet(1)
                     Return strrtn
                 End If
 

@@ -496,9 +496,9 @@ Public Class OM_RephaseReg
             ElseIf strOPRTN = "V" Then
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If strRetVal(0) = "0" Then
-                    strRetVal(0) = Ret(0)
-                    strRetVal(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strRetVal(0) = strLclRet(0)
+                    strRetVal(1) = strLclRet(1)
                     Return strRetVal
                 End If
                 If strLclRet(0) = "-1" Then

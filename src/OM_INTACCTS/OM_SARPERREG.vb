@@ -467,9 +467,9 @@ Partial Public Class OM_SARPERREG
                 'View block
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If StrUnRet(0) = "0" Then
-                    StrUnRet(0) = Ret(0)
-                    StrUnRet(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    StrUnRet(0) = strLclRet(0)
+                    StrUnRet(1) = strLclRet(1)
                     Return StrUnRet
 
                 End If

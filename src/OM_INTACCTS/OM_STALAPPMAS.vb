@@ -475,9 +475,9 @@ Partial Public Class OM_STALAPPMAS
 
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If strFetchRet(0) = "0" Then
-                    strFetchRet(0) = Ret(0)
-                    strFetchRet(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strFetchRet(0) = strLclRet(0)
+                    strFetchRet(1) = strLclRet(1)
                     Return strFetchRet
                 End If
 

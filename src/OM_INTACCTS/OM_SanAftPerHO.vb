@@ -536,9 +536,9 @@ Public Class OM_SanAftPerHO
 
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
 
-                If StrRetAry(0) = "0" Then
-                    StrRetAry(0) = Ret(0)
-                    StrRetAry(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    StrRetAry(0) = strLclRet(0)
+                    StrRetAry(1) = strLclRet(1)
                     Return StrRetAry
                 End If
 

@@ -39,6 +39,12 @@ Public MustInherit Class QueueCheckedRegisterTests
     End Sub
 
     <Fact>
+    Public Sub View_WithoutAKeyIsRefused()
+        Dim arrRet() As String = Fetch("V", "")
+        Assert.Equal("0 V002", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Reject_RejectsTheQueuedEntry()
         Save("NC", "MAKER")
         Assert.Equal("P004", TestDb.MsgIds(Save("R", "CHECKER")(1)))

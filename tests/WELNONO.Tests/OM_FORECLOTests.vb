@@ -12,6 +12,8 @@ Public Class OM_FORECLOTests
             "<TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>")
     End Sub
 
+    Protected Overrides ReadOnly Property ChecksKey As Boolean = False
+
     <Fact>
     Public Sub FetchForModify_UnknownSerialNumberIsRefused()
         Assert.Equal("0 V194", ModifyRefusal())
@@ -73,6 +75,9 @@ Public MustInherit Class CreditRegisterTests
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main branch')")
     End Sub
+
+    ''' <summary>Whether a view first checks that the serial number is given (V001).</summary>
+    Protected Overridable ReadOnly Property ChecksKey As Boolean = True
 
     ''' <summary>Calls an entry of a new component.</summary>
     Protected Function Run(ByVal strEntry As String, ByVal ParamArray arrArgs() As Object) As Object
@@ -161,6 +166,13 @@ Public MustInherit Class CreditRegisterTests
         Dim arrRet() As String = Fetch("V", "9")
         Assert.Equal(arrExpect(3), arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub View_WithoutASerialNumberIsRefused()
+        If Not ChecksKey Then Return
+        Dim arrRet() As String = Fetch("V", "")
+        Assert.Equal("0 V001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
     End Sub
 
     <Fact>

@@ -133,6 +133,13 @@ Public Class OM_FileReviewAbove15lakhsTests
     End Sub
 
     <Fact>
+    Public Sub FetchForView_WithoutASerialNumber_IsRefusedWithV001()
+        TestDb.Fresh()
+        Dim arrRet() As String = New OM_FileReviewAbove15lakhs().FnFetchFrmDB(Req("V", "U1", ""))
+        Assert.Equal("0 V001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub FetchPending_ReturnsTheQueuedScreen()
         TestDb.Fresh()
         Saved("7")

@@ -12,6 +12,8 @@ Public Class OM_GriRegTests
             "<TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>")
     End Sub
 
+    Protected Overrides ReadOnly Property ChecksKey As Boolean = False
+
     <Fact>
     Public Sub FetchForModify_UnknownSerialNumberIsRefused()
         Assert.Equal("0 V194", ModifyRefusal())

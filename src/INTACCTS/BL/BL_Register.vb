@@ -26,9 +26,13 @@ Namespace INTACCTS.BL
             Return Convert.ToString(ds.Tables(strXmlTable).Rows(0)(strKey))
         End Function
 
-        ''' <summary>"-1" when the request carries a key value, else "0".</summary>
+        ''' <summary>
+        ''' "-1" when the request carries a key value. Otherwise "0" and, in element 1, the screen reply
+        ''' with message V001, which the screen returns as it is.
+        ''' </summary>
         Public Function FnKeyvaldtn(ByVal strUnqID As String, ByVal strXml As String) As String()
-            Return New String() {If(FnKeyValue(strXml).Trim() = "", "0", "-1"), "", ""}
+            If FnKeyValue(strXml).Trim() <> "" Then Return New String() {"-1", "", ""}
+            Return FnRefusal(strXml, "V001", "VALIDATION")
         End Function
 
         ''' <summary>
@@ -38,13 +42,18 @@ Namespace INTACCTS.BL
         Public Function FnChkExists(ByVal strUnqID As String, ByVal strXml As String) As String()
             Dim obj As Object = New DAComCon().FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKey & "=@K", "@K", FnKeyValue(strXml))
             If CInt(obj) > 0 Then Return New String() {"-1", "", ""}
+            Return FnRefusal(strXml, "P019", "PROCESS")
+        End Function
+
+        ''' <summary>"0" and the screen reply of strXml with that message.</summary>
+        Private Function FnRefusal(ByVal strXml As String, ByVal strMsgID As String, ByVal strType As String) As String()
             Dim objMsg As New clsXMLMessage
             Dim Coln() As Collection = Nothing
             Dim ds As New DataSet
             Dim strErr As String = ""
             objMsg.FuncGetXMLString(strXml, Coln, ds, strErr)
             Dim strLang As String = New WELNONO.WELNONOGEN.clsWELNONOGEN().FnRtnEntColValue(Coln, "evUsrBrwLang")
-            strErr = objMsg.FuncAppendMessage(strErr, "P019", "PROCESS", New StrManip().FNReadResource("P019", strLang, "MSG"))
+            strErr = objMsg.FuncAppendMessage(strErr, strMsgID, strType, New StrManip().FNReadResource(strMsgID, strLang, "MSG"))
             Return New String() {"0", objMsg.FuncSetXMLString(Coln, ds, strErr), ""}
         End Function
     End Class
