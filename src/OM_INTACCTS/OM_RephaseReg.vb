@@ -434,7 +434,6 @@ Public Class OM_RephaseReg
                         dsAdd = New DataSet
                         dsAdd = objTDll.FnXMLToDS(strLclRet(1), "")
                         Dim dRow As DataRow = dsRtn.Tables("TBLCONTROL").Rows(0)
-                        ' This copy includes Rephase_Period; the copy in the V branch does not.
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("SI_No") = dsAdd.Tables("table").Rows(0)("SI_No")
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("LANo") = dsAdd.Tables("table").Rows(0)("LANo")
                         dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Branch_Id") = dsAdd.Tables("table").Rows(0)("Branch_Id")
@@ -497,9 +496,9 @@ Public Class OM_RephaseReg
             ElseIf strOPRTN = "V" Then
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 strLclRet = objBL.FnKeyvaldtn(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
-                If strRetVal(0) = "0" Then
-                    strRetVal(0) = Ret(0)
-                    strRetVal(1) = Ret(1)
+                If strLclRet(0) = "0" Then
+                    strRetVal(0) = strLclRet(0)
+                    strRetVal(1) = strLclRet(1)
                     Return strRetVal
                 End If
                 If strLclRet(0) = "-1" Then
@@ -533,6 +532,7 @@ Public Class OM_RephaseReg
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Org_Repay_Period") = DsSel.Tables(0).Rows(0)("Org_Repay_Period")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Amt_Rephased") = DsSel.Tables(0).Rows(0)("Amt_Rephased")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Dat_Of_Rephasement") = DsSel.Tables(0).Rows(0)("Dat_Of_Rephasement")
+                            dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Rephase_Period") = DsSel.Tables(0).Rows(0)("Rephase_Period")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Rat_Of_Int_Rephase") = DsSel.Tables(0).Rows(0)("Rat_Of_Int_Rephase")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Int_Penalty_Chages_Paid") = DsSel.Tables(0).Rows(0)("Int_Penalty_Chages_Paid")
                             dsRtn.Tables("CRT_tRephaseReg").Rows(0)("Reason_Rephase") = DsSel.Tables(0).Rows(0)("Reason_Rephase")

@@ -12,6 +12,8 @@ Public Class OM_FORECLOTests
             "<TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>{2}</HDU_PK_ID></TBLCONTROLDEF>")
     End Sub
 
+    Protected Overrides ReadOnly Property ChecksKey As Boolean = False
+
     <Fact>
     Public Sub FetchForModify_UnknownSerialNumberIsRefused()
         Assert.Equal("0 V194", ModifyRefusal())
@@ -25,6 +27,11 @@ Public Class OM_FORECLOTests
     <Fact>
     Public Sub Approve_ByTheMakerIsRefused()
         Assert.Equal("P014 N", ApproveByMaker())
+    End Sub
+
+    <Fact>
+    Public Sub View_ShowsTheAmountOutstanding()
+        Assert.Equal("120000", Viewed("Amt_OutStanding", "120000"))
     End Sub
 
     <Fact>
@@ -69,6 +76,9 @@ Public MustInherit Class CreditRegisterTests
         TestDb.Execute("INSERT INTO GEN_tBranch (BrID, BrName) VALUES ('001', 'Main branch')")
     End Sub
 
+    ''' <summary>Whether a view first checks that the serial number is given (V001).</summary>
+    Protected Overridable ReadOnly Property ChecksKey As Boolean = True
+
     ''' <summary>Calls an entry of a new component.</summary>
     Protected Function Run(ByVal strEntry As String, ByVal ParamArray arrArgs() As Object) As Object
         Return CallByName(fnNew(), strEntry, CallType.Method, arrArgs)
@@ -92,6 +102,13 @@ Public MustInherit Class CreditRegisterTests
     ''' <summary>A column of record 1.</summary>
     Protected Function Stored(ByVal strCol As String) As String
         Return CStr(TestDb.Query("SELECT " & strCol & " FROM " & strTable & " WHERE " & strKey & " = '1'").Rows(0)(0))
+    End Function
+
+    ''' <summary>What a view of saved record 1 shows in that column, the request holding the column blank.</summary>
+    Protected Function Viewed(ByVal strCol As String, ByVal strSaved As String) As String
+        Save("NC", "MAKER")
+        Dim strReq As String = Req("V", "CHECKER", "1", "").Replace("<" & strCol & ">" & strSaved & "<", "<" & strCol & "><")
+        Return TestDb.Field(Run("FnFetchFrmDB", strReq, False)(1), strCol)
     End Function
 
     ''' <summary>The status and messages of a fetch for modification of an unknown serial number.</summary>
@@ -149,6 +166,13 @@ Public MustInherit Class CreditRegisterTests
         Dim arrRet() As String = Fetch("V", "9")
         Assert.Equal(arrExpect(3), arrRet(0))
         Assert.Equal("P019", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub View_WithoutASerialNumberIsRefused()
+        If Not ChecksKey Then Return
+        Dim arrRet() As String = Fetch("V", "")
+        Assert.Equal("0 V001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
     End Sub
 
     <Fact>
