@@ -25,11 +25,10 @@ Namespace WELNONOFRW.FRW.TTDraft
             Return New String() {If(intRows > 0, "-1", "0"), "", ""}
         End Function
 
-        ''' <summary>"-1" with the draft (the screen XML first), "0" when there is none.</summary>
+        ''' <summary>"-1" with the draft (the screen XML first), "0" with an empty draft document when there is none.</summary>
         Public Function FnGetDraft(ByVal strUnqID As String, ByVal strDraftID As String) As String()
             Dim dsDraft As DataSet = objCon.FnGetDataSet(strUnqID, "SELECT * FROM FRW_tDraft WHERE DRAFTID = @DRAFTID", "@DRAFTID", strDraftID)
-            If dsDraft.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
-            Return New String() {"-1", dsDraft.GetXml(), ""}
+            Return New String() {If(dsDraft.Tables(0).Rows.Count > 0, "-1", "0"), dsDraft.GetXml(), ""}
         End Function
 
         ''' <summary>"-1" when the draft is deleted, "0" when there was none.</summary>

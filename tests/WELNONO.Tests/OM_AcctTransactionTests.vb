@@ -239,6 +239,14 @@ Public MustInherit Class AcctTransactionScreenTests
     End Sub
 
     <Fact>
+    Public Sub Draft_UnknownIsRefused()
+        Dim arrRet() As String = Screen().FnFetchFrmDB(Req("G", strAcct:="", strAmt:="", strPK:="77"), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tDraft").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Delete_RemovesThePendingGroup()
         TestDb.RequireApproval(Menu)
         SaveNew()
