@@ -59,19 +59,27 @@ Public Class clsInstLdgrPosting
         Return FnResult(If(intRows > 0, "-1", "0"), If(intRows > 0, "", "V017"))
     End Function
 
-    ''' <summary>Removes the approval queue's entry of the pending group, found under the menu and operation its ledger rows keep.</summary>
+    ''' <summary>
+    ''' Removes what waits for the pending group's approval: the approval queue's entry, found under the menu and operation
+    ''' its ledger rows keep, and the demand start kept for it (LON_tDmdDetl).
+    ''' </summary>
     Public Sub FnUnqueue(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strBusnDt As String, ByVal intInsGrp As Integer)
         Dim objKey As New GroupKey With {.OprBrID = strOprBrID, .BusnDt = FnDt(strBusnDt), .InsGrpID = intInsGrp}
         For Each dr As DataRow In objCon.FnGetDataSet(strUnqID, "SELECT DISTINCT MnuID, OprID FROM INT_tInstLdgr WHERE Status = 'U' AND " & GROUP_KEY, FnKeyParams(objKey)).Tables(0).Rows
             objQueue.FnDeleteUnAuth(strUnqID, Convert.ToString(dr("MnuID")), WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized.FnTxnQueueKey(Convert.ToString(dr("OprID")), strOprBrID, CStr(intInsGrp), objKey.BusnDt), strOprBrID)
         Next
+        objCon.FnExecNonQuery(strUnqID, "DELETE FROM LON_tDmdDetl WHERE " & GROUP_KEY, FnKeyParams(objKey))
     End Sub
 
-    ''' <summary>Marks the pending group approved under the branch's next voucher number, which it returns; Nothing when no such group is pending.</summary>
+    ''' <summary>
+    ''' Marks the pending group approved under the branch's next voucher number, which it returns, and drops the demand start
+    ''' kept for it (LON_tDmdDetl); Nothing when no such group is pending.
+    ''' </summary>
     Private Function FnApprove(ByVal strUnqID As String, ByVal objKey As GroupKey) As String
         Dim strVchNo As String = CStr(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(CAST(FASTxnID AS INTEGER)), 0) + 1 FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND Status = 'A'", FnKeyParams(objKey)))
         Dim intRows As Integer = objCon.FnExecNonQuery(strUnqID, "UPDATE INT_tInstLdgr SET Status = 'A', SendToEdit = 'N', FASTxnID = @Vch, LstModBy = @User, LstModDt = @Dt WHERE Status = 'U' AND " & GROUP_KEY,
             FnKeyParams(objKey, "@Vch", strVchNo, "@User", objKey.User, "@Dt", objKey.LogDt))
+        objCon.FnExecNonQuery(strUnqID, "DELETE FROM LON_tDmdDetl WHERE " & GROUP_KEY, FnKeyParams(objKey))
         Return If(intRows = 0, Nothing, strVchNo)
     End Function
 

@@ -50,7 +50,7 @@ Namespace DAL_Loans
             Next
             dt.Columns.Remove("TxnAmtText")
             For Each dr As DataRow In dt.Rows
-                Dim drLoan As DataRow = FnLoan(strUnqID, dr("BrID"), dr("PrdID"), dr("AcctID"), strOprBrID, intInsGrp)
+                Dim drLoan As DataRow = FnLoan(strUnqID, dr("BrID"), dr("PrdID"), dr("AcctID"), strOprBrID, strBusnDt, intInsGrp)
                 For Each strCol As String In arrLoan
                     dr(strCol) = If(drLoan Is Nothing, "", drLoan(strCol))
                 Next
@@ -166,23 +166,25 @@ Namespace DAL_Loans
             Return New String() {"0", New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncAppendMessage("", "SPLINSTR", "VALIDATION", strInstr), ""}
         End Function
 
-        ''' <summary>Keeps the demand start given for each account of the group until the group is approved: "-1".</summary>
+        ''' <summary>
+        ''' Keeps the demand start given for each account of the group until the group is approved or deleted: "-1". The
+        ''' group is the one of that branch and id posted last (its business date is that of its ledger rows written last).
+        ''' </summary>
         Public Function Fn_LON_sDmdDet_INS(ByVal strUnqID As String, ByVal strMnuID As String, ByVal strInsGrp As String, ByVal strOprBrID As String, ByVal strBsnsXml As String) As String()
             For Each dr As DataRow In FnDemandRows(strBsnsXml)
-                objCon.FnExecNonQuery(strUnqID, "INSERT OR REPLACE INTO LON_tDmdDetl (OprBrID, InsGrpID, BrID, PrdID, AcctID, DmdStarted, DmdStrtMnth, DmdStrtYr, ExpiryDt, MnuID) " &
-                    "VALUES (@OprBrID, @InsGrpID, @BrID, @PrdID, @AcctID, @DmdStarted, @DmdStrtMnth, @DmdStrtYr, @ExpiryDt, @MnuID)",
+                objCon.FnExecNonQuery(strUnqID, "INSERT OR REPLACE INTO LON_tDmdDetl (OprBrID, BusnDt, InsGrpID, BrID, PrdID, AcctID, DmdStarted, DmdStrtMnth, DmdStrtYr, ExpiryDt, MnuID) " &
+                    "SELECT @OprBrID, BusnDt, @InsGrpID, @BrID, @PrdID, @AcctID, @DmdStarted, @DmdStrtMnth, @DmdStrtYr, @ExpiryDt, @MnuID FROM INT_tInstLdgr WHERE OprBrID = @OprBrID AND InsGrpID = @InsGrpID ORDER BY rowid DESC LIMIT 1",
                     FnDemandParams(dr, "@OprBrID", strOprBrID, "@InsGrpID", CInt(Val(strInsGrp)), "@MnuID", strMnuID))
             Next
             Return New String() {"-1", "", ""}
         End Function
 
-        ''' <summary>Puts the demand start of each account of the group on its loan and drops what waited for the approval: "-1".</summary>
+        ''' <summary>Puts the demand start of each account of the group on its loan: "-1" (what the group kept goes when its ledger rows are approved).</summary>
         Public Function Fn_LON_sDmdDetl_App(ByVal strUnqID As String, ByVal strMnuID As String, ByVal strInsGrp As String, ByVal strOprBrID As String, ByVal strBsnsXml As String) As String()
             For Each dr As DataRow In FnDemandRows(strBsnsXml)
                 objCon.FnExecNonQuery(strUnqID, "UPDATE LON_tInstEnt SET DmdStarted = @DmdStarted, DmdStrtMnth = @DmdStrtMnth, DmdStrtYr = @DmdStrtYr, ExpiryDt = COALESCE(NULLIF(@ExpiryDt, ''), ExpiryDt)" & LOAN_KEY,
                     FnDemandParams(dr))
             Next
-            objCon.FnExecNonQuery(strUnqID, "DELETE FROM LON_tDmdDetl WHERE OprBrID = @OprBrID AND InsGrpID = @InsGrpID", "@OprBrID", strOprBrID, "@InsGrpID", CInt(Val(strInsGrp)))
             Return New String() {"-1", "", ""}
         End Function
 
@@ -289,13 +291,13 @@ Namespace DAL_Loans
 
         ''' <summary>
         ''' The loan row of the account, Nothing when it is no loan account; its demand start (DmdStarted, DmdStrtMnth,
-        ''' DmdStrtYr, ExpiryDt when given) as the group of that branch and id keeps it for its approval, when it does.
+        ''' DmdStrtYr, ExpiryDt when given) as the group of that branch, business date and id keeps it for its approval, when it does.
         ''' </summary>
-        Private Function FnLoan(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprBrID As String, ByVal intInsGrp As Integer) As DataRow
+        Private Function FnLoan(ByVal strUnqID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprBrID As String, ByVal strBusnDt As String, ByVal intInsGrp As Integer) As DataRow
             Dim dt As DataTable = objCon.FnGetDataSet(strUnqID, "SELECT COALESCE(NULLIF(d.ExpiryDt, ''), l.ExpiryDt, '') AS ExpiryDt, COALESCE(d.DmdStarted, l.DmdStarted) AS DmdStarted, " &
                 "COALESCE(d.DmdStrtMnth, l.DmdStrtMnth, '') AS DmdStrtMnth, COALESCE(d.DmdStrtYr, l.DmdStrtYr, '') AS DmdStrtYr, l.LnAmt, l.IsRepayDt, COALESCE(l.ChargeID, '') AS ChargeID FROM LON_tInstEnt l " &
-                "LEFT JOIN LON_tDmdDetl d ON d.OprBrID = @OprBrID AND d.InsGrpID = @InsGrpID AND d.BrID = l.BrID AND d.PrdID = l.PrdID AND d.AcctID = l.AcctID " &
-                "WHERE l.BrID = @BrID AND l.PrdID = @PrdID AND l.AcctID = @AcctID", FnLoanKey(strBrID, strPrdID, strAcctID, "@OprBrID", strOprBrID, "@InsGrpID", intInsGrp)).Tables(0)
+                "LEFT JOIN LON_tDmdDetl d ON d.OprBrID = @OprBrID AND d.BusnDt = @BusnDt AND d.InsGrpID = @InsGrpID AND d.BrID = l.BrID AND d.PrdID = l.PrdID AND d.AcctID = l.AcctID " &
+                "WHERE l.BrID = @BrID AND l.PrdID = @PrdID AND l.AcctID = @AcctID", FnLoanKey(strBrID, strPrdID, strAcctID, "@OprBrID", strOprBrID, "@BusnDt", clsInstLdgrPosting.FnDt(strBusnDt), "@InsGrpID", intInsGrp)).Tables(0)
             Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
         End Function
 

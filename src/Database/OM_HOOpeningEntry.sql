@@ -25,9 +25,10 @@ CREATE TABLE IF NOT EXISTS LON_tInstEnt (
     PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
--- Demand start details of a ledger group's accounts, waiting for the group's approval.
+-- Demand start details of a ledger group's accounts, waiting for the group's approval (gone when it is approved or deleted).
 CREATE TABLE IF NOT EXISTS LON_tDmdDetl (
     OprBrID TEXT NOT NULL,
+    BusnDt TEXT NOT NULL,
     InsGrpID INTEGER NOT NULL,
     BrID TEXT NOT NULL,
     PrdID TEXT NOT NULL,
@@ -37,7 +38,7 @@ CREATE TABLE IF NOT EXISTS LON_tDmdDetl (
     DmdStrtYr TEXT,
     ExpiryDt TEXT,
     MnuID TEXT,
-    PRIMARY KEY (OprBrID, InsGrpID, BrID, PrdID, AcctID)
+    PRIMARY KEY (OprBrID, BusnDt, InsGrpID, BrID, PrdID, AcctID)
 );
 
 -- Repayment schedule rows of a loan account: from EffectDt on, instalments of InstAmt (principal PrinAmt, interest IntAmt).

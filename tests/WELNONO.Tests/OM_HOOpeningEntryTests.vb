@@ -159,6 +159,17 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub DemandStart_IsKeptForEachDaysGroupUntilItsDelete()
+        TestDb.RequireApproval("LM30")
+        Dim strMore As String = "<DmdStarted>Y</DmdStarted><DmdStrtMnth>5</DmdStrtMnth><DmdStrtYr>2027</DmdStrtYr>"
+        Call New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", strMore), False)
+        Call New OM_HOOpeningEntry().FnSetToDB(LoanLedger.Request("NC", "MAKER", 0, "50000", "LS42", "", strMore.Replace(">5<", ">4<")).Replace("2026-12-14", "2026-12-15"), False)
+        Assert.Equal("5", TestDb.Field(New OM_HOOpeningEntry().FnFetchFrmDB(Req("V", "CHECKER", 1, "0", "LS42"))(1), "LON_tInstEnt/DmdStrtMnth"))
+        Assert.Equal("P002", TestDb.MsgIds(New OM_HOOpeningEntry().FnDeleteFrmDB(Req("D", "MAKER", 1, "0", "LS42").Replace("2026-12-14", "2026-12-15"))(1)))
+        Assert.Equal({"2026-12-14", "5"}, TestDb.Query("SELECT BusnDt, DmdStrtMnth FROM LON_tDmdDetl").Rows.Cast(Of DataRow)().SelectMany(Function(r) r.ItemArray.Select(Function(o) CStr(o))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub SaveWithoutApproval_PostsTheGroupApprovedWithItsVoucher()
         Assert.Equal("P020,P023", TestDb.MsgIds(Save()(1)))
         Assert.Equal({"A", "1"}, TestDb.Query("SELECT Status, FASTxnID FROM INT_tInstLdgr").Rows(0).ItemArray.Select(Function(o) CStr(o)).ToArray())
