@@ -34,13 +34,14 @@ Namespace DALAppropriation
             Return CStr(objCon.FnExecScalar(strUnqID, "SELECT COALESCE(MAX(OptnTypeID), 0) FROM SAM_tOprtn WHERE OprID = @OprID", "@OprID", Convert.ToString(strOprID)))
         End Function
 
-        ''' <summary>The list for every account of a ledger group of the product on that business date (no option type: OptnTypeID 0).</summary>
+        ''' <summary>The list for every account of a ledger group of the product on that business date, with the option type of the operation its ledger rows keep (OprID).</summary>
         Public Function Fn_SAM_sGetODAmt_View(ByVal strUnqID As String, ByVal strPrdID As Object, ByVal strBusnDt As String, ByVal intInsGrp As Integer) As String
-            Dim dt As DataTable = FnList(strUnqID, "SELECT DISTINCT AcctID, PrdID, BrID, '' AS OptnType FROM INT_tInstLdgr WHERE PrdID = @PrdID AND BusnDt = @BusnDt AND InsGrpID = @InsGrpID",
+            Dim dt As DataTable = FnList(strUnqID, "SELECT DISTINCT l.AcctID, l.PrdID, l.BrID, COALESCE(o.OprtnType, '') AS OptnType, l.OprID FROM INT_tInstLdgr l LEFT JOIN SAM_tOprtn o ON o.OprID = l.OprID WHERE l.PrdID = @PrdID AND l.BusnDt = @BusnDt AND l.InsGrpID = @InsGrpID",
                 "@PrdID", Convert.ToString(strPrdID), "@BusnDt", clsInstLdgrPosting.FnDt(strBusnDt), "@InsGrpID", intInsGrp)
             For Each dr As DataRow In dt.Rows
-                FnFillAmounts(strUnqID, dr, "", strBusnDt, 0)
+                FnFillAmounts(strUnqID, dr, dr("OprID"), strBusnDt, 0)
             Next
+            dt.Columns.Remove("OprID")
             Return FnXml(dt)
         End Function
 

@@ -68,6 +68,16 @@ Public Class OM_PartialClosureTests
     End Sub
 
     <Fact>
+    Public Sub View_GivesThePendingGroupsOperationAppropriationAsModifyDoes()
+        TestDb.Execute("UPDATE SAM_tOprtn SET OprtnType = 'Disbursement', OptnTypeID = 1")
+        Save()
+        Dim strView As String = TestDb.Field(New OM_PartialClosure().FnFetchFrmDB(Req("V", "CHECKER", 1, "0"))(1), "ActualApp")
+        Assert.Contains("OptnTypeID=""1"" OptnAmt=""12000"" OverDueAmt=""0"" PendAmt=""0""", strView)
+        Assert.Equal(TestDb.Field(New OM_PartialClosure().FnFetchFrmDB(Req("M", "MAKER", 1, "0"))(1), "ActualApp"), strView)
+        Assert.Equal("U", Status())
+    End Sub
+
+    <Fact>
     Public Sub FetchForModify_UnknownGroupIsRefused()
         Dim arrRet() As String = New OM_PartialClosure().FnFetchFrmDB(Req("M", "MAKER", 4))
         Assert.Equal("0", arrRet(0))
