@@ -39,8 +39,7 @@ Public Class OM_AcctTransaction1Tests
 
     <Fact>
     Public Sub ShareSale_AboveTheHoldingIsRefusedAndAnApprovedOneLowersIt()
-        TestDb.RequireApproval("SHCLO")
-        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES ('SHCLO', '001', 'OP1')")
+        SaleSetUp()
         TestDb.Execute("INSERT INTO INV_tShareEntry (EntryType, AcctID, InsGrpID, BusnDt, Units, Status) VALUES ('B', 'A1', 9, '2026-12-01', 120, 'A')")
         Dim arrRet() As String = Screen().FnSetToDB(SaleReq("NC", "MAKER", 0).Replace("<Quantity>40<", "<Quantity>500<"), False)
         Assert.Equal("0", arrRet(0))
@@ -48,6 +47,21 @@ Public Class OM_AcctTransaction1Tests
         Assert.Equal("-1", CStr(Screen().FnSetToDB(SaleReq("NC", "MAKER", 0), False)(0)))
         Call Screen().FnSetToDB(SaleReq("A", "CHECKER", 1), False)
         Assert.Equal(80.0, CDbl(TestDb.Query("SELECT SUM(CASE EntryType WHEN 'B' THEN Units ELSE -Units END) FROM INV_tShareEntry WHERE Status = 'A'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ShareSale_PendingPurchaseIsNoPartOfTheHolding()
+        SaleSetUp()
+        TestDb.Execute("INSERT INTO INV_tShareEntry (EntryType, AcctID, InsGrpID, BusnDt, Units, Status) VALUES ('B', 'A1', 8, '2026-12-01', 120, 'A'), ('B', 'A1', 9, '2026-12-01', 100, 'U')")
+        Dim arrRet() As String = Screen().FnSetToDB(SaleReq("NC", "MAKER", 0).Replace("<Quantity>40<", "<Quantity>200<"), False)
+        Assert.Equal("V002", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INV_tShareEntry WHERE EntryType = 'S'").Rows.Count)
+    End Sub
+
+    ''' <summary>The sale menu SHCLO, waiting for approval, with the operation OP1.</summary>
+    Private Sub SaleSetUp()
+        TestDb.RequireApproval("SHCLO")
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES ('SHCLO', '001', 'OP1')")
     End Sub
 
     ''' <summary>A request of the sale menu SHCLO on the share screen PSH.</summary>

@@ -1,12 +1,12 @@
 Namespace INTACCTS.DAL
     ''' <summary>
     ''' The account transaction ledger for the screens that also show investment holdings: the screen's group
-    ''' (SAM_tScrGroup) and the units bought (EntryType B) and sold (S) on an account (INV_tShareEntry; rejected entries do not count).
+    ''' (SAM_tScrGroup) and the units bought (EntryType B) and sold (S) on an account (INV_tShareEntry; rejected entries do not count, and the units held count approved purchases only).
     ''' </summary>
     Public Class DAL_AcctTransaction_TDS
         Inherits DAL_AcctTransaction
 
-        Protected Const HOLDING As String = "SELECT COALESCE(SUM(CASE WHEN EntryType = 'B' THEN Units ELSE -Units END), 0) FROM INV_tShareEntry WHERE Status <> 'R' AND AcctID = @AcctID"
+        Protected Const HOLDING As String = "SELECT COALESCE(SUM(CASE WHEN EntryType = 'S' THEN -Units WHEN Status = 'A' THEN Units ELSE 0 END), 0) FROM INV_tShareEntry WHERE Status <> 'R' AND AcctID = @AcctID"
 
         ''' <summary>The group of the screen (INVES for the investment screens); "" when it has none.</summary>
         Public Function FnFetchGroupID(ByVal strUnqID As String, ByVal strScrID As String) As String
