@@ -87,11 +87,11 @@ Public Class OMINTAcctBnkGuarReg
             strArr(0) = "-1"
             strArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
-            objtxn.FuncCloseConnection(struniqueid)
-
             Return strArr
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(struniqueid)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class OMINTAcctBnkGuarReg
                     If ds.Tables(0).Rows(0)("AcctID") <> stracctid Then
                         ds.Tables(0).Rows(0)("AcctID") = stracctid
                         strscreenxml = objthedll.FnDSToXML(ds)
-                        strScrMnVal = ds.Tables(0).Rows(0)("AcctID")
+                        strScrMnVal = ds.Tables(0).Rows(0)("BrID") & "|" & ds.Tables(0).Rows(0)("PrdID") & "|" & ds.Tables(0).Rows(0)("AcctID")
                         Dim strFldName As String
                         strFldName = clsXMLMessage.FnReadCaption(ScrXmlCaption, strTblName, "AcctID")
                         Dim strReplParam As String
@@ -183,7 +183,7 @@ Public Class OMINTAcctBnkGuarReg
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
 
                         ' No checker is needed, so the record goes straight into the main table.
-                        StrLclRet = objdal.FuncINT_sINSBnkGuarReg(struniqueid, strXml, allowoverride)
+                        StrLclRet = objdal.FuncINT_sINSBnkGuarReg(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, dsby, strerrmsg), allowoverride)
 
                         If StrLclRet(0) = "0" Then
                             EFlag = True
@@ -192,7 +192,7 @@ Public Class OMINTAcctBnkGuarReg
                     Else
                         ' A checker is needed. The record is still inserted into the main table
                         ' and then queued as a pending entry holding the screen XML.
-                        StrLclRet = objdal.FuncINT_sINSBnkGuarReg(struniqueid, strXml, allowoverride)
+                        StrLclRet = objdal.FuncINT_sINSBnkGuarReg(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride)
                         If StrLclRet(0) = "0" Then
                             EFlag = True
                         End If
@@ -357,14 +357,15 @@ Public Class OMINTAcctBnkGuarReg
                     End If
                 End If
 
-                ' The message follows the last step's result. Rollback or commit below follows
-                ' EFlag, which records a failure in any step.
-                If StrLclRet(0) = "-1" Then
+                ' The message follows the last step's result and EFlag, which records a failure
+                ' in any step. Rollback or commit below follows EFlag.
+                If StrLclRet(0) = "-1" And EFlag = False Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTDll.FNReadResource("P001"), "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     StrLclRet(0) = "-1"
                 Else
+                    StrLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001"), "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
@@ -444,8 +445,8 @@ Public Class OMINTAcctBnkGuarReg
                 strtxnflag = "Y"
 
                 ' Rejecting removes the pending entry and then writes the request data to the main
-                ' table. A "0" from either step rolls both back, but the message reflects only the
-                ' update.
+                ' table. A "0" from either step rolls both back, and the message then reports the
+                ' failure.
                 StrLclRet = objuna.FnReject(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
 
                 If StrLclRet(0) = "0" Then
@@ -456,11 +457,12 @@ Public Class OMINTAcctBnkGuarReg
                 If StrLclRet(0) = "0" Then
                     EFlag = True
                 End If
-                If StrLclRet(0) = "-1" Then
+                If StrLclRet(0) = "-1" And EFlag = False Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "PROCESS", objTDll.FNReadResource("P004"), "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 Else
+                    StrLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001"), "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
@@ -902,8 +904,8 @@ Public Class OMINTAcctBnkGuarReg
     End Function
 
     ''' <summary>
-    ''' Deletes a record in mode D. StrRet(0) is set to "-1" and never changed, so the outcome
-    ''' reaches the caller only through the messages in StrRet(1).
+    ''' Deletes a record in mode D. StrRet(0) is "-1" on success and "0" when the delete is refused
+    ''' or fails; StrRet(1) carries the messages.
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal XMLStr As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Try
@@ -1008,6 +1010,7 @@ Public Class OMINTAcctBnkGuarReg
                     Else
                         objDATxn.FuncRollbackTransaction(struniqueid)
                         TxnFlag = False
+                        StrRet(0) = "0"
                     End If
             End Select
             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
