@@ -202,6 +202,7 @@ Public Class OM_AcctTransaction_TDS
                     strResult = objDALCom.Fn_SAM_sCHKOperation(strUniqueID, strMnuId, strOprBrID, stroprID)
 
                     If strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strMnuId)
 
                         If strResult(0) = "-1" Then
@@ -218,8 +219,8 @@ Public Class OM_AcctTransaction_TDS
                         dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID") = strOprBrID
                         dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("CyID") = strCyID
                         FnTaskGroup(dsDep, "TXTAcctID", , , , , , "TXTAcctID")
-                        ' dsDum is reloaded only when the product lookup returns "-1". Otherwise
-                        ' the tables left by the previous call on this instance are read.
+                        ' dsDum is emptied before the product lookup and reloaded only when it
+                        ' returns "-1". Otherwise the product and appropriation flag are cleared.
                         If dsDum.Tables.Count <> 0 Then
                             If dsDum.Tables(0).Rows.Count <> 0 Then
                                 dsDep.Tables(strTName).Rows(0).Item("PrdID") = dsDum.Tables(0).Rows(0).Item("PrdID")
@@ -643,6 +644,7 @@ Public Class OM_AcctTransaction_TDS
                 objTxn.FuncCloseConnection(strUniqueID)
             Else
                 FnTaskGroup(dsDep, "TXTAcctID", , , , , , "TXTAcctID")
+                objTxn.FuncCloseConnection(strUniqueID)
             End If
             RtnValue(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
             Return RtnValue
@@ -684,7 +686,7 @@ Public Class OM_AcctTransaction_TDS
             ' An empty PendingApp is replaced by this fixed template, which is what gets stored
             ' back when ActualApp starts empty.
             If strPendingAppr = "" Then
-                strPendingAppr = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingAppr = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
             If strShareAppr = "" Then
                 strShareAppr = "<Apprptn><ApprRec insGrpID="" BusnDt="" QuantityBought="" NetRtPur="" QuantitySold="" RemainingQty="" TotalValue=""/></Apprptn>"
@@ -721,6 +723,9 @@ Public Class OM_AcctTransaction_TDS
                     ' The business date is passed as both date arguments. The edit variant passes
                     ' the slip's value date as the second one.
                     dsAppr = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If dsAppr.Tables.Count <> 0 AndAlso dsAppr.Tables(0).Rows.Count <> 0 AndAlso dsAppr.Tables(0).Columns.Count = 1 Then
+                        Return dsAppr.Tables(0).Rows(0).Item(0)
+                    End If
                     If strActualAppr = "" Then
                         strActualAppr = strActualAppr + objTdll.FnXMLInAttrFrmt(dsAppr)
                     Else
@@ -773,6 +778,7 @@ Public Class OM_AcctTransaction_TDS
                 End If
 
             End If
+            Return "-1"
         Catch ex As Exception
             Throw
         End Try
@@ -1068,9 +1074,14 @@ Public Class OM_AcctTransaction_TDS
                 StrPrdID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID")
                 strAcctID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID")
 
-                ' Unlike insert, the account type is always read from the database here, whatever
-                ' the product type.
-                strAcctType = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, StrPrdID, strAcctID)(1)).Tables(0).Rows(0).Item(0)
+                ' Unlike insert, the account type is read from the database for every product
+                ' type except BRS.
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, StrPrdID)
+                If StrPrdType = "BRS" Then
+                    strAcctType = "BRS"
+                Else
+                    strAcctType = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, StrPrdID, strAcctID)(1)).Tables(0).Rows(0).Item(0)
+                End If
 
 
                 ' The approval check runs before the transaction is begun.
@@ -1095,6 +1106,8 @@ Public Class OM_AcctTransaction_TDS
                             RtnValue3 = _
                                 ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
 
+                        ElseIf StrPrdType = "BRS" Then
+                            RtnValue3 = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
 
                             RtnValue3 = _
@@ -1105,6 +1118,8 @@ Public Class OM_AcctTransaction_TDS
                             RtnValue3 = _
                                 ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
 
+                        ElseIf StrPrdType = "BRS" Then
+                            RtnValue3 = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
 
                             RtnValue3 = _
@@ -1117,11 +1132,16 @@ Public Class OM_AcctTransaction_TDS
                         StrErrMsg = RtnValue3(4)
                         intInsGrp = RtnValue3(1)
                         RtnValue(0) = "-1"
-                        ' When approval is not needed, the Func_INT_sINSInstLdgr_H result decides
+                        ' When approval is not needed, the _H write result decides
                         ' the next step. Otherwise RtnValue(0) stays "-1" from above.
                         If strAppTag = "Y" Then
-                            RtnValue = _
-                                 objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            If StrPrdType = "BRS" Then
+                                RtnValue = _
+                                    objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            Else
+                                RtnValue = _
+                                     objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            End If
                         End If
 
 
@@ -1130,10 +1150,13 @@ Public Class OM_AcctTransaction_TDS
                                 objApprval.FnInsertUnauthTxn(strUniqueID, FnRtnXMLForApprvl())
 
                         Else
-                            ' This result goes into strList, so the commit below depends only on
-                            ' RtnValue.
+                            ' This result goes into strList. A failure here also marks RtnValue as
+                            ' failed, so the commit below does not run.
                             strList = _
                                 objDal.FnUpdateUnauthTxn(strUniqueID, FnRtnXMLForApprvl())
+                            If strList(0) <> "-1" Then
+                                RtnValue(0) = "0"
+                            End If
 
                         End If
                     Else
@@ -1733,7 +1756,7 @@ Public Class OM_AcctTransaction_TDS
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             End If
             If strActualApp <> "" Then
                 dsRSt = objTdll.FnXMLToDS(strActualApp, "")
@@ -1912,7 +1935,7 @@ Public Class OM_AcctTransaction_TDS
                     RtnValue = FnInsertTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "MC" Then
                     RtnValue = FnUpdateTransDet(XMLStr, AllowOverride)
-                ElseIf strOperation = "A" Then
+                ElseIf strOperation = "A" Or strOperation = "VA" Then
                     RtnValue = FnApproveTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "R" Then
                     RtnValue = FnReject(XMLStr, AllowOverride)
@@ -2109,12 +2132,13 @@ Public Class OM_AcctTransaction_TDS
 
                 RtnValue3 = objBRVld.FnBrValidation(strMnuId, strXMLMod, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
                 If RtnValue3(0) = "-1" Then
+                    StrRptCode = ""
                     If dsDum.Tables.Count > 0 Then
                         Dim Printmod As String
                         Printmod = dsDum.Tables(0).Rows(0).Item("Option")
                         ' Print options TCSH and BCSH, in any case, select no report here.
-                        ' StrRptCode is a field, so if no value was set on this instance, the
-                        ' request ends with V245.
+                        ' StrRptCode is cleared for each request, so these options end the
+                        ' request with V245.
                         If UCase(Printmod) <> "TCSH" And UCase(Printmod) <> "BCSH" Then
                             StrRptCode = "VCH_Int"
                         End If
@@ -2263,6 +2287,13 @@ Public Class OM_AcctTransaction_TDS
 
                             End With
                         End If
+                        RtnStrDrft = objApprval.FnGETUnAuthTXN(strUniqueID, strPKID)
+                        If RtnStrDrft(0) = "-1" Then
+                            dsApproval = objTdll.FnXMLToDS(RtnStrDrft(1))
+                            If dsApproval.Tables(0).Rows.Count <> 0 Then
+                                dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID") = dsApproval.Tables(0).Rows(0).Item("OprtnID")
+                            End If
+                        End If
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strMnuId)
 
                         If strResult(0) = "-1" Then
@@ -2371,7 +2402,7 @@ Public Class OM_AcctTransaction_TDS
 
 
                                     End If
-                                    If strTxnXML <> "0" Then
+                                    If RtnStrDrft(0) = "-1" AndAlso strTxnXML <> "0" Then
 
                                         dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strTxnXML
                                         RtnStrDrft(0) = "-1"
@@ -2462,7 +2493,11 @@ Public Class OM_AcctTransaction_TDS
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P019", "Process", objTdll.FNReadResource("P019", strLang, "MSG"))
                 Else
                     With objDal
-                        strList = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        If StrPrdType = "BRS" Then
+                            strList = .Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        Else
+                            strList = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        End If
                     End With
                     ' An empty count leaves HdrCnt at 0.
                     If strList(1) <> "" Then
