@@ -123,7 +123,7 @@ Public Class OM_BoTransaction
     End Property
 
     ''' <summary>
-    ''' Report code for Fnprint; it keeps its value between calls on the same instance.
+    ''' Report code for Fnprint; each print sets it anew.
     ''' </summary>
     Dim StrRptCode As String
 
@@ -157,6 +157,7 @@ Public Class OM_BoTransaction
                     ' OprID is returned.
                     strResult = objDALCom.Fn_SAM_sCHKOperation(strUniqueID, strMnuId, strOprBrID, stroprID)
                     If strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("OprID"), strMnuId)
                         If strResult(0) = "-1" Then
                             dsDum = objTdll.FnXMLToDS(strResult(1), "")
@@ -530,8 +531,8 @@ Public Class OM_BoTransaction
     ''' <summary>
     ''' Makes sure TBLCONTROL.ActualApp holds appropriation amounts for the current account. Returns
     ''' "-1" when the amounts are in place. Otherwise it returns the first value of a single-column
-    ''' result from FnGetODAmt, which callers treat as a message code. If a fresh fetch yields no
-    ''' table or no row, the function returns Nothing.
+    ''' result from FnGetODAmt, which callers treat as a message code. A fetch that yields no table
+    ''' or no row also returns "-1".
     ''' </summary>
     Private Function FnFetchAppropDet() As String
         Dim strApprop As DataSet
@@ -552,7 +553,7 @@ Public Class OM_BoTransaction
 
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
 
             ' ActualApp accumulates one block per account, keyed by AcctID, PrdID and BrID. An
@@ -569,6 +570,9 @@ Public Class OM_BoTransaction
                     ' Both date arguments are the business date here. The edit path passes the
                     ' detail line's value date as the second one.
                     strApprop = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If strApprop.Tables.Count <> 0 AndAlso strApprop.Tables(0).Rows.Count <> 0 AndAlso strApprop.Tables(0).Columns.Count = 1 Then
+                        Return strApprop.Tables(0).Rows(0)(0)
+                    End If
                     If strActualApp = "" Then
                         strActualApp = strActualApp & objTdll.FnXMLInAttrFrmt(strApprop)
                     Else
@@ -609,6 +613,7 @@ Public Class OM_BoTransaction
                     End If
                 End If
             End If
+            Return "-1"
         Catch
             Throw
         End Try
@@ -844,7 +849,8 @@ Public Class OM_BoTransaction
     ''' <summary>
     ''' Saves changes to an existing group (MC). Like the insert path it relies on the fields set by
     ''' FnAsgnXMLToStrVar. Unlike that path, the approval check and the account type lookup run
-    ''' before the transaction opens. The account type always comes from the INT lookup.
+    ''' before the transaction opens. A BRS product is posted as BRS; every other product takes its
+    ''' account type from the INT lookup.
     ''' </summary>
     Private Function FnUpdateTransDet(ByVal strXML As String, ByVal AllowOverride As Boolean) As String()
         Try
@@ -887,7 +893,12 @@ Public Class OM_BoTransaction
                 strLdgrBrID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("BrID")
                 strLdgrPrdID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("PrdID")
                 strAccNo = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("AcctID")
-                strAcctTy = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strLdgrBrID, strLdgrPrdID, strAccNo)(1), "").Tables(0).Rows(0)(0)
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, strLdgrPrdID)
+                If StrPrdType = "BRS" Then
+                    strAcctTy = "BRS"
+                Else
+                    strAcctTy = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strLdgrBrID, strLdgrPrdID, strAccNo)(1), "").Tables(0).Rows(0)(0)
+                End If
 
                 strValues = objApprval.FnChkApprvTXN(strUniqueID, FnRtnXMLForApprvl())
                 If strValues(0) = "0" Then
@@ -905,12 +916,16 @@ Public Class OM_BoTransaction
                     If strIDHFetch = "Y" Then
                         If strAcctTy = "SUN" Then
                             strIntToVch = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf strAcctTy = "BRS" Then
+                            strIntToVch = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             strIntToVch = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
                     Else
                         If strAcctTy = "SUN" Then
                             strIntToVch = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf strAcctTy = "BRS" Then
+                            strIntToVch = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
 
                             strIntToVch = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
@@ -922,7 +937,9 @@ Public Class OM_BoTransaction
                         ' Preset to "-1" so that, when strAppTag is "N", the group still commits
                         ' without a history row.
                         strValues(0) = "-1"
-                        If strAppTag = "Y" Then
+                        If strAppTag = "Y" And strAcctTy = "BRS" Then
+                            strValues = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                        ElseIf strAppTag = "Y" Then
                             strValues = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                         End If
                         If strIDHFetch = "Y" And strValues(0) = "-1" Then
@@ -1041,7 +1058,7 @@ Public Class OM_BoTransaction
                             If StrPrdType = "BRS" Then
                                 strIntToVch = ObjILP.FnApproveInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                             Else
-                                If StrPrdType = "LON" Then
+                                If StrPrdType = "LON" And strMnuId = "EIE11" Then
                                     Dim strTempLon As String
                                     strTempLon = Replace(strXML, "INT_tInstLdgrHdr", "LON_tInstLdgrHdr")
                                     strIntToVch = ObjILP.FnApproveInstLdgrEntry(strUniqueID, strTempLon, "LON", "", AllowOverride, 0)
@@ -1055,7 +1072,7 @@ Public Class OM_BoTransaction
                             If StrPrdType = "BRS" Then
                                 strValues = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                             Else
-                                If StrPrdType = "LON" Then
+                                If StrPrdType = "LON" And strMnuId = "EIE11" Then
                                     strValues = objDal.Func_LON_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                                 Else
                                     strValues = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
@@ -1432,7 +1449,7 @@ Public Class OM_BoTransaction
 
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             End If
 
             If strActualApp <> "" Then
@@ -1608,8 +1625,8 @@ Public Class OM_BoTransaction
 #Region "Function FnConfirm"
 
     ''' <summary>
-    ''' Routes confirm operations: NC and GC insert, MC updates, A approves, R rejects. Any other
-    ''' value, such as VA, returns the array with every element Nothing.
+    ''' Routes confirm operations: NC and GC insert, MC updates, A and VA approve, R rejects. Any
+    ''' other value returns the array with every element Nothing.
     ''' </summary>
     Private Function FnConfirm(ByVal XMLStr As String, ByVal AllowOverride As Boolean) As String()
         Try
@@ -1623,7 +1640,7 @@ Public Class OM_BoTransaction
                     strValues = FnInsertTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "MC" Then
                     strValues = FnUpdateTransDet(XMLStr, AllowOverride)
-                ElseIf strOperation = "A" Then
+                ElseIf strOperation = "A" Or strOperation = "VA" Then
                     strValues = FnApproveTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "R" Then
                     strValues = FnReject(XMLStr, AllowOverride)
@@ -1829,6 +1846,7 @@ Public Class OM_BoTransaction
                 strValidate = objBRVld.FnBrValidation(strMnuId, strTempBoXml, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
 
                 If strValidate(0) = "-1" Then
+                    StrRptCode = ""
                     If dsDe.Tables.Count > 0 Then
 
 
@@ -1840,8 +1858,7 @@ Public Class OM_BoTransaction
                         End If
                     End If
 
-                    ' StrRptCode is a class field and is never cleared here, so a code set by an
-                    ' earlier call on this instance still counts. An empty code reports V245.
+                    ' StrRptCode is cleared for each print, so TCSH and BCSH report V245.
                     If StrRptCode <> "" Then
                         strValidate = New DAL_Reports.DAL_Report().FnGetParamByOrder(strUniqueID, StrRptCode)
                         If strValidate(0) = "-1" Then
@@ -1896,6 +1913,8 @@ Public Class OM_BoTransaction
             Return strValidate
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
     End Function
 
@@ -1931,7 +1950,7 @@ Public Class OM_BoTransaction
     ''' </summary>
     Private Function FnFetchForHDU(ByVal strXml As String) As String()
         Dim intHdrcount As Integer
-        Dim strDetXML As String
+        Dim strDetXML As String = "0"
         Try
             Dim strValues(2) As String
             Dim strRes1() As String
@@ -2123,7 +2142,13 @@ Public Class OM_BoTransaction
                     With objDal
                         ' The header count uses strBusnDt as received; the reformatting below
                         ' affects only later uses.
-                        strValues = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        If StrPrdType = "BRS" Then
+                            strValues = .Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        ElseIf StrPrdType = "LON" And strMnuId = "EIE11" Then
+                            strValues = .Func_LON_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        Else
+                            strValues = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        End If
                         If strValues(1) <> "" Then
                             intHdrcount = CInt(strValues(1))
                         End If
