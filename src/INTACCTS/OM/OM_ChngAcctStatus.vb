@@ -507,6 +507,10 @@ Public Class OM_ChngAcctStatus
                 FnAssignToDS(DSInput, "CRTDBY", strUsrID)
                 FnAssignToDS(DSInput, "CRTDDT", strLogDt)
 
+                objTxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.RepeatableRead)
+                strTxnFlg = "Y"
+
+                arrOutput = objDAL.FnChngAcctStatus_UPD(objXMLMsg.FuncSetXMLString(ColnEntVar, DSInput, StrErrMsg), AllowOverride)
                 StrErrMsg = arrOutput(1)
                 If strOPRTN = "GC" And arrOutput(0) = "-1" Then
                     arrOutput = objDrafts.FnDeleteDraft(strUnqID, strKeyID)
