@@ -161,6 +161,7 @@ Public Class OM_GOIAccuredInterest
                     ' further down is the local array returned to the caller.
                     Me.strResult = objDALCom.Fn_SAM_sCHKOperation(strUniqueID, strMnuId, strOprBrID, stroprID)
                     If Me.strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         Me.strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("OprID"), strMnuId)
                         If Me.strResult(0) = "-1" Then
                             dsDum = objTdll.FnXMLToDS(Me.strResult(1), "")
@@ -528,7 +529,7 @@ Public Class OM_GOIAccuredInterest
             strPendingApp = dsDep.Tables("TBLCONTROL").Rows(0)("PendingApp")
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0)("ActualApp")
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
             If strActualApp <> "" Then
                 dsDum1 = objTdll.FnXMLToDS(strActualApp, "")
@@ -539,6 +540,9 @@ Public Class OM_GOIAccuredInterest
 
                 If dsView.Table.DefaultView.Count = 0 Then
                     DsResult_1 = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If DsResult_1.Tables.Count <> 0 AndAlso DsResult_1.Tables(0).Rows.Count <> 0 AndAlso DsResult_1.Tables(0).Columns.Count = 1 Then
+                        Return DsResult_1.Tables(0).Rows(0)(0)
+                    End If
                     If strActualApp = "" Then
                         strActualApp = strActualApp + objTdll.FnXMLInAttrFrmt(DsResult_1)
                     Else
@@ -577,6 +581,7 @@ Public Class OM_GOIAccuredInterest
                     End If
                 End If
             End If
+            Return "-1"
 
         Catch
             Throw
@@ -830,7 +835,8 @@ Public Class OM_GOIAccuredInterest
 
     ''' <summary>
     ''' Saves an edited entry (MC) in one ReadCommitted transaction. Unlike the insert path, the
-    ''' account type is read for every product, and only the INT and SUN ledgers are used.
+    ''' account type is read for every product except BRS, and only the INT, SUN and BRS ledgers
+    ''' are used.
     ''' </summary>
     Private Function FnUpdateTransDet(ByVal strXML As String, ByVal AllowOverride As Boolean) As String()
         Try
@@ -882,7 +888,12 @@ Public Class OM_GOIAccuredInterest
                 strBrID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("BrID")
                 strPrdID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("PrdID")
                 strAcctID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("AcctID")
-                strAcctType = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strAcctID)(1), "").Tables(0).Rows(0)(0)
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, strPrdID)
+                If StrPrdType = "BRS" Then
+                    strAcctType = "BRS"
+                Else
+                    strAcctType = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strAcctID)(1), "").Tables(0).Rows(0)(0)
+                End If
                 ' The approval check runs before the transaction begins, on the connection opened
                 ' above.
                 strResult = objApprval.FnChkApprvTXN(strUniqueID, FnRtnXMLForApprvl)
@@ -906,12 +917,16 @@ Public Class OM_GOIAccuredInterest
                     If strIDHFetch = "Y" Then
                         If strAcctType = "SUN" Then
                             TTResult = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf strAcctType = "BRS" Then
+                            TTResult = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             TTResult = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
                     Else
                         If strAcctType = "SUN" Then
                             TTResult = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf strAcctType = "BRS" Then
+                            TTResult = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             TTResult = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
@@ -923,7 +938,9 @@ Public Class OM_GOIAccuredInterest
                         strResult(0) = "-1"
                         ' History is written only when the approval check returned "0", and its
                         ' result replaces the "-1" set above.
-                        If strAppTag = "Y" Then
+                        If strAppTag = "Y" And strAcctType = "BRS" Then
+                            strResult = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                        ElseIf strAppTag = "Y" Then
                             strResult = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                         End If
                         ' The unauthorized record is queued only for IDH entries, and only when
@@ -1014,7 +1031,7 @@ Public Class OM_GOIAccuredInterest
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
-            If strMnuId = "GOIACC"" Then" Then
+            If strMnuId = "GOIACC" Then
                 strAcctID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0)("AcctID")
                 strResult = objDal.Fn_Approve_Upd_share(strUniqueID, strAcctID)
                 If strResult(0) = "-1" Then
@@ -1185,6 +1202,7 @@ Public Class OM_GOIAccuredInterest
                 End If
                 ' Unit figures are taken by position: columns 0 to 3 of FnShareView fill
                 ' RemainUts, FaceVal, SoldUnt and UnitVal in that order.
+                dsDum = New DataSet
                 Me.strResult = objDal.FnShareView(strUniqueID, strAcctID)
                 If Me.strResult(0) = "-1" Then
                     dsDum = objTdll.FnXMLToDS(Me.strResult(1), "")
@@ -1454,7 +1472,7 @@ Public Class OM_GOIAccuredInterest
             strPendingApp = dsDep.Tables("TBLCONTROL").Rows(0)("PendingApp")
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0)("ActualApp")
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             End If
             If strActualApp <> "" Then
                 dsDum1 = objTdll.FnXMLToDS(strActualApp, "")
@@ -1605,7 +1623,7 @@ Public Class OM_GOIAccuredInterest
         End Try
     End Function
     ''' <summary>
-    ''' Routes confirmations: NC and GC insert, MC updates, A approves and R rejects.
+    ''' Routes confirmations: NC and GC insert, MC updates, A and VA approve and R rejects.
     ''' </summary>
     Private Function FnConfirm(ByVal XMLStr As String, ByVal AllowOverride As Boolean) As String()
         Try
@@ -1620,7 +1638,7 @@ Public Class OM_GOIAccuredInterest
                         strResult = FnInsertTransDet(XMLStr, AllowOverride)
                     Case "MC"
                         strResult = FnUpdateTransDet(XMLStr, AllowOverride)
-                    Case "A"
+                    Case "A", "VA"
                         strResult = FnApproveTransDet(XMLStr, AllowOverride)
                     Case "R"
                         strResult = FnReject(XMLStr, AllowOverride)
@@ -1794,6 +1812,7 @@ Public Class OM_GOIAccuredInterest
                 StrXMl_tx = "<MAINTAG>" & StrXMl_tx & "</MAINTAG>"
                 strResult = objBRVld.FnBrValidation(strMnuId, StrXMl_tx, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
                 If strResult(0) = "-1" Then
+                    StrRptCode = ""
                     If DSSCRXML.Tables.Count > 0 Then
 
                         Dim stroption As String
@@ -1863,6 +1882,8 @@ Public Class OM_GOIAccuredInterest
             Return strResult
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
     End Function
 
@@ -1898,6 +1919,7 @@ Public Class OM_GOIAccuredInterest
             Dim TTSeqNo As Integer
             Dim strTotalHdr, strResult_1 As String
             Dim strEditOprID, strEditInsGrpID As String
+            strResult_1 = "0"
 
             dsApproval = New DataSet
             dsDep = New DataSet
@@ -2093,7 +2115,13 @@ Public Class OM_GOIAccuredInterest
                 Else
 
 
-                    strResult = objDal.Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    If StrPrdType = "BRS" Then   'BRS-AIP
+                        strResult = objDal.Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    ElseIf StrPrdType = "LON" Then   'LON-AIP
+                        strResult = objDal.Func_LON_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    Else
+                        strResult = objDal.Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    End If
 
                     If Not (strResult(1) = "") Then intprevhdrcnt = strResult(1)
 
