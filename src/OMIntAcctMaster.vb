@@ -383,8 +383,14 @@ Public Class OMIntAcctMaster
                 dsOM.Tables("INT_tAcctMst").Rows(0).Item("AcctCloseDt") = ""
             End If
             Dim arrAdds(2) As String
-            ' Uses strUnqID and strScrMVal left by an earlier call on this instance. This method
-            ' sets neither and opens no connection.
+            ' Sets strUnqID and strScrMVal from this request and opens the connection they name.
+            strUsrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            strDatetime = objBSyGen.FnRtnEntColValue(ColnEntVar, "evDateTime")
+            strUnqID = strUsrID & strMnuID & strDatetime
+            strConn = objBConfg.GetCnStr
+            objTxn.FuncCreateConnection(strUnqID, strConn)
+            strScrMVal = dsOM.Tables("INT_tAcctMst").Rows(0).Item("BrID") & "|" & dsOM.Tables("INT_tAcctMst").Rows(0).Item("PrdID") & "|" & dsOM.Tables("INT_tAcctMst").Rows(0).Item("AcctID")
             arrAdds = objAdds.FuncFetchAddDetail(strUnqID, strScrMVal, "IAC")
             If arrAdds(0) = "-1" Then
                 dsItemdets = New DataSet
@@ -401,6 +407,8 @@ Public Class OMIntAcctMaster
 
         Catch
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
@@ -641,7 +649,7 @@ Public Class OMIntAcctMaster
                 strhduprid = strDrftKeyvalue(2)
                 ' Addresses are saved only when the screen sent some. With none, the insert result
                 ' alone decides the outcome.
-                If dsOM.Tables("TBLCONTROL").Rows(0).Item("Address") <> "" Then
+                If strDrftKeyvalue(0) = "-1" AndAlso dsOM.Tables("TBLCONTROL").Rows(0).Item("Address") <> "" Then
                     Dim dsadd As DataSet = New DataSet
                     FnAssignAddsToDS(dsadd, "IAC", strScrMVal, 1, dsOM.Tables("TBLCONTROL").Rows(0).Item("Address"), strLogDt, strUsrID, strOPRTN)
                     strDrftKeyvalue = objAdds.FuncSetToDB(strUnqID, objTTDepr.FnXMLInAttrFrmt(dsadd), strhduprid)
@@ -679,9 +687,11 @@ Public Class OMIntAcctMaster
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"), "")
                         End If
                     End If
-                    strDrftKeyvalue = objDAL.FuncUpdIntAcctsMst(objXMLMsg.FuncSetXMLString(ColnEntVar, dsDraftInfo, StrErrMsg), AllowOverride)
-                    StrErrMsg = strDrftKeyvalue(1)
-                    strhduprid = strDrftKeyvalue(2)
+                    If strDrftKeyvalue(0) <> "0" Then
+                        strDrftKeyvalue = objDAL.FuncUpdIntAcctsMst(objXMLMsg.FuncSetXMLString(ColnEntVar, dsDraftInfo, StrErrMsg), AllowOverride)
+                        StrErrMsg = strDrftKeyvalue(1)
+                        strhduprid = strDrftKeyvalue(2)
+                    End If
                 Else
 
                     ' When approval is required, only the modifier fields are stamped on the
@@ -1036,7 +1046,7 @@ Public Class OMIntAcctMaster
                     strAuthReturn = objDAL.FuncUpdIntAcctsMst(objXMLMsg.FuncSetXMLString(ColnEntVar, dsOMFull, StrErrMsg), AllowOverride)
                     StrErrMsg = strAuthReturn(1)
                     strhduprid = strAuthReturn(2)
-                    If dsOM.Tables("TBLCONTROL").Rows(0).Item("Address") <> "" Then
+                    If strAuthReturn(0) = "-1" AndAlso dsOM.Tables("TBLCONTROL").Rows(0).Item("Address") <> "" Then
                         FnAssignAddsToDS(dsMain, "IAC", strScrMVal, 1, dsOMFull.Tables("TBLCONTROL").Rows(0).Item("Address"), strLogDt, strUsrID, strOPRTN)
                         strAuthReturn = objAdds.FuncSetToDB(strUnqID, objTTDepr.FnXMLInAttrFrmt(dsMain), strhduprid, strOPRTN)
                         If strAuthReturn(0) = "0" Then
@@ -1124,8 +1134,10 @@ Public Class OMIntAcctMaster
                     strReturn = objAdds.FuncSetToDB(strUnqID, objTTDepr.FnXMLInAttrFrmt(dsMain), "Y", strOPRTN)
 
                 End If
-                strReturn = objDAL.FuncUpdIntAcctsMst(objXMLMsg.FuncSetXMLString(ColnEntVar, dsFnCntrlGl, StrErrMsg), AllowOverride)
-                StrErrMsg = strReturn(1)
+                If strReturn(0) <> "0" Then
+                    strReturn = objDAL.FuncUpdIntAcctsMst(objXMLMsg.FuncSetXMLString(ColnEntVar, dsFnCntrlGl, StrErrMsg), AllowOverride)
+                    StrErrMsg = strReturn(1)
+                End If
 
             End If
             If strReturn(0) = "-1" Then
@@ -1344,6 +1356,7 @@ Public Class OMIntAcctMaster
                         drFNew = DtCMessage.NewRow()
                         DtCMessage.Rows.Add(drFNew)
                         DtCMessage.Rows(0).Item("Address") = objTTDepr.FnXMLInAttrFrmt(dsFetchHDR)
+                        dtcntrl.Rows(0).Item("Address") = DtCMessage.Rows(0).Item("Address")
                         DtCMessage.TableName = "TBLCONTROL"
                         dsOM = New DataSet
                         dsOM.Tables.Add(DtCMessage)
@@ -1369,7 +1382,7 @@ Public Class OMIntAcctMaster
                         dsOM.Tables.Add(dtcntrldef)
                         dsOM.DataSetName = "DETAIL"
 
-                        objDALBSy.FnReturnRecStatusEnt(strUnqID, strLang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, "Y", "N", "N")
+                        objDALBSy.FnReturnRecStatusEnt(strUnqID, strLang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, strOprBrID, "N", "N")
 
                         '*Setting the Default string to the Obtional parameter. (Which is also an Output parameter)
                         strerrmst(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
