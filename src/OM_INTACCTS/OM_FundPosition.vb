@@ -255,7 +255,7 @@ Public Class OM_FundPosition
                             Return strAcctDetl
 
                         Case Else
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"), "")
                             strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                             strRetArry(0) = "0"
                             Return strRetArry
@@ -355,6 +355,13 @@ Public Class OM_FundPosition
 
                         If strUnAuthRet(0) = "0" Then
                             strUnAuthRet = objUnAuth.FnInsertUnAuth(strUnqID, _ParentMnuId, slNo, strOprBrID, slNo, UsrID, strEntryDt, strXMLDS)
+                            If strUnAuthRet(0) <> "-1" Then
+                                strRetArry(0) = "0"
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTDll.FNReadResource("E002", strLang, "MSG"), "")
+                                objTxn.FuncRollbackTransaction(strUnqID)
+                                strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+                                Return strRetArry
+                            End If
                         End If
 
                     End If
@@ -371,7 +378,7 @@ Public Class OM_FundPosition
 
                     If strLclRet(0) = "-1" Then
 
-                        strRetArry(0) = "-1"
+                        strRetArry(0) = "0"
 
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
@@ -429,6 +436,14 @@ Public Class OM_FundPosition
                         If strLclRet(0) <> "-1" Then
                             strResult = "0"
                         End If
+                    End If
+
+                    If strResult = "0" Then
+                        strRetArry(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTDll.FNReadResource("E002", strLang, "MSG"), "")
+                        objTxn.FuncRollbackTransaction(strUnqID)
+                        strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+                        Return strRetArry
                     End If
 
                     If lFndAltd <> lEduAid + lMdAid + lOthrs Then
@@ -525,8 +540,8 @@ Public Class OM_FundPosition
                         ElseIf lclrets(0) = "5" Then
                             MsgId = "P008"
                         End If
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, MsgId, "Process", lclstr.FNReadResource(MsgId, strLang, "MSG"), "")
                     End If
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, MsgId, "Process", lclstr.FNReadResource(MsgId, strLang, "MSG"), "")
                     strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return strRetArry
                 Case "NF", "GF"
@@ -596,6 +611,8 @@ Public Class OM_FundPosition
             Return strRetArry
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Public Function FnCallFrmUIEvent(ByVal XMLStr As String, ByVal Ctrl As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
@@ -874,7 +891,7 @@ Public Class OM_FundPosition
 
 
                 If lclRstArray(0) = "-1" Then
-                    lclRstArray = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                    lclRstArray = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                     If lclRstArray(0) = "0" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"), "")
                     End If
