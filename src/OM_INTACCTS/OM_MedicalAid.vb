@@ -278,7 +278,7 @@ Public Class OM_MedicalAid
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P020", strLang, "MSG"), "")
                             objTxn.FuncCommitTransaction(strUnqID)
                         Else
-                            strRtnVal(0) = "-1"
+                            strRtnVal(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         End If
@@ -297,7 +297,7 @@ Public Class OM_MedicalAid
                     If strDummy(0) = "1" Then
                         strLclRet = objDAL.FnApproveMedAid(strUnqID, strslno, strXmlStr, strPrntScrID)
                         If strLclRet(0) = "-1" Then
-                            strRtnVal(0) = "-1"
+                            strRtnVal(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -319,7 +319,7 @@ Public Class OM_MedicalAid
 
                     End If
 
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strAuthReason, "Process", objTDll.FNReadResource(strAuthReason, strLang, "MSG"), "")
+                    If strAuthReason <> "" Then StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strAuthReason, "Process", objTDll.FNReadResource(strAuthReason, strLang, "MSG"), "")
                     strRtnVal(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return strRtnVal
                 Case "MC"
@@ -358,8 +358,8 @@ Public Class OM_MedicalAid
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
                             objTxn.FuncCommitTransaction(strUnqID)
                         Else
-                            strRtnVal(0) = "-1"
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
+                            strRtnVal(0) = "0"
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
 
                         End If
@@ -424,7 +424,7 @@ Public Class OM_MedicalAid
             strLclRet = objDAL.FnDeleteMedAd(strUnqID, strlSlno, strxmlstring)
 
             If strLclRet(0) = "-1" Then
-                strRtnVal(0) = "-1"
+                strRtnVal(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                 objTxn.FuncRollbackTransaction(strUnqID)
             Else
@@ -437,6 +437,8 @@ Public Class OM_MedicalAid
             Return strRtnVal
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
 
 
@@ -725,7 +727,7 @@ Public Class OM_MedicalAid
             If strTemp1(0) = "-1" Then
                 strTemp2 = objUnAuth.FnChkApprv(strUnqID, strMnuID)
                 If strTemp2(0) = "-1" Then
-                    strTemp2 = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                    strTemp2 = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                     If strTemp2(0) = "0" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"), "")
                     End If
