@@ -142,14 +142,14 @@ Public Class OM_PanelLawyer
                     End If
                 End If
                 strLclRet = objDAL.FuncINT_sPanelLawyer(temp1, strSlNo, strUnqID)
-                ' A DAL result of "-1" shows the P020 message; anything else shows P006 text and
-                ' rolls back. Slot 0 is "-1" on both paths, so only the message tells them apart.
+                ' A DAL result of "-1" shows the P020 message; anything else shows E001, sets
+                ' slot 0 to "0" and rolls back.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"))
                 Else
-                    StrRet(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -187,14 +187,14 @@ Public Class OM_PanelLawyer
 
                 strLclRet = objDAL.FuncINT_sModPanelLawyer(strUnqID, strSlNo, temp)
 
-                ' Both outcomes show P001; only the commit or rollback differs.
+                ' Success shows P001 and commits; failure shows E001 and rolls back.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -207,22 +207,30 @@ Public Class OM_PanelLawyer
                 Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
                 ' FnApprove result "1" applies the approval through the DAL, "2" shows P014, and
                 ' "3" shows P007 and marks the transaction for rollback in Finally. Any other
-                ' result leaves strMsgID as an earlier call on this instance set it.
+                ' result leaves strMsgID and slot 0 as an earlier call on this instance set them;
+                ' no message is added while strMsgID is empty.
                 Dim StrValue() As String = objApprval.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, StrBusDt)
                 If StrValue(0) = "1" Then
                     strLclRet = objDAL.FnHO_sApprovePanelLawyer(strUnqID, strSlNo, temp1)
                     If strLclRet(0) = "-1" Then
                         strMsgID = "P003"
+                        StrRet(0) = "-1"
                     Else
-                        strMsgID = "P003"
+                        strMsgID = "E001"
+                        StrRet(0) = "0"
+                        StrCommitFld = "0"
                     End If
                 ElseIf StrValue(0) = "2" Then
                     strMsgID = "P014"
+                    StrRet(0) = "0"
                 ElseIf StrValue(0) = "3" Then
                     strMsgID = "P007"
+                    StrRet(0) = "0"
                     StrCommitFld = "0"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTTDepr.FNReadResource(strMsgID, strlang, "MSG"))
+                If strMsgID <> "" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTTDepr.FNReadResource(strMsgID, strlang, "MSG"))
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             ElseIf strOPRTN = "R" Then
@@ -235,7 +243,7 @@ Public Class OM_PanelLawyer
                 ' commit.
                 If strLclRet(0) = "-1" Then
 
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -251,11 +259,12 @@ Public Class OM_PanelLawyer
 
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs after each branch's own commit or rollback. StrCommitFld starts as "-1"
-            ' and only an approve result of "3" sets it to "0", so every other path ends with a
-            ' commit call here before the connection is closed.
+            ' and only an approve result of "3", a failed approval or an error sets it to "0", so
+            ' every other path ends with a commit call here before the connection is closed.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
@@ -339,6 +348,7 @@ Public Class OM_PanelLawyer
                     Dim strBusDt As String
 
                     strBusDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
+                    strLclRet(0) = "-1"
                     StrRet = objDAL.FuncINT_sSELPanelLawyer(strUnqID, strSlNo, AllowOverride)
 
                     dsAdd = New DataSet
@@ -352,8 +362,8 @@ Public Class OM_PanelLawyer
 
 
                     StrRet(0) = "-1"
-                    ' strLclRet is a class field not set on this path, so this test sees whatever
-                    ' an earlier call on the instance left in it.
+                    ' strLclRet(0) is reset to "-1" earlier on this path, so this test does not
+                    ' see what an earlier call on the instance left in it.
                     If strLclRet(0) = "0" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strlang, "MSG"))
                         strLclRet(0) = "1"
@@ -365,9 +375,9 @@ Public Class OM_PanelLawyer
                         Return strLclRet
                     End If
                 Else
-                    ' The message is tagged V194 but its text is read from resource V038 in en-US,
-                    ' whatever the user's language.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"))
+                    ' The message is tagged V194 and its text is read from resource V194 in the
+                    ' user's language.
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"))
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet
@@ -473,7 +483,6 @@ Public Class OM_PanelLawyer
 
             objBL.ScrXmlSchema = _ScrXmlSchema
 
-            objtxn.FuncCreateConnection(strUnqID, strconn)
             Dim strScrMnVal As String
             Dim strTblName As String
             Dim StrScrCd As String
@@ -485,10 +494,10 @@ Public Class OM_PanelLawyer
             Dim temp As String
             temp = objTDll.FnDSToXML(dsRtn)
             strLclRet = objDAL.FnHO_sDeletePanelLawyer(strUnqID, strSlNo, temp)
-            ' A DAL result of "-1" shows E001 and rolls back; anything else shows P002 and
-            ' commits. Slot 0 is "-1" either way.
+            ' A DAL result of "-1" shows E001, sets slot 0 to "0" and rolls back; anything else
+            ' shows P002 and commits.
             If strLclRet(0) = "-1" Then
-                StrSendXMl(0) = "-1"
+                StrSendXMl(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
@@ -500,6 +509,8 @@ Public Class OM_PanelLawyer
             Return StrSendXMl
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)
