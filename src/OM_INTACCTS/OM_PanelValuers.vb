@@ -311,7 +311,7 @@ Namespace OM_INTACCTS
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -364,8 +364,8 @@ Namespace OM_INTACCTS
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else 'If the value is not "-1" then the data is not updated 
-                        StrRet(0) = "-1"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+                        StrRet(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -392,7 +392,7 @@ Namespace OM_INTACCTS
                         strLclRet = objDAL.FnApprovePanelValuers(strUnqID, strSlNo, strApprvXml)
 
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            StrRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -402,6 +402,7 @@ Namespace OM_INTACCTS
                         End If
 
                     Else
+                        StrRet(0) = "0"
 
                         If strRetValue(0) = "2" Then
                             strmsg = "P014"
@@ -414,7 +415,9 @@ Namespace OM_INTACCTS
                         End If
 
                     End If
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strmsg, "Process", objFTheDll.FNReadResource(strmsg, strlang, "MSG"), "")
+                    If strmsg <> "" Then
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strmsg, "Process", objFTheDll.FNReadResource(strmsg, strlang, "MSG"), "")
+                    End If
 
 
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -431,7 +434,7 @@ Namespace OM_INTACCTS
                     strLclRet = objDAL.FnRejectPanelValuers(strUnqID, strSlNo, strRejXml)
 
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -446,6 +449,7 @@ Namespace OM_INTACCTS
                 End If
 
             Catch ex As Exception
+                StrCommitFld = "0"
                 Throw
             Finally
                 'Final Transaction is done based on return value
@@ -557,6 +561,7 @@ Namespace OM_INTACCTS
 
                         Dim strSelRet(2) As String
                         BusnsDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
+                        strLclRet(0) = "-1"
 
                         StrRet = objDAL.FuncINT_sSELPanelValuers(strUnqID, strSlNo, AllowOverride)
 
@@ -581,7 +586,7 @@ Namespace OM_INTACCTS
                             Return strLclRet
                         End If
                     Else
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                         StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                         StrRet(0) = "0"
                         Return StrRet
@@ -685,8 +690,6 @@ Namespace OM_INTACCTS
                 objtxn.FuncCreateConnection(strUnqID, strconn)
                 objBL.ScrXmlSchema = _ScrXmlSchema     'Call Schema details
 
-                objtxn.FuncCreateConnection(strUnqID, strconn)
-
                 strTblName = "INT_tAcctMst" 'for core
                 strScrMnVal = dsRtn.Tables(0).Rows(0)("SLNo") 'for core
 
@@ -697,7 +700,7 @@ Namespace OM_INTACCTS
                 strLclRet = objDAL.FnDeletePanelValuers(strUnqID, strSlNo, strDelObject)
 
                 If strLclRet(0) = "-1" Then
-                    Ret(0) = "-1"
+                    Ret(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -712,6 +715,8 @@ Namespace OM_INTACCTS
             Catch
                 Throw
 
+            Finally
+                objtxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
 #End Region
