@@ -207,7 +207,7 @@ Public Class OM_Solatium
                         ArrDalRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return ArrDalRet
                     Else
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"))
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"))
                         strMsgCodes(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         strMsgCodes(0) = "0"
                         Return strMsgCodes
@@ -319,7 +319,7 @@ Public Class OM_Solatium
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P020", strLang, "MSG"))
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        arrStrOPCode(0) = "-1"
+                        arrStrOPCode(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P006", strLang, "MSG"))
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -334,7 +334,7 @@ Public Class OM_Solatium
                     If arrApprRet(0) = "1" Then
                         strLclRet = objDAL.FnApproveSolatium(strUnqID, strSlNo, strXMLStr, strUnAuthXML)
                         If (strLclRet(0) = "-1") Then
-                            arrStrOPCode(0) = "-1"
+                            arrStrOPCode(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -344,6 +344,7 @@ Public Class OM_Solatium
                         End If
 
                     Else
+                        arrStrOPCode(0) = "0"
                         Select Case arrApprRet(0)
                             Case "2"
                                 strApprMsgCode = "P014"
@@ -353,9 +354,11 @@ Public Class OM_Solatium
                                 strApprMsgCode = "V040"
                             Case "5"
                                 strApprMsgCode = "P008"
+                            Case Else
+                                strApprMsgCode = "E002"
                         End Select
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strApprMsgCode, "Process", objTDll.FNReadResource(strApprMsgCode, strLang, "MSG"))
                     End If
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strApprMsgCode, "Process", objTDll.FNReadResource(strApprMsgCode, strLang, "MSG"))
                     arrStrOPCode(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return arrStrOPCode
 
@@ -364,7 +367,7 @@ Public Class OM_Solatium
                     strXMLAppr = objTDll.FnDSToXML(dsOM)
                     strLclRet = objDAL.FnRejectSolatium(strUnqID, strSlNo, strXMLAppr, strUnAuthXML)
                     If strLclRet(0) = "-1" Then
-                        arrStrOPCode(0) = "-1"
+                        arrStrOPCode(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"))
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -411,8 +414,8 @@ Public Class OM_Solatium
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"))
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        arrStrOPCode(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"))
+                        arrStrOPCode(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
 
@@ -464,7 +467,7 @@ Public Class OM_Solatium
 
             strLclRet = objDAL.FnDeleteSolatium(strUnqID, strSlNo, strPkValue)
             If strLclRet(0) = "-1" Then
-                arrStrOPCode(0) = "-1"
+                arrStrOPCode(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                 objTxn.FuncRollbackTransaction(strUnqID)
             Else
@@ -479,6 +482,8 @@ Public Class OM_Solatium
 
         Catch
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
@@ -790,7 +795,7 @@ Public Class OM_Solatium
 
                 arrRetCode = objUnAuth.FnChkApprv(strUnqID, strMnuID)
                 If arrRetCode(0) = "-1" Then
-                    arrRetCode = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                    arrRetCode = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                     If arrRetCode(0) = "0" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"))
                     End If
