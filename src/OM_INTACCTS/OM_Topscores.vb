@@ -326,7 +326,7 @@ Public Class OM_Topscores
                         SubScrArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return SubScrArr
                     Else
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"), "")
                         ReturnArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         ReturnArr(0) = "0"
                         Return ReturnArr
@@ -396,15 +396,14 @@ Public Class OM_Topscores
                     End If
 
                     strLclRet = objDAL.FnInsertTopScr(strUnqID, SlNo, DataXML)
-                    ' Slot 0 is "-1" in both branches. Only the message and the commit or rollback
-                    ' show whether the insert worked.
+                    ' Slot 0 is "-1" when the insert worked and "0" when it was rolled back.
                     If strLclRet(0) = "-1" Then
                         ReturnArr(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P020", strLang, "MSG"), "")
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        ReturnArr(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
+                        ReturnArr(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
                     ReturnArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
@@ -442,16 +441,16 @@ Public Class OM_Topscores
                         End If
                     End If
 
-                    ' Status is "-1" in both branches and the message text is P001 either way.
-                    ' Only commit versus rollback shows the outcome.
+                    ' The update commits only when both the queue entry and the update worked;
+                    ' otherwise it rolls back with E001 and status "0".
                     strLclRet = objDAL.FnUpTopScr(strUnqID, SlNo, DataXML1)
-                    If strLclRet(0) = "-1" Then
+                    If strLclRet(0) = "-1" And strAuthDtTym <> "0" Then
                         ReturnArr(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        ReturnArr(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
+                        ReturnArr(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
                     ReturnArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
@@ -472,7 +471,7 @@ Public Class OM_Topscores
                         ' branches above.
                         strLclRet = objDAL.FnApproveTopScr(strUnqID, SlNo, DataXML)
                         If strLclRet(0) = "-1" Then
-                            ReturnArr(0) = "-1"
+                            ReturnArr(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -490,8 +489,10 @@ Public Class OM_Topscores
                         ElseIf AprvRet(0) = "5" Then
                             strMsgID = "P008"
                         End If
+                        ReturnArr(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objDev.FNReadResource(strMsgID, strLang, "MSG"), "")
+                        objTxn.FuncRollbackTransaction(strUnqID)
                     End If
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objDev.FNReadResource(strMsgID, strLang, "MSG"), "")
                     ReturnArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return ReturnArr
 
@@ -501,7 +502,7 @@ Public Class OM_Topscores
                     ' As with approve, a "-1" from the DAL rolls back and any other value commits
                     ' with P004.
                     If strLclRet(0) = "-1" Then
-                        ReturnArr(0) = "-1"
+                        ReturnArr(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -526,8 +527,8 @@ Public Class OM_Topscores
     End Function
 
     ''' <summary>
-    ''' Deletes the record named by TBLCONTROL.Slno. Status is "-1" whatever happens; a "-1" from
-    ''' the DAL rolls back with E001, and any other value commits with P002.
+    ''' Deletes the record named by TBLCONTROL.Slno. A "-1" from the DAL rolls back with E001 and
+    ''' status "0", and any other value commits with P002 and status "-1".
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal XMLStr As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Dim strCustomerId, SlNo, strLogDt As String
@@ -555,7 +556,7 @@ Public Class OM_Topscores
 
             strLclRet = objDAL.FnDeleteTopScr(strUnqID, SlNo, strCustomerId)
             If strLclRet(0) = "-1" Then
-                DelArr(0) = "-1"
+                DelArr(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                 objTxn.FuncRollbackTransaction(strUnqID)
             Else
@@ -567,6 +568,8 @@ Public Class OM_Topscores
             Return DelArr
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
