@@ -180,6 +180,7 @@ Public Class OM_Uniforms
             strVal = dsOM.Tables("TBLCONTROL").Rows(0)("Slno")
             strPKID = dsOM.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
             strScrMnVal = dsOM.Tables(0).Rows(0)("Slno")
+            strScrMVal = strScrMnVal
             strTblName = dsOM.Tables(0).TableName
 
             Select Case strOPRTN
@@ -292,9 +293,9 @@ Public Class OM_Uniforms
                         RetXML(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return RetXML
                     Else
-                        ' This message is logged under code V194, but its text is read from
-                        ' resource V038 in en-US whatever strLang holds.
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        ' This message is logged under code V194 and its text is read from
+                        ' resource V194 in the user's language.
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"), "")
                         RetDet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         RetDet(0) = "0"
                         Return RetDet
@@ -348,6 +349,7 @@ Public Class OM_Uniforms
 
             strVal = dsOM.Tables("TBLCONTROL").Rows(0).Item("Slno")
             strScrMnVal = dsOM.Tables("TBLCONTROL").Rows(0).Item("SlNo")
+            strScrMVal = strScrMnVal
             strTblName = dsOM.Tables(0).TableName
             _ParentMnuId = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
             strCrtdBy = dsOM.Tables("TBLCONTROL").Rows(0).Item("SlNo")
@@ -375,7 +377,7 @@ Public Class OM_Uniforms
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P020", strLang, "MSG"), "")
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        RetXML(0) = "-1"
+                        RetXML(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -417,8 +419,8 @@ Public Class OM_Uniforms
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
                         objTxn.FuncCommitTransaction(strUnqID)
                     Else
-                        RetXML(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
+                        RetXML(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     End If
                     RetXML(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
@@ -439,7 +441,7 @@ Public Class OM_Uniforms
 
 
                         If strLclRet(0) = "-1" Then
-                            RetXML(0) = "-1"
+                            RetXML(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -461,8 +463,9 @@ Public Class OM_Uniforms
                         ElseIf Ret(0) = "5" Then
                             strMsgID = "P008"
                         End If
+                        RetXML(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objstr.FNReadResource(strMsgID, strLang, "MSG"), "")
                     End If
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objstr.FNReadResource(strMsgID, strLang, "MSG"), "")
                     RetXML(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return RetXML
 
@@ -472,7 +475,7 @@ Public Class OM_Uniforms
                     strLclRet = objDAL.FnRejectUniform(strUnqID, strVal, Rej)
 
                     If strLclRet(0) = "-1" Then
-                        RetXML(0) = "-1"
+                        RetXML(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -530,7 +533,7 @@ Public Class OM_Uniforms
             strlclret = objDAL.FnDeleteUniform(strUnqID, strVal, ViewXML)
 
             If strlclret(0) = "-1" Then
-                RetXML(0) = "-1"
+                RetXML(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                 objTxn.FuncRollbackTransaction(strUnqID)
             Else
@@ -542,6 +545,8 @@ Public Class OM_Uniforms
             Return RetXML
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Public Function FnCallFrmUIEvent(ByVal XMLStr As String, ByVal Ctrl As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
@@ -875,7 +880,7 @@ Public Class OM_Uniforms
                 ' queue. Any other answer counts as done without queueing.
                 strlcret = objUnAuth.FnChkApprv(strUnqID, strMnuID)
                 If strlcret(0) = "-1" Then
-                    strlcret = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                    strlcret = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                     If strlcret(0) = "0" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"), "")
                     End If
