@@ -26,7 +26,7 @@ Partial Public Class OM_HOOpeningEntry
     ''' <summary>
     ''' Computes the adjustment charge for row intChrg of DsChrg, then adds it to the matching
     ''' allocation rows of DsAppr. The rows are changed in place, and the same DataSet is returned.
-    ''' If any error occurs, the function returns Nothing.
+    ''' If any error occurs, the exception is passed on to the caller.
     ''' </summary>
     Private Function FnAppendAdjChrgs(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByVal DsAppr As DataSet) As DataSet
         Try
@@ -65,6 +65,7 @@ Partial Public Class OM_HOOpeningEntry
             Next
             Return objCloanacntAlloctxn
         Catch objExp As Exception
+            Throw
         End Try
     End Function
 #End Region
