@@ -66,10 +66,18 @@ Partial Public Class OM_HOOpeningEntry
                             ' Demand details are updated for LS42, LS92 and LS90. The loan amount
                             ' update runs only for LS42.
                             arrApprvdet = objDalTxn.Fn_LON_sDmdDetl_App(strUniqueID, strMnuId, intInsGrp.ToString, strOprBrID, strBsnsXML)
+                            If arrApprvdet(0) = "0" Then
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, arrApprvdet(1), "ERROR", objXMLMsg.FnGetMsg(arrApprvdet(1), strLang, "", "", _ScrXmlCaption), "")
+                                blnTxnSuccess = False
+                            End If
 
                         End If
                         If strScrID = "LS42" Then
                             arrApprvdet = objDalTxn.Fn_LON_sLnAmtUPD_App(strUniqueID, strMnuId, strBsnsXML)
+                            If arrApprvdet(0) = "0" Then
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, arrApprvdet(1), "ERROR", objXMLMsg.FnGetMsg(arrApprvdet(1), strLang, "", "", _ScrXmlCaption), "")
+                                blnTxnSuccess = False
+                            End If
                         End If
                         ' If the distinct-account fetch does not return "-1", no schedules are
                         ' built. The ledger approval below still runs, because blnTxnSuccess stays
@@ -113,6 +121,10 @@ Partial Public Class OM_HOOpeningEntry
                                         strIRXml = ""
                                     End If
                                     arrAppldet = objDalTxn.Fn_LON_sFirstDisbDt_UPD(strUniqueID, strBsnsXML, strIRXml, strUserID, strBusnDt)
+                                    If arrAppldet(0) = "0" Then
+                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, arrAppldet(1), "ERROR", objXMLMsg.FnGetMsg(arrAppldet(1), strLang, "", "", _ScrXmlCaption), "")
+                                        blnTxnSuccess = False
+                                    End If
                                     ' If no slab is found, strIrid and strIrsrc stay unset and are
                                     ' passed as such to the schedule inserts.
                                     arrInt = objparam.FNGetAcctREVSlabROI(strUniqueID, strOprBrID, strPrdID, strAcctID, strBusnDt)
@@ -133,6 +145,8 @@ Partial Public Class OM_HOOpeningEntry
                             ' transaction rolls back.
                             For intcntr = 0 To dsAcct.Tables(0).Rows.Count - 1
                                 Dim dvLable As New DataView(dsApprvDetl.Tables(0))
+                                Dim arrSchFail() As String = Nothing
+                                arrAppldet(0) = "-1"
                                 ' The filter is set on the table's DefaultView, not on dvLable.
                                 ' DefaultView(0) is therefore the first approval row matching this
                                 ' account. If no row matches, indexing throws and everything rolls
@@ -179,18 +193,21 @@ Partial Public Class OM_HOOpeningEntry
                                             ' written: the first instalment at EffectDt and the
                                             ' rest from strRestTenureDt. Otherwise a zero-amount
                                             ' row at the business date comes first. Each insert
-                                            ' overwrites arrAppldet, so the check after the
-                                            ' branches sees only the last insert's result.
+                                            ' overwrites arrAppldet; a failed earlier insert is
+                                            ' kept in arrSchFail for the check after the branches.
                                             If strBusnDt = dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt") Then
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt"), strPrinc, strIntSrvc, strTot, strLogDt, strUserID, strIrid, strIrsrc)
+                                                If arrAppldet(0) = "0" Then arrSchFail = arrAppldet
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, strRestTenureDt, strRestPrin, strRestInt, strRestInst, strLogDt, strUserID, strIrid, strIrsrc)
 
                                             Else
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+                                                If arrAppldet(0) = "0" Then arrSchFail = arrAppldet
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt"), strPrinc, strIntSrvc, strTot, strLogDt, strUserID, strIrid, strIrsrc)
+                                                If arrAppldet(0) = "0" Then arrSchFail = arrAppldet
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, strRestTenureDt, strRestPrin, strRestInt, strRestInst, strLogDt, strUserID, strIrid, strIrsrc)
 
@@ -208,6 +225,7 @@ Partial Public Class OM_HOOpeningEntry
                                                 ' ids. The DBM zero row below keeps strIrid and
                                                 ' strIrsrc.
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+                                                If arrAppldet(0) = "0" Then arrSchFail = arrAppldet
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt"), "0", "0", strTot, strLogDt, strUserID, strIrid, strIrsrc)
                                             End If
@@ -220,6 +238,7 @@ Partial Public Class OM_HOOpeningEntry
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt"), strPrinc, "0", strTot, strLogDt, strUserID, strIrid, strIrsrc)
                                             Else
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, strIrid, strIrsrc)
+                                                If arrAppldet(0) = "0" Then arrSchFail = arrAppldet
 
                                                 arrAppldet = objSchld.FnInsertSchDetls(strUniqueID, dvLable.Table.DefaultView(0).Item("BrID"), dvLable.Table.DefaultView(0).Item("PrdID"), dvLable.Table.DefaultView(0).Item("AcctID"), dsLnAcct.Tables(0).Rows(intcntr).Item("LnAmt"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureDays"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureMonths"), dsLnAcct.Tables(0).Rows(intcntr).Item("TenureYears"), strBusnDt, dsLnAcct.Tables(0).Rows(intcntr).Item("EffectDt"), strPrinc, "0", strTot, strLogDt, strUserID, strIrid, strIrsrc)
 
@@ -242,6 +261,7 @@ Partial Public Class OM_HOOpeningEntry
 
                                 ' Failures do not stop the loop. Every failing account is appended
                                 ' as BrID|PrdID|AcctID, and the ledger posting is skipped.
+                                If arrSchFail IsNot Nothing Then arrAppldet = arrSchFail
                                 If arrAppldet(0) = "0" Then
                                     strScreenText = objXMLMsg.FnGetMsg(arrAppldet(1), strLang, "", "", _ScrXmlCaption)
                                     strScreenText = strScreenText + " " + dvLable.Table.DefaultView(0).Item("BrID") + "|" + dvLable.Table.DefaultView(0).Item("PrdID") + "|" + dvLable.Table.DefaultView(0).Item("AcctID")
@@ -281,14 +301,20 @@ Partial Public Class OM_HOOpeningEntry
                                     End If
 
                                     strMsgID = "P003"
-                                    ' Forces the commit branch below.
-                                    arrAppldet(0) = "-1"
+                                    ' Forces the commit branch below once the delete has succeeded.
+                                    If arrAppldet(0) <> "0" Then
+                                        arrAppldet(0) = "-1"
+                                    Else
+                                        StrErrMsg = arrAppldet(1)
+                                    End If
 
                                     ' The parent's pending record is removed only for LS42 when a
                                     ' parent menu is set.
                                     If strScrID = "LS42" And _ParentMnuId <> "" Then
                                         FnDelParentFrmUnAuth()
                                     End If
+                                Else
+                                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, arrAppldet(1), "ERROR", objXMLMsg.FnGetMsg(arrAppldet(1), strLang, "", "", _ScrXmlCaption), "")
                                 End If
                             End If
                         Else
@@ -310,7 +336,8 @@ Partial Public Class OM_HOOpeningEntry
                         arrAppldet(0) = "-1"
                     End If
                 Else
-                    ' The approval check failed; this rolls back without adding a message.
+                    ' The approval check failed; this rolls back with its message.
+                    StrErrMsg = arrAppldet(1)
                     arrAppldet(0) = "0"
                 End If
             Else
