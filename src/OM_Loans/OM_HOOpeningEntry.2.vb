@@ -45,7 +45,7 @@ Namespace OM_Loans
                             ' intPrevFlag never goes back to 0 inside the loops, so one call adds
                             ' at most one voucher row. The first row whose OptnTypeID is not 1 and
                             ' whose overdue is negative opens it. Every later qualifying row is
-                            ' folded into that same row.
+                            ' folded into that same row once, when paired with itself.
                             If intPrevFlag = 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") < 0 Then
                                 intPrevFlag = 2
                                 srGridR = DsXsInt.Tables(0).NewRow
@@ -138,16 +138,16 @@ Namespace OM_Loans
                                     DsApp.Tables("ApprRec").Rows(intPrApp).Item("PrevPendingAmt") = 0
                                 End If
                                 MainHeaddr = Nothing
-                            ElseIf intPrevFlag <> 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") < 0 Then
+                            ElseIf intPrevFlag <> 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") < 0 And DsApp.Tables("ApprRec").Rows(intPrApp) Is dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Row Then
                                 ' This is the row opened earlier in this call, since nothing else
                                 ' in these loops adds rows. ApprRec amounts of rows folded in here
                                 ' are not cleared.
                                 With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
-                                    ' The rounded overdue is added with its own sign. The row's GL
+                                    ' The rounded overdue is added sign-flipped, as on opening. The row's GL
                                     ' head column for this entry is overwritten with that amount,
                                     ' not added to.
-                                    .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2)
-                                    .Item(DsApp.Tables("ApprRec").Rows(intPrApp).Item("GLHeadName")) = Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2)
+                                    .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2) * -1
+                                    .Item(DsApp.Tables("ApprRec").Rows(intPrApp).Item("GLHeadName")) = Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2) * -1
                                 End With
                             End If
                         End If
@@ -185,9 +185,8 @@ Namespace OM_Loans
                     For intPrApp As Integer = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
 
                         If DsApp.Tables("ApprRec").Rows(intPrApp).Item("BrID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(intPrApp).Item("PrdID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(intPrApp).Item("AcctID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(intPrApp).Item("OptnTypeID") = dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") Then
-                            ' Opening the row accepts any nonzero overdue, but folding in below
-                            ' still needs a negative one. Positive overdues after the first are
-                            ' therefore skipped.
+                            ' Opening the row and folding in below both accept any nonzero
+                            ' overdue.
                             If intPrevFlag = 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") <> 0 Then
                                 intPrevFlag = 2
                                 srGridR = DsXsInt.Tables(0).NewRow
@@ -258,7 +257,7 @@ Namespace OM_Loans
                                     DsApp.Tables("ApprRec").Rows(intPrApp).Item("PrevPendingAmt") = 0
                                 End If
                                 MainHeaddr = Nothing
-                            ElseIf intPrevFlag <> 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") < 0 Then
+                            ElseIf intPrevFlag <> 0 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OptnTypeID") <> 1 And dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt") <> 0 And DsApp.Tables("ApprRec").Rows(intPrApp) Is dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Row Then
                                 With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                     .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2)
                                     .Item(DsApp.Tables("ApprRec").Rows(intPrApp).Item("GLHeadName")) = Math.Round(dvFinancialSummary.Table.DefaultView(intDMdDdXsInt).Item("OverDueAmt"), 2)
