@@ -27,6 +27,7 @@ Partial Public Class OM_HOOpeningEntry
             Dim rowMaxIdx As Integer
             Dim deletedValue As Double
             Dim deletedValue1 As String
+            Dim drAcc1 As DataRow
             ' TBLCONTROL and LON_tInstLdgrHdr must each have at least one row. Only row 0 is read.
             strPendingApp = dsLon.Tables("TBLCONTROL").Rows(0).Item("PendingApp")
             strActualApp = dsLon.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
@@ -46,6 +47,7 @@ Partial Public Class OM_HOOpeningEntry
                 If dvActualApp.Table.DefaultView.Count > 0 Then
                     rowMaxIdx = dsAcc.Tables(0).Rows.Count - 1
                     For rowIdx = 0 To rowMaxIdx
+                        If rowIdx > rowMaxIdx Then Exit For
                         ' RemoveAt shifts later rows up, so the index and the upper bound both
                         ' step back by one to recheck the same position. The last row gets its own
                         ' branch, which exits the loop instead of stepping past the end.
@@ -84,19 +86,21 @@ Partial Public Class OM_HOOpeningEntry
                 End If
 
                 For i = 0 To dsPend.Tables("ApprRec").Rows.Count - 1
-                    ' Rows are paired by position i. A row is reduced only when branch, product,
-                    ' account and operation type all match at the same index.
-                    If dsPend.Tables("ApprRec").Rows(i).Item("BrID") = dsAcc1.Tables("ApprRec").Rows(i).Item("BrID") And dsPend.Tables("ApprRec").Rows(i).Item("PrdID") = dsAcc1.Tables("ApprRec").Rows(i).Item("PrdID") And dsPend.Tables("ApprRec").Rows(i).Item("AcctID") = dsAcc1.Tables("ApprRec").Rows(i).Item("AcctID") And dsPend.Tables("ApprRec").Rows(i).Item("OptnTypeID") = dsAcc1.Tables("ApprRec").Rows(i).Item("OptnTypeID") Then
+                    ' A row is reduced only when the stored rows hold one with the same branch,
+                    ' product, account and operation type.
+                    drAcc1 = FnFindApprRow(dsAcc1, dsPend.Tables("ApprRec").Rows(i))
+                    If Not drAcc1 Is Nothing Then
                         ' The already-appropriated amount is taken from PrevPendingAmt first and
                         ' then from CurrPendingAmt. If it exceeds a bucket, that bucket is set to
                         ' 0. Example: OptnAmt 60, Prev 100, Curr 80 gives Prev 40, Curr 80 and
                         ' PendAmt 120.
-                        deletedValue = Math.Round(CDbl(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt")), 2)
-                        dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(CDbl(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt")), 2)
+                        deletedValue = Math.Round(CDbl(drAcc1.Item("OptnAmt")), 2)
+                        dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(CDbl(drAcc1.Item("OptnAmt")), 2)
                         If deletedValue <= Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) Then
                             dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) - deletedValue
                             deletedValue = 0.0
-                        Else : dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
+                        Else : deletedValue = deletedValue - Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2)
+                            dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
                         End If
                         If deletedValue <= Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) Then
                             dsPend.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) - deletedValue
@@ -134,8 +138,11 @@ Partial Public Class OM_HOOpeningEntry
                     Return "-1"
                 End If
             Else
-                dsAcc = objTdll.FnXMLToDS(strActualApp, "")
-                dvActualApp = New DataView(dsAcc.Tables(0))
+                If strScrID = "LS12" Or strScrID = "LS25" Then
+                    dsPend = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt_Colln(strUniqueID, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("ValueDt"), OprtnType, dsLon.Tables("TBLCONTROL").Rows(0).Item("RepayAmt")), "")
+                Else
+                    dsPend = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt_Colln(strUniqueID, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, OprtnType, dsLon.Tables("TBLCONTROL").Rows(0).Item("RepayAmt")), "")
+                End If
                 If dsPend.Tables.Count <> 0 Then
                     If dsPend.Tables(0).Rows.Count <> 0 Then
                         ' A single-column result is not treated as appropriation data. Both
@@ -145,9 +152,10 @@ Partial Public Class OM_HOOpeningEntry
                                 Fn_SAM_sFrameChrgs_chl(strUniqueID, dsLon, "BCSH", dsPend)
                             End If
                             For i = 0 To dsPend.Tables("ApprRec").Rows.Count - 1
-                                If dsPend.Tables("ApprRec").Rows(i).Item("BrID") = dsAcc1.Tables("ApprRec").Rows(i).Item("BrID") And dsPend.Tables("ApprRec").Rows(i).Item("PrdID") = dsAcc1.Tables("ApprRec").Rows(i).Item("PrdID") And dsPend.Tables("ApprRec").Rows(i).Item("AcctID") = dsAcc1.Tables("ApprRec").Rows(i).Item("AcctID") And dsPend.Tables("ApprRec").Rows(i).Item("OptnTypeID") = dsAcc1.Tables("ApprRec").Rows(i).Item("OptnTypeID") Then
-                                    deletedValue = Math.Round(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt"), 2)
-                                    dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(dsAcc1.Tables("ApprRec").Rows(i).Item("OptnAmt"), 2)
+                                drAcc1 = FnFindApprRow(dsAcc1, dsPend.Tables("ApprRec").Rows(i))
+                                If Not drAcc1 Is Nothing Then
+                                    deletedValue = Math.Round(drAcc1.Item("OptnAmt"), 2)
+                                    dsPend.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(drAcc1.Item("OptnAmt"), 2)
                                     If deletedValue <= Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) Then
                                         dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(dsPend.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) - deletedValue
                                         deletedValue = 0.0
@@ -182,6 +190,19 @@ Partial Public Class OM_HOOpeningEntry
         End Try
     End Function
 
+    ''' <summary>
+    ''' Returns the ApprRec row of dsAppr with the same branch, product, account and operation
+    ''' type as drPend, or Nothing when there is none.
+    ''' </summary>
+    Private Function FnFindApprRow(ByVal dsAppr As DataSet, ByVal drPend As DataRow) As DataRow
+        If Not dsAppr.Tables.Contains("ApprRec") Then Return Nothing
+        For Each drAppr As DataRow In dsAppr.Tables("ApprRec").Rows
+            If drAppr.Item("BrID") = drPend.Item("BrID") And drAppr.Item("PrdID") = drPend.Item("PrdID") And drAppr.Item("AcctID") = drPend.Item("AcctID") And drAppr.Item("OptnTypeID") = drPend.Item("OptnTypeID") Then
+                Return drAppr
+            End If
+        Next
+        Return Nothing
+    End Function
 
 End Class
 End Namespace
