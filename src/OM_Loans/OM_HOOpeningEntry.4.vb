@@ -119,11 +119,12 @@ Partial Public Class OM_HOOpeningEntry
                                 ' PrevPendingAmt first, then from CurrPendingAmt. With
                                 ' PrevPendingAmt 100, CurrPendingAmt 50 and TxnAmt 30, the result
                                 ' is 70 and 50, so PendAmt is 120. An amount above PrevPendingAmt
-                                ' sets it to 0 and is then compared in full with CurrPendingAmt.
+                                ' sets it to 0 and the remainder is compared with CurrPendingAmt.
                                 If dblamt <= ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt") Then
                                     ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt") = Math.Round(ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt"), 2) - dblamt
                                     dblamt = 0
                                 Else
+                                    dblamt = dblamt - Math.Round(ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt"), 2)
                                     ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt") = 0
                                 End If
                                 If dblamt <= ds.Tables("ApprRec").Rows(j).Item("CurrPendingAmt") Then
@@ -201,6 +202,7 @@ Partial Public Class OM_HOOpeningEntry
                             ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt") = Math.Round(ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt"), 2) - dblamt
                             dblamt = 0
                         Else
+                            dblamt = dblamt - Math.Round(ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt"), 2)
                             ds.Tables("ApprRec").Rows(j).Item("PrevPendingAmt") = 0
                         End If
                         If dblamt <= ds.Tables("ApprRec").Rows(j).Item("CurrPendingAmt") Then
