@@ -82,10 +82,12 @@ Namespace OM_Loans
                             TempDs = objTdll.FnXMLToDS(strBsnsXML, "")
                             Dim intcunt As Integer
                             For intcunt = 0 To TempDs.Tables(0).Rows.Count - 1
-                                ' An Auto row takes its AutoCr from the row after it, so an Auto
-                                ' row is expected never to be the last row of the grid.
+                                ' An Auto row takes its AutoCr from the row after it, when there
+                                ' is one. An Auto row in last position keeps its own AutoCr.
                                 If TempDs.Tables(0).Rows(intcunt)("Purpose") = "Auto" Then
-                                    TempDs.Tables(0).Rows(intcunt)("AutoCr") = TempDs.Tables(0).Rows(intcunt + 1)("AutoCr")
+                                    If intcunt + 1 < TempDs.Tables(0).Rows.Count Then
+                                        TempDs.Tables(0).Rows(intcunt)("AutoCr") = TempDs.Tables(0).Rows(intcunt + 1)("AutoCr")
+                                    End If
                                 End If
                             Next
                             strBsnsXML = objTdll.FnDSToXML(TempDs)
@@ -191,6 +193,8 @@ Namespace OM_Loans
                                     ' The challan's first item row carries the ledger group ID.
                                     TempDs.Tables(0).Rows(0)("InsGrpId") = dsLon.Tables("LON_tInstLdgrHdr").Rows(0)("InsGrpID")
                                     NewXml = objTdll.FnDSToXML(TempDs)
+                                Else
+                                    rptStatus(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsLon, StrErrMsg)
                                 End If
 
                             Else
@@ -204,11 +208,16 @@ Namespace OM_Loans
                                     Dim AOprID As String
                                     Dim strchrgbly As String
                                     ' For operation "193", the amount and operation ID come from
-                                    ' this row, and the charge option is read from the next row.
+                                    ' this row, and the charge option is read from the next row,
+                                    ' or from this row when it is the last one.
                                     If rptDs1.Tables(0).Rows(intCount)("AOprtnID") = "193" Then
                                         TxnAmt = rptDs1.Tables(0).Rows(intCount)("TxnAmount")
                                         AOprID = rptDs1.Tables(0).Rows(intCount)("AOprtnID")
-                                        strchrgbly = rptDs1.Tables(0).Rows(intCount + 1)("Option")
+                                        If intCount + 1 < rptDs1.Tables(0).Rows.Count Then
+                                            strchrgbly = rptDs1.Tables(0).Rows(intCount + 1)("Option")
+                                        Else
+                                            strchrgbly = rptDs1.Tables(0).Rows(intCount)("Option")
+                                        End If
                                     Else
                                         strchrgbly = rptDs1.Tables(0).Rows(intCount)("Option")
                                     End If
@@ -304,7 +313,7 @@ Namespace OM_Loans
 
         End Function
         ''' <summary>
-        ''' This returns the first-row value of the field in the named table. A blank value becomes
+        ''' This returns the first-row value of the field in the named table. A blank or null value becomes
         ''' the text "Null" for the report parameter. If no table matches, the result is Nothing,
         ''' and a matching table with no rows throws.
         ''' </summary>
@@ -315,7 +324,7 @@ Namespace OM_Loans
                 For intCount = 0 To Ds.Tables.Count - 1
                     If Ds.Tables(intCount).TableName = TableName Then
                         ItmVl = Ds.Tables(intCount).Rows(0)(FieldName)
-                        If Len(Trim(ItmVl)) = 0 Then
+                        If IsDBNull(ItmVl) OrElse Len(Trim(ItmVl)) = 0 Then
                             ItmVl = "Null"
                         End If
                         FnGetFldValues = ItmVl : Exit For
