@@ -100,6 +100,7 @@ Partial Public Class OM_HOOpeningEntry
         Dim strBrncodeDflt As String
         Dim dvCust As DataView
         Dim strNarr As String
+        Dim blnConnOpen As Boolean = False
         Try
             strAcctStatChk = New String(2) {}
             dsAcctXml = New DataSet
@@ -130,6 +131,7 @@ Partial Public Class OM_HOOpeningEntry
             ' The connection is keyed by strUniqueID, and every DAL call below passes that same
             ' ID.
             objTxn.FuncCreateConnection(strUniqueID, strConn)
+            blnConnOpen = True
 
 
             '************************************************************************
@@ -318,9 +320,11 @@ Partial Public Class OM_HOOpeningEntry
             'Close the Temp Table Transaction
 
             objTxn.FuncCloseConnection(strUniqueID)
+            blnConnOpen = False
             Return strAcctStatChk
 
         Catch ex As Exception
+            If blnConnOpen Then objTxn.FuncCloseConnection(strUniqueID)
             Throw
         End Try
     End Function
