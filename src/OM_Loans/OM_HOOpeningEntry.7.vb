@@ -57,8 +57,8 @@ Namespace OM_Loans
                 Dim dsApplvl As New DataSet
                 Dim dsSchd As New DataSet
                 Dim IsRetVal As Boolean
-                ' IsRetVal is cleared only in the schedule loop. It gates the approval-branch
-                ' ledger insert and the draft deletion.
+                ' IsRetVal is cleared in the approval branch when an update or a schedule step
+                ' fails. It gates the approval-branch ledger insert and the draft deletion.
                 IsRetVal = True
                 Dim dsRepy As New DataSet
                 Dim dsTrans As New DataSet
@@ -151,9 +151,11 @@ Namespace OM_Loans
                         dsAccts = objTdll.FnXMLToDS(strBsnsXML, "")
                         For i As Integer = 0 To dsAccts.Tables(0).Rows.Count - 1
                             If dsAccts.Tables(0).Rows(i)("Purpose") = "Auto" Then
-                                ' An "Auto" row takes its AutoCr from the row after it, so such a
-                                ' row must never be last. On the last row, Rows(i + 1) throws.
-                                dsAccts.Tables(0).Rows(i)("AutoCr") = dsAccts.Tables(0).Rows(i + 1)("AutoCr")
+                                ' An "Auto" row takes its AutoCr from the row after it, when there
+                                ' is one. An "Auto" row in last position keeps its own AutoCr.
+                                If i + 1 < dsAccts.Tables(0).Rows.Count Then
+                                    dsAccts.Tables(0).Rows(i)("AutoCr") = dsAccts.Tables(0).Rows(i + 1)("AutoCr")
+                                End If
                             End If
                         Next
                         ' Both strBsnsXML and the BOXML control field are rewritten, and strXML is
@@ -210,7 +212,7 @@ Namespace OM_Loans
 
                         'In Suspense Posting the pkid for the Draft Table is the TxnID
                         '----------Record Deletion From The Draft Table -----------------'
-                        If strOperation = "GC" And IsRetVal = True Then
+                        If strOperation = "GC" And IsRetVal = True And ArrFnRetVal(0) <> "0" Then
                             ArrFnRetVal = objDraft.FnDeleteDraft(strUniqueID, strPKID)
                             If ArrFnRetVal(0) = "0" Then
                                 ArrFnRetVal(0) = "0"
@@ -228,6 +230,10 @@ Namespace OM_Loans
                         End If
                         If strScrID = "LS42" Then
                             ArrFnRetVal = objDalTxn.Fn_LON_sLnAmtUPD_App(strUniqueID, strMnuId, strBsnsXML)
+                            If ArrFnRetVal(0) = "0" Then
+                                IsRetVal = False
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "ERROR", objTdll.FNReadResource("E001", strLang, "MSG"), "")
+                            End If
                         End If
                         ' "-1" means distribution accounts were found. Otherwise no schedule work
                         ' is done, but the ledger entry is still inserted.
@@ -273,6 +279,10 @@ Namespace OM_Loans
                                         strIRXml = ""
                                     End If
                                     arrFnUpdVal = objDalTxn.Fn_LON_sFirstDisbDt_UPD(strUniqueID, strBsnsXML, strIRXml, strUserID, strBusnDt)
+                                    If arrFnUpdVal(0) = "0" Then
+                                        IsRetVal = False
+                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "ERROR", objTdll.FNReadResource("E001", strLang, "MSG"), "")
+                                    End If
                                 End If
                                 ' For LS42 and LS90, repayment details are fetched even when the
                                 ' schedule lookup did not return "-1".
@@ -282,6 +292,8 @@ Namespace OM_Loans
                             dsAcctDt = objTdll.FnXMLToDS(strBsnsXML, "")
                             For iLoop As Integer = 0 To dsSplit.Tables(0).Rows.Count - 1
                                 dvView = New DataView(dsAcctDt.Tables(0))
+                                Dim arrSchFail() As String = Nothing
+                                arrFnUpdVal(0) = "-1"
                                 ' The filter is set on the table's DefaultView, and dvView is used
                                 ' only to reach that table. At least one row of strBsnsXML must
                                 ' match the branch, product and account, because DefaultView(0) on
@@ -358,6 +370,7 @@ Namespace OM_Loans
                                                                               strIstRpyMnt1,
                                                                               strLogDt,
                                                                               strUserID, "", "")
+                                                If arrFnUpdVal(0) = "0" Then arrSchFail = arrFnUpdVal
                                                 arrFnUpdVal = ObjSchld.FnInsertSchDetls(strUniqueID, _
                                                                              dvView.Table.DefaultView(0).Item("BrID"),
                                                                              dvView.Table.DefaultView(0).Item("PrdID"),
@@ -389,6 +402,7 @@ Namespace OM_Loans
                                                                              "0",
                                                                              strLogDt,
                                                                              strUserID, "", "")
+                                                If arrFnUpdVal(0) = "0" Then arrSchFail = arrFnUpdVal
                                                 arrFnUpdVal = ObjSchld.FnInsertSchDetls(strUniqueID, _
                                                                               dvView.Table.DefaultView(0).Item("BrID"),
                                                                               dvView.Table.DefaultView(0).Item("PrdID"),
@@ -404,6 +418,7 @@ Namespace OM_Loans
                                                                               strIstRpyMnt1,
                                                                               strLogDt,
                                                                               strUserID, "", "")
+                                                If arrFnUpdVal(0) = "0" Then arrSchFail = arrFnUpdVal
                                                 arrFnUpdVal = ObjSchld.FnInsertSchDetls(strUniqueID, _
                                                                              dvView.Table.DefaultView(0).Item("BrID"),
                                                                              dvView.Table.DefaultView(0).Item("PrdID"),
@@ -459,6 +474,7 @@ Namespace OM_Loans
                                                                                   "0",
                                                                                   strLogDt,
                                                                                   strUserID, "", "")
+                                                If arrFnUpdVal(0) = "0" Then arrSchFail = arrFnUpdVal
                                                 arrFnUpdVal = ObjSchld.FnInsertSchDetls(strUniqueID, _
                                                                                   dvView.Table.DefaultView(0).Item("BrID"),
                                                                                   dvView.Table.DefaultView(0).Item("PrdID"),
@@ -512,6 +528,7 @@ Namespace OM_Loans
                                                                                     "0",
                                                                                     strLogDt,
                                                                                     strUserID, "", "")
+                                                If arrFnUpdVal(0) = "0" Then arrSchFail = arrFnUpdVal
                                                 arrFnUpdVal = ObjSchld.FnInsertSchDetls(strUniqueID, _
                                                                                  dvView.Table.DefaultView(0).Item("BrID"),
                                                                                  dvView.Table.DefaultView(0).Item("PrdID"),
@@ -572,11 +589,12 @@ Namespace OM_Loans
                                     End If
 
                                 End If
-                                ' arrFnUpdVal holds only the result of the call that ran last for
+                                ' arrFnUpdVal holds the result of the call that ran last for
                                 ' this account. That is the final schedule insert, or
-                                ' FnCalcRepayments when it returned "0". Earlier inserts in the
-                                ' same branch are not tested here. If nothing ran for this
-                                ' account, the value left by an earlier call is tested.
+                                ' FnCalcRepayments when it returned "0". A failed earlier insert
+                                ' in the same branch takes its place. If nothing ran for this
+                                ' account, the "-1" set at its start is tested.
+                                If arrSchFail IsNot Nothing Then arrFnUpdVal = arrSchFail
                                 If arrFnUpdVal(0) = "0" Then
                                     strErr = objXMLMsg.FnGetMsg(arrFnUpdVal(1), strLang, "", "", _ScrXmlCaption)
                                     ' The message is followed by branch, product and account
@@ -607,9 +625,9 @@ Namespace OM_Loans
                                 strMsg = "Y"
                             End If
                         End If
-                        If ArrFnRetVal(0) <> "0" Then
-                            ' When the status is not "0", the result of this call replaces
-                            ' ArrFnRetVal and decides commit or rollback.
+                        If ArrFnRetVal(0) <> "0" And IsRetVal = True Then
+                            ' When the status is not "0" and IsRetVal is True, the result of this
+                            ' call replaces ArrFnRetVal and decides commit or rollback.
                             ArrFnRetVal = objDalTxn.Fn_LON_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                         Else
                             ArrFnRetVal(0) = "0"
@@ -617,7 +635,7 @@ Namespace OM_Loans
                         End If
                         'In Suspense Posting the pkid for the Draft Table is the TxnID
                         '----------Record Deletion From The Draft Table -----------------'
-                        If strOperation = "GC" And IsRetVal = True Then
+                        If strOperation = "GC" And IsRetVal = True And ArrFnRetVal(0) <> "0" Then
                             ArrFnRetVal = objDraft.FnDeleteDraft(strUniqueID, strPKID)
                             If ArrFnRetVal(0) = "0" Then
                                 ArrFnRetVal(0) = "0"
