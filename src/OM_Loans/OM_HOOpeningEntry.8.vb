@@ -62,11 +62,13 @@ Namespace OM_Loans
 
                             ds = New DataSet
                             ds = objTdll.FnXMLToDS(strBsnsXML, "")
-                            ' An Auto row takes AutoCr from the row after it, so an Auto row in
-                            ' last position raises an exception, which the Catch rethrows.
+                            ' An Auto row takes AutoCr from the row after it, when there is one.
+                            ' An Auto row in last position keeps its own AutoCr.
                             For i = 0 To ds.Tables(0).Rows.Count - 1
                                 If ds.Tables(0).Rows(i)("Purpose") = "Auto" Then
-                                    ds.Tables(0).Rows(i)("AutoCr") = ds.Tables(0).Rows(i + 1)("AutoCr")
+                                    If i + 1 < ds.Tables(0).Rows.Count Then
+                                        ds.Tables(0).Rows(i)("AutoCr") = ds.Tables(0).Rows(i + 1)("AutoCr")
+                                    End If
                                     ds.Tables(0).Rows(i)("GrdRecStatus") = "I"
                                     ds.Tables(0).Rows(i)("GrdRecStatus") = "I"
                                 End If
@@ -106,11 +108,12 @@ Namespace OM_Loans
                                 ' On success arrACDet(1) holds the group id. CInt throws if it is
                                 ' not numeric.
                                 intInsGrp = CInt(arrACDet(1))
-                                If (strScrID = "LS42" Or strScrID = "LS92" Or strScrID = "LS90") And strAppTag <> "Y" Then
+                                If (strScrID = "LS42" Or strScrID = "LS92" Or strScrID = "LS90") And strAppTag <> "Y" And arrIDHValdn(0) <> "0" Then
                                     arrIDHValdn = objDalTxn.Fn_LON_sDmdDet_INS(strUniqueID, strMnuId, intInsGrp.ToString(), strOprBrID, strBsnsXML)
                                 End If
                                 ' This tests whichever earlier call last set arrIDHValdn: the
-                                ' demand insert, the ledger delete, or the rule check.
+                                ' demand insert, the ledger delete, or the rule check. A failed
+                                ' ledger delete skips the demand insert, so it is not overwritten.
                                 If arrIDHValdn(0) <> "0" Then
                                     arrIDHValdn = objDalTxn.FnUpdateUnauthTxn(strUniqueID, FnRtnXMLForApprvl())
                                 End If
@@ -118,7 +121,7 @@ Namespace OM_Loans
                                     If strAppTag = "Y" Then
                                         arrIDHValdn = objDalTxn.Fn_LON_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                                     End If
-                                    If (strIDHFetch = "Y") Then
+                                    If (strIDHFetch = "Y") And arrIDHValdn(0) <> "0" Then
 
                                         arrIDHValdn = objApprval.FnInsertUnauthTxn(strUniqueID, FnRtnXMLForApprvl())
 
