@@ -61,7 +61,7 @@ Namespace OM_Loans
                 FnAppendAdjChrgs = DsTmpAppr
 
             Catch ex As Exception
-
+                Throw
             End Try
         End Function
 
