@@ -68,14 +68,20 @@ Partial Public Class OM_PartialClosure
                         ' only for LS42.
                         If strScrID = "LS42" Or strScrID = "LS92" Or strScrID = "LS90" Then
                             StrRetValue = objDalTxn.Fn_LON_sDmdDetl_App(strUniqueID, strMnuId, intInsGrp.ToString(), strOprBrID, strBsnsXML)
+                            If StrRetValue(0) = "0" Then
+                                intialLimit = False
+                            End If
                         End If
 
                         If strScrID = "LS42" Then
                             StrRetValue = objDalTxn.Fn_LON_sLnAmtUPD_App(strUniqueID, strMnuId, strBsnsXML)
+                            If StrRetValue(0) = "0" Then
+                                intialLimit = False
+                            End If
                         End If
 
                         ' Only "-1" runs the per-account loop. On any other status, intialLimit
-                        ' stays True and ledger approval still goes ahead.
+                        ' is left as it is and decides whether ledger approval goes ahead.
                         StrParentDtl = objDalTxn.Fn_SAM_sGetDistAcct(strUniqueID, strBsnsXML)
 
                         If StrParentDtl(0) = "-1" Then
@@ -131,6 +137,9 @@ Partial Public Class OM_PartialClosure
                                     End If
 
                                     StrParentDtl = objDalTxn.Fn_LON_sFirstDisbDt_UPD(strUniqueID, strBsnsXML, strIRXml, strUserID, strBusnDt)
+                                    If StrParentDtl(0) = "0" Then
+                                        intialLimit = False
+                                    End If
 
                                     'check to see whether it has been recalculated
                                     StrSlabROIDtl = objparam.FNGetAcctREVSlabROI(strUniqueID, strOprBrID, strPrdID, strAcctID, strBusnDt)
@@ -216,12 +225,21 @@ Partial Public Class OM_PartialClosure
                                             If strBusnDt = DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt") Then
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), strIstPrin, strIstInt, strIstAmt, strLogDt, strUserID, IRID, Irsrc)
+                                                If StrParentDtl(0) = "0" Then
+                                                    intialLimit = False
+                                                End If
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, strEffectdt, strRestPrin, strRestInt, strRestAmt, strLogDt, strUserID, IRID, Irsrc)
                                             Else
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+                                                If StrParentDtl(0) = "0" Then
+                                                    intialLimit = False
+                                                End If
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), strIstPrin, strIstInt, strIstAmt, strLogDt, strUserID, IRID, Irsrc)
+                                                If StrParentDtl(0) = "0" Then
+                                                    intialLimit = False
+                                                End If
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, strEffectdt, strRestPrin, strRestInt, strRestAmt, strLogDt, strUserID, IRID, Irsrc)
 
@@ -237,6 +255,9 @@ Partial Public Class OM_PartialClosure
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), "0", "0", strIstAmt, strLogDt, strUserID, IRID, Irsrc)
                                             Else
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+                                                If StrParentDtl(0) = "0" Then
+                                                    intialLimit = False
+                                                End If
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), "0", "0", strIstAmt, strLogDt, strUserID, IRID, Irsrc)
 
@@ -252,6 +273,9 @@ Partial Public Class OM_PartialClosure
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), strIstPrin, "0", strIstAmt, strLogDt, strUserID, IRID, Irsrc)
                                             Else
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, IRID, Irsrc)
+                                                If StrParentDtl(0) = "0" Then
+                                                    intialLimit = False
+                                                End If
 
                                                 StrParentDtl = ObjSchld.FnInsertSchDetls(strUniqueID, dv.Table.DefaultView.Item(0).Item("BrID"), dv.Table.DefaultView.Item(0).Item("PrdID"), dv.Table.DefaultView.Item(0).Item("AcctID"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("LnAmt"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureDays"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureMonths"), DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("TenureYears"), strBusnDt, DsDynamicPartGrid.Tables(0).Rows(intcnt).Item("EffectDt"), strIstPrin, "0", strIstAmt, strLogDt, strUserID, IRID, Irsrc)
 
@@ -282,6 +306,7 @@ Partial Public Class OM_PartialClosure
                                     strMsgDesc = strMsgDesc + " " + dv.Table.DefaultView.Item(0).Item("BrID") + "|" + dv.Table.DefaultView.Item(0).Item("PrdID") + "|" + dv.Table.DefaultView.Item(0).Item("AcctID")
                                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrParentDtl(1), "ERROR", strMsgDesc, "")
                                     intialLimit = False
+                                    StrParentDtl(0) = "-1"
                                 End If
                             Next
                         End If
@@ -307,25 +332,31 @@ Partial Public Class OM_PartialClosure
                             If StrParentDtl(0) = "0" Then
 
                             Else
-                                ' Any status other than "0" counts as success here. The result of
-                                ' deleting the pending entry is overwritten, so the outcome is
-                                ' always committed with P003.
+                                ' Any status other than "0" counts as success here. When deleting
+                                ' the pending entry fails, the transaction rolls back; otherwise
+                                ' the outcome is committed with P003.
                                 StrParentDtl = objDalTxn.Fn_LON_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                                 If StrParentDtl(0) <> "0" Then
                                     StrParentDtl = objApprval.FnDeleteUnAuthTXN(strUniqueID, FnRtnXMLForApprvl)
-                                    strMsgs = ""
-                                    If objRetValue(2) <> "0" Then
-                                        strMsgs = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(objRetValue(2).ToString, objTdll.FNReadResource("P042", strLang, "MSG"))
-                                    End If
-                                    strMsgID = "P003"
-                                    StrParentDtl(0) = "-1"
+                                    If StrParentDtl(0) = "0" Then
+                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrParentDtl(1), "ERROR", objXMLMsg.FnGetMsg(StrParentDtl(1), strLang, "", "", _ScrXmlCaption), "")
+                                    Else
+                                        strMsgs = ""
+                                        If objRetValue(2) <> "0" Then
+                                            strMsgs = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(objRetValue(2).ToString, objTdll.FNReadResource("P042", strLang, "MSG"))
+                                        End If
+                                        strMsgID = "P003"
+                                        StrParentDtl(0) = "-1"
 
-                                    ' The parent pending entry is removed only for LS42 when a
-                                    ' parent menu is set.
-                                    If strScrID = "LS42" And _ParentMnuId <> "" Then
-                                        FnDelParentFrmUnAuth()
+                                        ' The parent pending entry is removed only for LS42 when a
+                                        ' parent menu is set.
+                                        If strScrID = "LS42" And _ParentMnuId <> "" Then
+                                            FnDelParentFrmUnAuth()
+                                        End If
                                     End If
 
+                                Else
+                                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrParentDtl(1), "ERROR", objXMLMsg.FnGetMsg(StrParentDtl(1), strLang, "", "", _ScrXmlCaption), "")
                                 End If
                             End If
                         Else
@@ -352,8 +383,9 @@ Partial Public Class OM_PartialClosure
                         End If
                     End If
                 Else
-                    ' When the check call does not return "-1", the transaction rolls back with no
-                    ' message added here.
+                    ' When the check call does not return "-1", the transaction rolls back with its
+                    ' message.
+                    StrErrMsg = StrParentDtl(1)
                     StrParentDtl(0) = "0"
                 End If
 
