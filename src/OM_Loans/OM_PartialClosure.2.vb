@@ -48,9 +48,9 @@ Partial Public Class OM_PartialClosure
             For i = 0 To DvIntBo.Table.DefaultView.Count - 1
 
                 For k = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
-                    ' Row k must match the header account and the OptnTypeID of view row i.
-                    ' Several ApprRec rows can match the same i.
-                    If DsApp.Tables("ApprRec").Rows(k).Item("BrID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(k).Item("PrdID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(k).Item("AcctID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(k).Item("OptnTypeID") = DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") Then
+                    ' Row k must be view row i itself, so each row is posted once and to its
+                    ' own head.
+                    If DsApp.Tables("ApprRec").Rows(k).Item("BrID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(k).Item("PrdID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(k).Item("AcctID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(k).Item("OptnTypeID") = DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") And DsApp.Tables("ApprRec").Rows(k) Is DvIntBo.Table.DefaultView.Item(i).Row Then
 
                         If Status = 0 And DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") <> 1 And DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt") < 0 Then 'For regular BO. Arrear bo and future so no. Liqudated so, no
 
@@ -157,8 +157,8 @@ Partial Public Class OM_PartialClosure
                             End With
                         ElseIf Status <> 0 And DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") <> 1 And DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt") < 0 Then 'if any class have more than one 
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
-                                .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2)
-                                .Item(DsApp.Tables("ApprRec").Rows(k).Item("GLHeadName")) = Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2)
+                                .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2) * -1.0
+                                .Item(DsApp.Tables("ApprRec").Rows(k).Item("GLHeadName")) = Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2) * -1.0
                             End With
                         End If
                     End If
@@ -175,7 +175,7 @@ Partial Public Class OM_PartialClosure
     'In This Funtion Capitalisation Of Arrears and Regular Dues Are Posted
     Private Function FnFrameBO_Captz(ByVal StrUnqID As String, ByRef DsXsInt As DataSet, ByRef DsApp As DataSet, ByVal DsOM As DataSet)
         ' Same flow as FnFrameBO, but the first row is opened for any nonzero OverDueAmt and
-        ' posted with its sign kept. Later matches are still merged only when negative.
+        ' posted with its sign kept. Later matches are merged for any nonzero amount.
         Try
             Dim DrIntPrc As DataRow
             Dim DsIntPrc As DataSet
@@ -198,7 +198,7 @@ Partial Public Class OM_PartialClosure
             For i = 0 To DvIntBo.Table.DefaultView.Count - 1
 
                 For k = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
-                    If DsApp.Tables("ApprRec").Rows(k).Item("BrID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(k).Item("PrdID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(k).Item("AcctID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(k).Item("OptnTypeID") = DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") Then
+                    If DsApp.Tables("ApprRec").Rows(k).Item("BrID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(k).Item("PrdID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(k).Item("AcctID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(k).Item("OptnTypeID") = DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") And DsApp.Tables("ApprRec").Rows(k) Is DvIntBo.Table.DefaultView.Item(i).Row Then
 
                         If Status = 0 And DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") <> 1 And DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt") <> 0 Then 'For regular BO. Arrear bo and future so no. Liqudated so, no
 
@@ -275,7 +275,7 @@ Partial Public Class OM_PartialClosure
                                     DsApp.Tables("ApprRec").Rows(k).Item("PrevPendingAmt") = 0
                                 End If
                             End With
-                        ElseIf Status <> 0 And DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") <> 1 And DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt") < 0 Then 'if any class have more than one 
+                        ElseIf Status <> 0 And DvIntBo.Table.DefaultView.Item(i).Item("OptnTypeID") <> 1 And DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt") <> 0 Then 'if any class have more than one 
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2)
                                 .Item(DsApp.Tables("ApprRec").Rows(k).Item("GLHeadName")) = Math.Round(DvIntBo.Table.DefaultView.Item(i).Item("OverDueAmt"), 2)
