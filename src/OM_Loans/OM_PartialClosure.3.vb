@@ -13,6 +13,7 @@ Partial Public Class OM_PartialClosure
         Dim dsODAmt, dsappr As DataSet, dsApprTBatch As DataSet
         Dim dvAppr As DataView
         Dim iRowCount As Integer
+        Dim drBatch As DataRow
         '10/07/2005
         Dim dblCurAmt As Double
         Dim strQuery As String
@@ -88,14 +89,15 @@ Partial Public Class OM_PartialClosure
                     Call Fn_SAM_sFrameChrgs_chl(strUniqueID, dsLon, "BCSH", dsODAmt)
                 End If
 
-                ' Rows are matched by position, so the batch must list its rows in the same order
-                ' as dsODAmt.
+                ' Rows are matched on branch, product, account and operation type, so the batch
+                ' may list its rows in any order.
                 For iRowCount = 0 To dsODAmt.Tables("ApprRec").Rows.Count - 1
-                    If dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("BrID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("BrID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrdID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("PrdID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("AcctID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("AcctID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnTypeID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnTypeID") Then
+                    drBatch = FnFindBatchRow(dsApprTBatch, dsODAmt.Tables("ApprRec").Rows(iRowCount))
+                    If Not drBatch Is Nothing Then
                         'START - 10/07/2005
-                        dblCurAmt = Math.Round(CDbl(dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt")), 2)
+                        dblCurAmt = Math.Round(CDbl(drBatch.Item("OptnAmt")), 2)
 
-                        dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt") = Math.Round(CDbl(dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt")), 2)
+                        dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt") = Math.Round(CDbl(drBatch.Item("OptnAmt")), 2)
 
                         ' The batched amount is taken off PrevPendingAmt first, then off
                         ' CurrPendingAmt. For example, OptnAmt 60, PrevPendingAmt 100 and
@@ -104,6 +106,7 @@ Partial Public Class OM_PartialClosure
                             dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt") = Math.Round(CDbl(dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt")), 2) - dblCurAmt
                             dblCurAmt = 0
                         Else
+                            dblCurAmt = dblCurAmt - Math.Round(CDbl(dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt")), 2)
                             dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt") = 0
                         End If
 
@@ -142,8 +145,11 @@ Partial Public Class OM_PartialClosure
 
             Else
 
-                dsappr = objTdll.FnXMLToDS(strActualApp, "")
-                dvAppr = New DataView(dsappr.Tables(0))
+                If strScrID = "LS12" Or strScrID = "LS25" Then
+                    dsODAmt = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt_Colln(strUniqueID, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("ValueDt"), OprtnType, dsLon.Tables("TBLCONTROL").Rows(0).Item("RepayAmt")), "")
+                Else
+                    dsODAmt = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt_Colln(strUniqueID, dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("AcctID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("PrdID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("BrID"), dsLon.Tables("LON_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, OprtnType, dsLon.Tables("TBLCONTROL").Rows(0).Item("RepayAmt")), "")
+                End If
                 If dsODAmt.Tables.Count <> 0 Then
                     If dsODAmt.Tables(0).Rows.Count <> 0 Then
                         ' A single-column result is a status value, not appropriation records.
@@ -153,16 +159,18 @@ Partial Public Class OM_PartialClosure
                             End If
 
                             For iRowCount = 0 To dsODAmt.Tables("ApprRec").Rows.Count - 1
-                                If dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("BrID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("BrID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrdID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("PrdID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("AcctID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("AcctID") And dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnTypeID") = dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnTypeID") Then
+                                drBatch = FnFindBatchRow(dsApprTBatch, dsODAmt.Tables("ApprRec").Rows(iRowCount))
+                                If Not drBatch Is Nothing Then
                                     'START - 10/07/2005
-                                    dblCurAmt = Math.Round(CDbl(dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt")), 2)
+                                    dblCurAmt = Math.Round(CDbl(drBatch.Item("OptnAmt")), 2)
 
-                                    dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt") = Math.Round(CDbl(dsApprTBatch.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt")), 2)
+                                    dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("OptnAmt") = Math.Round(CDbl(drBatch.Item("OptnAmt")), 2)
 
                                     If dblCurAmt <= Math.Round(CDbl(dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt")), 2) Then
                                         dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt") = Math.Round(CDbl(dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt")), 2) - dblCurAmt
                                         dblCurAmt = 0
                                     Else
+                                        dblCurAmt = dblCurAmt - Math.Round(CDbl(dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt")), 2)
                                         dsODAmt.Tables("ApprRec").Rows(iRowCount).Item("PrevPendingAmt") = 0
                                     End If
 
@@ -194,6 +202,20 @@ Partial Public Class OM_PartialClosure
             Throw
 
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Returns the batched row with the same branch, product, account and operation type as
+    ''' drOD, or Nothing when the batch holds none.
+    ''' </summary>
+    Private Function FnFindBatchRow(ByVal dsBatch As DataSet, ByVal drOD As DataRow) As DataRow
+        If Not dsBatch.Tables.Contains("ApprRec") Then Return Nothing
+        For Each drRow As DataRow In dsBatch.Tables("ApprRec").Rows
+            If drRow.Item("BrID") = drOD.Item("BrID") And drRow.Item("PrdID") = drOD.Item("PrdID") And drRow.Item("AcctID") = drOD.Item("AcctID") And drRow.Item("OptnTypeID") = drOD.Item("OptnTypeID") Then
+                Return drRow
+            End If
+        Next
+        Return Nothing
     End Function
 #End Region
 
