@@ -116,11 +116,12 @@ Partial Public Class OM_PartialClosure
                                 ' The entered amount is taken from PrevPendingAmt first, then
                                 ' CurrPendingAmt. Example: TxnAmt 30 with Prev 100 and Curr 50
                                 ' leaves Prev 70, Curr 50, PendAmt 120. TxnAmt 120 with Prev 100
-                                ' and Curr 50 zeroes both, so PendAmt is 0.
+                                ' and Curr 50 zeroes Prev and leaves Curr 30, so PendAmt is 30.
                                 If dblAmt <= dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt") Then
                                     dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt") = Math.Round(dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt"), 2) - dblAmt
                                     dblAmt = 0
                                 Else
+                                    dblAmt = Math.Round(dblAmt - Math.Round(dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt"), 2), 2)
                                     dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt") = 0
                                 End If
                                 If dblAmt <= dsVTds.Tables("ApprRec").Rows(k)("CurrPendingAmt") Then
@@ -206,6 +207,7 @@ Partial Public Class OM_PartialClosure
                             dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt") = Math.Round(dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt"), 2) - dblAmt
                             dblAmt = 0
                         Else
+                            dblAmt = Math.Round(dblAmt - Math.Round(dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt"), 2), 2)
                             dsVTds.Tables("ApprRec").Rows(k)("PrevPendingAmt") = 0
                         End If
                         If dblAmt <= dsVTds.Tables("ApprRec").Rows(k)("CurrPendingAmt") Then
