@@ -73,9 +73,9 @@ Namespace OM_Loans
                             strPrdID = dsOprtn.Tables(0).Rows(0)("PrdID")
                             dsgrtreac = objTdll.FnXMLToDS(strBsnsXML, "")
                             For intRow = 0 To dsgrtreac.Tables(0).Rows.Count - 1
-                                ' An "Auto" row takes its AutoCr from the row after it, so an Auto
-                                ' row must never be the last grid row.
-                                If dsgrtreac.Tables(0).Rows(intRow)("Purpose") = "Auto" Then
+                                ' An "Auto" row takes its AutoCr from the row after it; an Auto
+                                ' row that is the last grid row keeps its own AutoCr.
+                                If dsgrtreac.Tables(0).Rows(intRow)("Purpose") = "Auto" And intRow + 1 < dsgrtreac.Tables(0).Rows.Count Then
                                     dsgrtreac.Tables(0).Rows(intRow)("AutoCr") = dsgrtreac.Tables(0).Rows(intRow + 1)("AutoCr")
                                 End If
                             Next
@@ -176,6 +176,8 @@ Namespace OM_Loans
                                     ' only.
                                     dsgrtreac.Tables(0).Rows(0)("InsGrpId") = dsLon.Tables("LON_tInstLdgrHdr").Rows(0)("InsGrpID")
                                     strProServ = objTdll.FnDSToXML(dsgrtreac)
+                                Else
+                                    StrErr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsLon, StrErrMsg)
                                 End If
                             Else
                                 StrErr(0) = "0"
@@ -189,14 +191,18 @@ Namespace OM_Loans
                                 For intAdhRow As Integer = 0 To dsAdhoc.Tables(0).Rows.Count - 1
 
                                     ' Operation 193 carries the amount, and its option is read
-                                    ' from the row after it. So a 193 row must not be the last
-                                    ' row.
+                                    ' from the row after it, or from this row when it is the
+                                    ' last one.
                                     If dsAdhoc.Tables(0).Rows(intAdhRow)("AOprtnID") = "193" Then
                                         strchltxnamt = dsAdhoc.Tables(0).Rows(intAdhRow)("TxnAmount")
                                         ' strtxnamt receives the AOprtnID value itself ("193"),
                                         ' and that value is passed on to the voucher query.
                                         strtxnamt = dsAdhoc.Tables(0).Rows(intAdhRow)("AOprtnID")
-                                        stroptn = dsAdhoc.Tables(0).Rows(intAdhRow + 1)("Option")
+                                        If intAdhRow + 1 < dsAdhoc.Tables(0).Rows.Count Then
+                                            stroptn = dsAdhoc.Tables(0).Rows(intAdhRow + 1)("Option")
+                                        Else
+                                            stroptn = dsAdhoc.Tables(0).Rows(intAdhRow)("Option")
+                                        End If
                                     Else
                                         stroptn = dsAdhoc.Tables(0).Rows(intAdhRow)("Option")
 
@@ -316,7 +322,7 @@ Namespace OM_Loans
                     If Ds.Tables(i).TableName = TableName Then
                         Dim FldValues
                         FldValues = Ds.Tables(i).Rows(0).Item(FieldName)
-                        If Len(Trim(FldValues)) = 0 Then
+                        If IsDBNull(FldValues) OrElse Len(Trim(FldValues)) = 0 Then
                             FldValues = "Null"
                         End If
                         Return FldValues
