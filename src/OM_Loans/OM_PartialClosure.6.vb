@@ -99,6 +99,7 @@ Partial Public Class OM_PartialClosure
         Dim strPrdLn, strBrid As String
         Dim arrRes() As String
         Dim strData As String
+        Dim blnConnOpen As Boolean = False
         Try
             arrRes = New String(2) {}
             dsAuthDet = New DataSet
@@ -118,6 +119,7 @@ Partial Public Class OM_PartialClosure
             If strOperation = "N" Then objBnkSysGen.FnChngEntColValues(ColnEntVar, "evTaskName", "TskEditKeyFlds")
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
+            blnConnOpen = True
             If CtrlID = "TXTAcctID" And strAcctID <> "" Then
 
                 arrRes = objDalTxn.FnSelOprtnType(strUniqueID, stroprID)
@@ -284,8 +286,10 @@ Partial Public Class OM_PartialClosure
             ' not returned.
             arrRes(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsLon, StrErrMsg)
             objTxn.FuncCloseConnection(strUniqueID)
+            blnConnOpen = False
             Return arrRes
         Catch
+            If blnConnOpen Then objTxn.FuncCloseConnection(strUniqueID)
             Throw
         End Try
 
