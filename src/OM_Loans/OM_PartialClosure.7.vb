@@ -166,9 +166,9 @@ Partial Public Class OM_PartialClosure
 					dsDemand = objTdll.FnXMLToDS(strBsnsXML, "")
 
 					For i = 0 To dsDemand.Tables(0).Rows.Count - 1
-						If dsDemand.Tables(0).Rows(i)("Purpose") = "Auto" Then
+						If dsDemand.Tables(0).Rows(i)("Purpose") = "Auto" And i + 1 < dsDemand.Tables(0).Rows.Count Then
 							' Every row whose Purpose is "Auto" takes AutoCr from the row after
-							' it. An "Auto" row on the last row makes Rows(i + 1) throw.
+							' it. An "Auto" row on the last row keeps its own AutoCr.
 							dsDemand.Tables(0).Rows(i)("AutoCr") = dsDemand.Tables(0).Rows(i + 1)("AutoCr")
 						End If
 					Next
@@ -224,7 +224,7 @@ Partial Public Class OM_PartialClosure
 					End If
 
 					'- If operation is GC and txn is done then the draft has to be deleted
-					If strOperation = "GC" And blnApprovalFlgbB = True Then
+					If strOperation = "GC" And blnApprovalFlgbB = True And strValArr(0) <> "0" Then
 						' A "0" from the draft deletion adds P027 and leads to rollback without
 						' E001.
 						strValArr = objDraft.FnDeleteDraft(strUniqueID, strPKID)
@@ -251,6 +251,7 @@ Partial Public Class OM_PartialClosure
 
 						If strScrID = "LS42" Then
 							strValArr = objDalTxn.Fn_LON_sLnAmtUPD_App(strUniqueID, strMnuId, strBsnsXML)
+							If strValArr(0) = "0" Then blnApprovalFlgbB = False
 						End If
 						' A "-1" returns the distributed accounts, and each one gets its repayment
 						' schedule rebuilt below.
@@ -302,6 +303,7 @@ Partial Public Class OM_PartialClosure
 									End If
 
 									strVArr = objDalTxn.Fn_LON_sFirstDisbDt_UPD(strUniqueID, strBsnsXML, strIRXml, strUserID, strBusnDt)
+									If strVArr(0) = "0" Then blnApprovalFlgbB = False
 								End If
 								' Repayment details are fetched even when no schedule details were
 								' found.
@@ -369,11 +371,14 @@ Partial Public Class OM_PartialClosure
 											If strBusnDt = dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt") Then
 
 												strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt"), strInstAmt, strCP, strEFIAmt, strLogDt, strUserID, "", "")
+												If strVArr(0) = "0" Then blnApprovalFlgbB = False
 
 												strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, strNextBusDt, strRestInstAmt, strRestCP, strRestEFIAmt, strLogDt, strUserID, "", "")
 											Else
 												strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+												If strVArr(0) = "0" Then blnApprovalFlgbB = False
 												strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt"), strInstAmt, strCP, strEFIAmt, strLogDt, strUserID, "", "")
+												If strVArr(0) = "0" Then blnApprovalFlgbB = False
 												strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, strNextBusDt, strRestInstAmt, strRestCP, strRestEFIAmt, strLogDt, strUserID, "", "")
 											End If
 										Else
@@ -385,6 +390,7 @@ Partial Public Class OM_PartialClosure
 													strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt"), "0", "0", strPrin, strLogDt, strUserID, "", "")
 												Else
 													strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+													If strVArr(0) = "0" Then blnApprovalFlgbB = False
 													strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt"), "0", "0", strPrin, strLogDt, strUserID, "", "")
 												End If
 											Else
@@ -399,6 +405,7 @@ Partial Public Class OM_PartialClosure
 													Else
 
 														strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), "0", "0", "0", strBusnDt, strBusnDt, "0", "0", "0", strLogDt, strUserID, "", "")
+														If strVArr(0) = "0" Then blnApprovalFlgbB = False
 														strVArr = ObjSchld.FnInsertSchDetls(strUniqueID, dvRepayFullDet.Table.DefaultView(0)("BrID"), dvRepayFullDet.Table.DefaultView(0)("PrdID"), dvRepayFullDet.Table.DefaultView(0)("AcctID"), dsScheduleDtls.Tables(0).Rows(intLdgr)("LnAmt"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureDays"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureMonths"), dsScheduleDtls.Tables(0).Rows(intLdgr)("TenureYears"), strBusnDt, dsScheduleDtls.Tables(0).Rows(intLdgr)("EffectDt"), strCP, "0", strPrin, strLogDt, strUserID, "", "")
 													End If
 												Else
@@ -454,7 +461,7 @@ Partial Public Class OM_PartialClosure
 								strApprovedInGrpTmp = "Y"
 							End If
 						End If
-						If strValArr(0) <> "0" Then
+						If strValArr(0) <> "0" And blnApprovalFlgbB = True Then
 
 							' The status of this header call decides whether the transaction
 							' commits.
@@ -464,7 +471,7 @@ Partial Public Class OM_PartialClosure
 							strValArr(0) = "0"
 							strApprovedInGrpTmp = "Y"
 						End If
-						If strOperation = "GC" And blnApprovalFlgbB = True Then
+						If strOperation = "GC" And blnApprovalFlgbB = True And strValArr(0) <> "0" Then
 							strValArr = objDraft.FnDeleteDraft(strUniqueID, strPKID)
 							If strValArr(0) = "0" Then
 								strValArr(0) = "0"
