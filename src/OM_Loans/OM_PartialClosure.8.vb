@@ -75,10 +75,12 @@ Partial Public Class OM_PartialClosure
                         dsAccr = objTdll.FnXMLToDS(strBsnsXML, "")
                         For i = 0 To dsAccr.Tables(0).Rows.Count - 1
 
-                            ' An Auto row takes AutoCr from the row after it, so an Auto row must
-                            ' never be the last row.
+                            ' An Auto row takes AutoCr from the row after it; an Auto row that is
+                            ' the last row keeps its own AutoCr.
                             If dsAccr.Tables(0).Rows(i).Item("Purpose") = "Auto" Then
-                                dsAccr.Tables(0).Rows(i).Item("AutoCr") = dsAccr.Tables(0).Rows(i + 1).Item("AutoCr")
+                                If i + 1 < dsAccr.Tables(0).Rows.Count Then
+                                    dsAccr.Tables(0).Rows(i).Item("AutoCr") = dsAccr.Tables(0).Rows(i + 1).Item("AutoCr")
+                                End If
 
                                 dsAccr.Tables(0).Rows(i).Item("GrdRecStatus") = "I"
                                 dsAccr.Tables(0).Rows(i).Item("GrdRecStatus") = "I"
@@ -121,7 +123,7 @@ Partial Public Class OM_PartialClosure
                             ' demand details and the header use it.
                             intInsGrp = strArrInstPost(1)
 
-                            If (strScrID = "LS42" Or strScrID = "LS92" Or strScrID = "LS90") And strAppTag <> "Y" Then
+                            If (strScrID = "LS42" Or strScrID = "LS92" Or strScrID = "LS90") And strAppTag <> "Y" And strArrBusRVal(0) <> "0" Then
                                 strArrBusRVal = objDalTxn.Fn_LON_sDmdDet_INS(strUniqueID, strMnuId, intInsGrp.ToString, strOprBrID, strBsnsXML)
                             End If
                             ' Each later step runs only while the previous one has not returned
@@ -133,7 +135,7 @@ Partial Public Class OM_PartialClosure
                                 If strAppTag = "Y" Then
                                     strArrBusRVal = objDalTxn.Fn_LON_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                                 End If
-                                If strIDHFetch = "Y" Then
+                                If strIDHFetch = "Y" And strArrBusRVal(0) <> "0" Then
                                     strArrBusRVal = objApprval.FnInsertUnauthTxn(strUniqueID, FnRtnXMLForApprvl())
                                 End If
                             End If
