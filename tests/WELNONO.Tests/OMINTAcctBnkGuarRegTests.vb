@@ -60,13 +60,14 @@ Public Class OMINTAcctBnkGuarRegTests
     End Sub
 
     <Fact>
-    Public Sub SaveOfATakenNumberIsRolledBack()
+    Public Sub SaveOfATakenNumberStoresTheNumberTheSequencerGives()
         Fresh()
         Save("NC", "MAKER", Guarantee("1"))
         Dim arrRet() As String = Save("NC", "MAKER", Guarantee("1", "7"))
-        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Contains("P006", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("2", TestDb.Field(arrRet(1), "AcctID"))
         Assert.Equal("250000", CStr(Stored().Rows(0)("AmtofGuarnt")))
-        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tBnkGuarntReg").Rows.Count)
+        Assert.Equal("7", CStr(TestDb.Query("SELECT AmtofGuarnt FROM INT_tBnkGuarntReg WHERE AcctID = '2'").Rows(0)(0)))
     End Sub
 
     <Fact>
