@@ -79,6 +79,14 @@ Public Class OMINTAcctBnkGuarRegTests
     End Sub
 
     <Fact>
+    Public Sub SaveWithApprovalOfATakenNumberQueuesItUnderItsFullKey()
+        Fresh(True)
+        Save("NC", "MAKER", Guarantee("1"))
+        Save("NC", "MAKER", Guarantee("1", "7"))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE SCRMNVAL = '001|BG|2'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub SaveWithoutTheGuaranteeNameIsRefused()
         Fresh()
         Dim arrRet() As String = Save("NC", "MAKER", Guarantee("1").Replace("Tender guarantee", ""))
@@ -122,6 +130,21 @@ Public Class OMINTAcctBnkGuarRegTests
         Save("NC", "MAKER", Guarantee("1"))
         Assert.Equal("P001", TestDb.MsgIds(Save("MC", "MAKER", Guarantee("1", "300000"))(1)))
         Assert.Equal("300000", CStr(Stored().Rows(0)("AmtofGuarnt")))
+    End Sub
+
+    <Fact>
+    Public Sub ModifyOrRejectThatIsRolledBackAnswersE001()
+        Fresh(True)
+        Dim arrRet() As String = Save("MC", "MAKER", Guarantee("1", "300000"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
+        Fresh()
+        Save("NC", "MAKER", Guarantee("1"))
+        arrRet = Save("R", "CHECKER", Guarantee("1", "300000"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("250000", CStr(Stored().Rows(0)("AmtofGuarnt")))
     End Sub
 
     <Fact>
@@ -180,6 +203,13 @@ Public Class OMINTAcctBnkGuarRegTests
         Dim arrRet() As String = New OMINTAcctBnkGuarReg().FnDeleteFrmDB(TestDb.Request("D", "MAKER", Guarantee("1")))
         Assert.Equal("P002", TestDb.MsgIds(arrRet(1)))
         Assert.Equal(0, Stored().Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteOfAnUnknownGuaranteeAnswersFailure()
+        Fresh()
+        Dim arrRet() As String = New OMINTAcctBnkGuarReg().FnDeleteFrmDB(TestDb.Request("D", "MAKER", Guarantee("1")))
+        Assert.Equal("0", arrRet(0))
     End Sub
 
     <Fact>

@@ -150,6 +150,16 @@ Public Class OMIntAcctMasterTests
     End Sub
 
     <Fact>
+    Public Sub ApproveOfAnAccountNoLongerStoredKeepsThePendingCopy()
+        TestDb.Fresh()
+        Queue(Account("A1", strAddress:="&lt;NewDataSet&gt;&lt;Table Line1=""MG Road"" STATUS=""I"" /&gt;&lt;/NewDataSet&gt;"))
+        Dim arrRet() As String = Save("A", Account("A1"), "CHECKER")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM GEN_tAddress").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ApproveWithNothingPendingAnswersP007()
         TestDb.Fresh()
         Assert.Equal("P007", TestDb.MsgIds(New OMIntAcctMaster().FnApprove(Req("A", Account("A1"), "CHECKER"), False)(1)))
@@ -203,6 +213,17 @@ Public Class OMIntAcctMasterTests
         TestDb.Fresh()
         Dim strReply As String = New OMIntAcctMaster().FnCallFrmUIEvent(Req("M", Account("A1", strStatus:="Closed")), "CBOAcctStatus", "Change")(1)
         Assert.Equal("2026-12-14", TestDb.Field(strReply, "AcctCloseDt"))
+    End Sub
+
+    <Fact>
+    Public Sub HistoryAndStatusChangeShowTheStoredAddress()
+        TestDb.Fresh()
+        Save("NC", Account("A1", strAddress:="&lt;NewDataSet&gt;&lt;Table Line1=""MG Road"" STATUS=""I"" /&gt;&lt;/NewDataSet&gt;"))
+        Save("MC", Account("A1", "Suspense - Renamed"))
+        Dim strHist As String = TestDb.Query("SELECT HistID FROM INT_tAcctMst_H").Rows(0)(0).ToString()
+        Assert.Contains("MG Road", TestDb.Field(Fetch("H", Account("A1", "", strHist))(1), "TBLCONTROL/Address"))
+        Dim strReply As String = New OMIntAcctMaster().FnCallFrmUIEvent(Req("M", Account("A1", strStatus:="Closed")), "CBOAcctStatus", "Change")(1)
+        Assert.Contains("MG Road", TestDb.Field(strReply, "TBLCONTROL/Address"))
     End Sub
 
     <Fact>

@@ -65,6 +65,18 @@ Public Class OM_ChngAcctStatusTests
     End Sub
 
     <Fact>
+    Public Sub NewConfirm_ChangesStatusApprovedAutomatically()
+        TestDb.Fresh()
+        SeedAccount("Open")
+        Dim arrRet() As String = New OM_ChngAcctStatus().FnSetToDB(TestDb.Request("NC", "u1", Acct("Closed")), False)
+        Assert.Equal("-1", arrRet(0))
+        Dim dt As DataTable = TestDb.Query("SELECT AcctStatus, Approve, CrtdBy FROM INT_tAcctMst WHERE AcctID = '1002'")
+        Assert.Equal("Closed", CStr(dt.Rows(0)("AcctStatus")))
+        Assert.Equal("Y", CStr(dt.Rows(0)("Approve")))
+        Assert.Equal("u1", CStr(dt.Rows(0)("CrtdBy")))
+    End Sub
+
+    <Fact>
     Public Sub ModifyConfirm_UnknownAccount_RollsBackWithV017()
         TestDb.Fresh()
         Dim arrRet() As String = New OM_ChngAcctStatus().FnSetToDB(TestDb.Request("MC", "u1", Acct("Closed")), False)
