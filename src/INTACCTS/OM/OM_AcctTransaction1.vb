@@ -200,6 +200,7 @@ Public Class OM_AcctTransaction1
                     ' "-1" means the operation is allowed; anything else returns V031 on OprID.
                     strResult = objDALCom.Fn_SAM_sCHKOperation(strUniqueID, strMnuId, strOprBrID, stroprID)
                     If strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, CType((dsDep.Tables("INT_tInstLdgrHdr").Rows(0)).Item("OprID"), String), strMnuId)
 
                         If strResult(0) = "-1" Then dsDum = objTdll.FnXMLToDS(strResult(1), "")
