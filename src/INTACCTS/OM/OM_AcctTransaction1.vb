@@ -646,6 +646,7 @@ Public Class OM_AcctTransaction1
 
             Else
                 FnTaskGroup(dsDep, "TXTAcctID", , , , , , "TXTAcctID")
+                objTxn.FuncCloseConnection(strUniqueID)
             End If
 
             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, strerrmsg)
