@@ -740,6 +740,9 @@ Public Class OM_AcctTransaction1
                     ' The overdue amount is taken with the business date as both dates.
                     dsMain = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), Me.strBusnDt, Me.strBusnDt, strOprtnType), "")
 
+                    If dsMain.Tables.Count <> 0 AndAlso dsMain.Tables(0).Rows.Count <> 0 AndAlso dsMain.Tables(0).Columns.Count = 1 Then
+                        Return dsMain.Tables(0).Rows(0).Item(0)
+                    End If
 
                     If strActualApp = "" Then
                         strActualApp = strActualApp + objTdll.FnXMLInAttrFrmt(dsMain)
