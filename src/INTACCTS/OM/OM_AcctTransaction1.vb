@@ -797,6 +797,7 @@ Public Class OM_AcctTransaction1
                     End If
                 End If
             End If
+            Return "-1"
         Catch
             Throw
 
