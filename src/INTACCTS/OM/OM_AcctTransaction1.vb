@@ -687,7 +687,7 @@ Public Class OM_AcctTransaction1
 
             If strPendingApp = "" Then
 
-                strPendingApp = "<Apprptn><ApprRec OptnType=" & Chr(34) & " OverDueAmt=" & Chr(34) & " PendAmt=" & Chr(34) & " OSAmt=" & Chr(34) & " /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType=" & Chr(34) & Chr(34) & " OverDueAmt=" & Chr(34) & Chr(34) & " PendAmt=" & Chr(34) & Chr(34) & " OSAmt=" & Chr(34) & Chr(34) & " /></Apprptn>"
 
             End If
             If strShareApp = "" Then
@@ -1859,7 +1859,7 @@ Public Class OM_AcctTransaction1
 
             If strPendingApp = "" Then
 
-                strPendingApp = "<Apprptn><ApprRec GLHeadName=" & Chr(34) & " OverDueAmt=" & Chr(34) & " PendAmt=" & Chr(34) & " /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName=" & Chr(34) & Chr(34) & " OverDueAmt=" & Chr(34) & Chr(34) & " PendAmt=" & Chr(34) & Chr(34) & " /></Apprptn>"
 
             End If
             If strShareApp = "" Then
