@@ -2080,8 +2080,8 @@ Public Class OM_AcctTransaction1
         End Try
     End Function
     ''' <summary>
-    ''' Routes NC and GC to insert, MC to update, A to approve and R to reject; any other tag
-    ''' returns an empty result.
+    ''' Routes NC and GC to insert, MC to update, A and VA to approve and R to reject; any other
+    ''' tag returns an empty result.
     ''' </summary>
     Private Function FnConfirm(ByVal XMLStr As String, ByVal AllowOverride As Boolean) As String()
         Dim dsHdrAppTrue As DataSet
@@ -2103,7 +2103,7 @@ Public Class OM_AcctTransaction1
 
 
                 StrLclRet = FnUpdateTransDet(XMLStr, AllowOverride)
-            ElseIf strOperation = "A" Then
+            ElseIf strOperation = "A" Or strOperation = "VA" Then
 
                 StrLclRet = FnApproveTransDet(XMLStr, AllowOverride)
             ElseIf strOperation = "R" Then
