@@ -2311,13 +2311,14 @@ Public Class OM_AcctTransaction1
                 StrRet = objBRVld.FnBrValidation(strMnuId, slct, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
 
                 If StrRet(0) = "-1" Then
+                    StrRptCode = ""
 
                     If dsDBOXML.Tables.Count > 0 Then
                         Dim strBrTrnFlag As String = dsDBOXML.Tables(0).Rows(0).Item("Option")
 
                         ' The report code is set only when the first BOXML row's Option is neither
-                        ' TCSH nor BCSH (case-insensitive). StrRptCode is a field, so a value set
-                        ' on an earlier call on this instance stays.
+                        ' TCSH nor BCSH (case-insensitive). StrRptCode is cleared for each print,
+                        ' so these options end with V245.
                         If UCase(strBrTrnFlag) <> "TCSH" And UCase(strBrTrnFlag) <> "BCSH" Then
 
                             StrRptCode = "VCH_Int"
