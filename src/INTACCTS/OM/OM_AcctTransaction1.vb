@@ -2386,6 +2386,8 @@ Public Class OM_AcctTransaction1
 
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
 
     End Function
