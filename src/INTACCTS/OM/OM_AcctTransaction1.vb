@@ -2424,7 +2424,7 @@ Public Class OM_AcctTransaction1
     Private Function FnFetchForHDU(ByVal strXml As String) As String()
         Dim StrUnAuth() As String
         Dim HdrCnt As Int32
-        Dim StrLclRetVal As String
+        Dim StrLclRetVal As String = "0"
         Try
             Dim StrLclRet(2) As String
 
