@@ -2639,8 +2639,11 @@ Public Class OM_AcctTransaction1
                     StrUnAuth(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P019", "Process", objTdll.FNReadResource("P019", strLang, "MSG"), "")
                 Else
-                    ' The header count is read from the INT tables for every product here.
-                    StrUnAuth = objDal.Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    If StrPrdType = "BRS" Then
+                        StrUnAuth = objDal.Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    Else
+                        StrUnAuth = objDal.Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                    End If
                     If StrUnAuth(1) <> "" Then
                         HdrCnt = CType(StrUnAuth(1), Int32)
                     End If
