@@ -1193,9 +1193,14 @@ Public Class OM_AcctTransaction1
                 strBrID = CType(dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), String)
                 strPrdID = CType(dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), String)
                 strLclAcctID = CType(dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), String)
-                ' The account type is read for every product here, and only "SUN" changes the
-                ' posting path.
-                StrPRdTyp = CType(objTdll.FnXMLToDS((objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strLclAcctID))(1), "").Tables(0).Rows(0)(0), String)
+                ' The account type is read for every product except BRS, and "SUN" and "BRS"
+                ' change the posting path.
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, strPrdID)
+                If StrPrdType = "BRS" Then
+                    StrPRdTyp = "BRS"
+                Else
+                    StrPRdTyp = CType(objTdll.FnXMLToDS((objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strLclAcctID))(1), "").Tables(0).Rows(0)(0), String)
+                End If
 
                 StrLclRet = objApprval.FnChkApprvTXN(strUniqueID, FnRtnXMLForApprvl())
                 If StrLclRet(0) = "0" Then
@@ -1216,6 +1221,8 @@ Public Class OM_AcctTransaction1
 
                         If StrPRdTyp = "SUN" Then
                             StrInstOpr = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPRdTyp = "BRS" Then
+                            StrInstOpr = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             StrInstOpr = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
 
@@ -1223,6 +1230,8 @@ Public Class OM_AcctTransaction1
                     Else
                         If StrPRdTyp = "SUN" Then
                             StrInstOpr = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPRdTyp = "BRS" Then
+                            StrInstOpr = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             StrInstOpr = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
 
@@ -1233,7 +1242,9 @@ Public Class OM_AcctTransaction1
                         strerrmsg = StrInstOpr(4)
                         intInsGrp = CType(StrInstOpr(1), Integer)
                         StrLclRet(0) = "-1"
-                        If strAppTag = "Y" Then
+                        If strAppTag = "Y" And StrPRdTyp = "BRS" Then
+                            StrLclRet = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                        ElseIf strAppTag = "Y" Then
                             StrLclRet = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
                         End If
                         ' For IDH entries the unauthorized record is queued only when the history
