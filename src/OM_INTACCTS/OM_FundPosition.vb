@@ -458,7 +458,7 @@ Public Class OM_FundPosition
 
                     If strLclRet(0) = "-1" Then
 
-                        strRetArry(0) = "-1"
+                        strRetArry(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -495,7 +495,7 @@ Public Class OM_FundPosition
 
                     If strLclRet(0) = "-1" Then
 
-                        strRetArry(0) = "-1"
+                        strRetArry(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
 
                         objTxn.FuncRollbackTransaction(strUnqID)
@@ -521,7 +521,7 @@ Public Class OM_FundPosition
                     If lclrets(0) = "1" Then
                         strLclRet = objDAL.FnApproveFundPosition(strUnqID, strSno, strXMLDS)
                         If strLclRet(0) = "-1" Then
-                            strRetArry(0) = "-1"
+                            strRetArry(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -540,6 +540,7 @@ Public Class OM_FundPosition
                         ElseIf lclrets(0) = "5" Then
                             MsgId = "P008"
                         End If
+                        strRetArry(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, MsgId, "Process", lclstr.FNReadResource(MsgId, strLang, "MSG"), "")
                     End If
                     strRetArry(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
@@ -595,7 +596,7 @@ Public Class OM_FundPosition
             strLclRet = objDAL.FnDeleteFundPosition(strUnqID, strAcctId, strTransferCode)
 
             If strLclRet(0) = "-1" Then
-                strRetArry(0) = "-1"
+                strRetArry(0) = "0"
 
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
 
