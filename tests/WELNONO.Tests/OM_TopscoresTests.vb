@@ -6,6 +6,6 @@ Public Class OM_TopscoresTests
 
     Public Sub New()
         MyBase.New(Function() New OM_Topscores, "INT_tTopScores",
-            "StudName RepBy MarksObtain Percentge Rank YrPass InstitName Board AwardGiven AmountSaction Branch PaymentDt VouchrNo WheReject Remarks State", "P020 P020 P020 E001 1")
+            "StudName RepBy MarksObtain Percentge Rank YrPass InstitName Board AwardGiven AmountSaction Branch PaymentDt VouchrNo WheReject Remarks State", "P020 P020 E001 E001 1")
     End Sub
 End Class
