@@ -167,7 +167,7 @@ Public Class OM_MedicalAid
                         strDummy(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return strDummy
                     Else
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"), "")
                         StrXML = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         strRtnVal(1) = StrXML
                         strRtnVal(0) = "0"
@@ -279,7 +279,7 @@ Public Class OM_MedicalAid
                             objTxn.FuncCommitTransaction(strUnqID)
                         Else
                             strRtnVal(0) = "0"
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         End If
                     Else
@@ -316,6 +316,7 @@ Public Class OM_MedicalAid
                         ElseIf strDummy(0) = "5" Then
                             strAuthReason = "P008"
                         End If
+                        strRtnVal(0) = "0"
 
                     End If
 
@@ -353,7 +354,7 @@ Public Class OM_MedicalAid
                             End If
                         End If
                         strLclRet = objDAL.FnUpMedAid(strUnqID, strslno, strXML)
-                        If strLclRet(0) = "-1" Then
+                        If strLclRet(0) = "-1" And strSlno1 <> "0" Then
                             strRtnVal(0) = "-1"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
                             objTxn.FuncCommitTransaction(strUnqID)
@@ -374,8 +375,8 @@ Public Class OM_MedicalAid
                     strXmlStr = objTDll.FnDSToXML(dsOM)
                     strLclRet = objDAL.FnRejectMedAid(strUnqID, strslno, strXmlStr, strPrntScrID)
                     If strLclRet(0) = "-1" Then
-                        strRtnVal(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTDll.FNReadResource("P001", strLang, "MSG"), "")
+                        strRtnVal(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
                         strRtnVal(0) = "-1"
