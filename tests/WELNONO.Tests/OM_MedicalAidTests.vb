@@ -6,6 +6,6 @@ Public Class OM_MedicalAidTests
 
     Public Sub New()
         MyBase.New(Function() New OM_MedicalAid, "INT_tMedicalAid",
-            "AppName ReceiptDt DisName SanctionDt SancAmount DisburAmount Branch PaymentDt VochrNo WheRejected Remarks", "P020 P020 P020 P007 0")
+            "AppName ReceiptDt DisName SanctionDt SancAmount DisburAmount Branch PaymentDt VochrNo WheRejected Remarks", "P020 P020 E001 P007 0")
     End Sub
 End Class
