@@ -597,9 +597,7 @@ Namespace OM_INTACCTS
                     Else
 
 
-                        ' The message code is V194 but its text is read from resource V038 in
-                        ' en-US, whatever strlang holds.
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                         Ret(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                         Ret(0) = "0"
                         Return Ret

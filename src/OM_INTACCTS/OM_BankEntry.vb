@@ -578,9 +578,7 @@ Public Class OM_BankEntry
                         Return strLclRet
                     End If
                 Else
-                    ' The message is tagged V194, but its text is read from resource V038 in
-                    ' en-US, not in the user's language.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet

@@ -253,7 +253,7 @@ Public Class OM_Educationlon
                             Return strLclRet
                         End If
                     Else
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"))
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strLang, "MSG"))
                         retArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         retArr(0) = "0"
                         Return retArr

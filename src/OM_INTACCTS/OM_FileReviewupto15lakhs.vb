@@ -555,9 +555,7 @@ Public Class OM_FileReviewupto15lakhs
                         Return strLclRet
                     End If
                 Else
-                    ' The message text comes from resource V038 in en-US whatever strlang holds,
-                    ' and it is filed under code V194.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet

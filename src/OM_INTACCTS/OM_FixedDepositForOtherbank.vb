@@ -1062,9 +1062,7 @@ Public Class OM_FixedDepositForOtherbank
 
                 Else
 
-                    ' Code V194 is sent with the text of resource V038, which is always read in
-                    ' "en-US" whatever the user's language.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet

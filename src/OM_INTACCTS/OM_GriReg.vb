@@ -471,8 +471,7 @@ Namespace OM_INTACCTS
 
                         Return strLclRet
                     Else
-                        ' The message text is always read in en-US, not in the user's language.
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                         StrReturnValStatus(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                         StrReturnValStatus(0) = "0"
 

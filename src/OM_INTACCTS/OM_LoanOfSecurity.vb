@@ -522,8 +522,7 @@ Public Class OM_LoanOfSecurity
                 Dim strVal As String
 
                 ' FnWhterFrModifyLoanSec returning "-1" allows the modify fetch. Any other value
-                ' ends with message V194, whose text is read from resource V038 in en-US
-                ' regardless of strlang; element 0 is then "0".
+                ' ends with message V194; element 0 is then "0".
                 strVal = objdal.FnWhterFrModifyLoanSec(strUnqID, strScrMnVal)
                 If strVal = "-1" Then
 
@@ -582,7 +581,7 @@ Public Class OM_LoanOfSecurity
                         Return strLclRet
                     End If
                 Else
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet
