@@ -788,7 +788,7 @@ Namespace OM_INTACCTS
                 If arrUpd(0) = "-1" Then        'delete from Unauthorise only if update is successfull 
                     arrUpd = objUnAuth.FnChkApprv(strUnqID, strMnuID)
                     If arrUpd(0) = "-1" Then     'Unauthorise Approved 
-                        arrUpd = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                        arrUpd = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                         If arrUpd(0) = "0" Then
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"), "")
                         End If

@@ -804,7 +804,7 @@ Public Class OM_Educationlon
                 strlclArr = objUnAuth.FnChkApprv(strUnqID, strMnuID)
 
                 If strlclArr(0) = "-1" Then
-                    strlclArr = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strLogDt, strUsrID)
+                    strlclArr = FnSetUnAuthorize(objTTDepr.FnDSToXML(dsOM), strUnqID, strOPRTN, strOprBrID, strLogDt, strUsrID)
                     If strlclArr(0) = "0" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E002", "Error", objTTDepr.FNReadResource("E002", strLang, "MSG"))
                     End If
