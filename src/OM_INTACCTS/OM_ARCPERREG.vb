@@ -765,6 +765,8 @@ Namespace OM_INTACCTS
                 Return Ret
             Catch ex As Exception
                 Throw
+            Finally
+                objtxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
         Private Function FnAssignDescrFlds(ByVal ds As DataSet)

@@ -1398,6 +1398,8 @@ Public Class OM_Arbitration
             Return strTmp
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)

@@ -682,7 +682,6 @@ Public Class OM_BankEntry
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
 
-            objtxn.FuncCreateConnection(strUnqID, strconn)
             Dim StrScrMnFld As String = "INT_tAcctMst"
             Dim strScrMnVal As String = dsRtn.Tables(0).Rows(0).Item("BankCode")
             BnkID = dsRtn.Tables("TBLCONTROL").Rows(0).Item("BankCode")
@@ -710,6 +709,8 @@ Public Class OM_BankEntry
             Return StrRet
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

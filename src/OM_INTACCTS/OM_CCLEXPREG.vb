@@ -678,6 +678,8 @@ Public Class OM_CCLEXPREG
         Catch Exp As Exception
             Throw
 
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

@@ -466,6 +466,8 @@ Namespace OM_INTACCTS
                 Return arrValues
             Catch
                 Throw
+            Finally
+                objTxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
         Public Function FnCallFrmUIEvent(ByVal XMLStr As String, ByVal Ctrl As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()

@@ -518,6 +518,8 @@ Public Class OM_Educationlon
             Return retArr
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

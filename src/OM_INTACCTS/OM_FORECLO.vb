@@ -731,6 +731,8 @@ Public Class OM_FORECLO
 
       Catch
          Throw
+      Finally
+         objtxn.FuncCloseConnection(strUnqID)
       End Try
    End Function
 

@@ -776,7 +776,6 @@ Namespace OM_INTACCTS
 
 
                 objBL.ScrXmlSchema = _ScrXmlSchema 'For XmlKeyFldImplement
-                objtxn.FuncCreateConnection(strUnqID, strconn)
 
                 strPKID = dsRtn.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
                 strScrMnVal = dsRtn.Tables(0).Rows(0).Item("SLNo")
@@ -807,6 +806,8 @@ Namespace OM_INTACCTS
 
             Catch
                 Throw
+            Finally
+                objtxn.FuncCloseConnection(strUnqID)
             End Try
 
         End Function

@@ -1219,7 +1219,6 @@ Public Class OM_FixedDepositForOtherbank
             strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
-            objtxn.FuncCreateConnection(strUnqID, strconn)
             strDelTblName = "INT_tAcctMst"
 
             strPKID = dsRtn.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
@@ -1245,6 +1244,8 @@ Public Class OM_FixedDepositForOtherbank
 
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)

@@ -636,6 +636,8 @@ Namespace OM_INTACCTS
 
             Catch
                 Throw
+            Finally
+                objtxn.FuncCloseConnection(strUnqID)
             End Try
 
         End Function

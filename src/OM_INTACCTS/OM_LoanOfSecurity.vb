@@ -754,6 +754,8 @@ Public Class OM_LoanOfSecurity
             Return strLcl
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
