@@ -633,7 +633,6 @@ Public Class OM_DelegatioOfLoanSanctioning
 
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
-            objtxn.FuncCreateConnection(strUnqID, strconn)
 
             Dim strfldno As String
             Dim strTBlNm As String
@@ -664,6 +663,8 @@ Public Class OM_DelegatioOfLoanSanctioning
 
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

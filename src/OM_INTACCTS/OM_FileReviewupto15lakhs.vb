@@ -670,7 +670,6 @@ Public Class OM_FileReviewupto15lakhs
             strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
-            objtxn.FuncCreateConnection(strUnqID, strconn)
             Dim strScrMnVal As String, IntDelRecCount As Integer, StrDtlMsg As String, StrTblNam As String = "INT_tAcctMst"
             strScrMnVal = dsRtn.Tables(0).Rows(0).Item("SLNo")
             strSlNo = dsRtn.Tables("TBLCONTROL").Rows(0).Item("SLNo")
@@ -696,6 +695,8 @@ Public Class OM_FileReviewupto15lakhs
             Return StrRet
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function
