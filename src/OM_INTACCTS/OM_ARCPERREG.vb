@@ -710,8 +710,7 @@ Namespace OM_INTACCTS
         End Function
         ''' <summary>
         ''' Deletes the register entry for SI_No and, when the DAL does not return "-1", its queue
-        ''' entries under this menu. Element 0 is "-1" on both outcomes; the message code tells them
-        ''' apart.
+        ''' entries under this menu. Element 0 is "-1" when it is deleted and "0" when not.
         ''' </summary>
         Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
             Dim Ret() As String
@@ -743,7 +742,7 @@ Namespace OM_INTACCTS
                 strLclRet = objDAL.FnDeleteARCReg(strUnqID, strSlNo, strCrtdTbl)
 
                 If strLclRet(0) = "-1" Then
-                    Ret(0) = "-1"
+                    Ret(0) = "0"
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
 

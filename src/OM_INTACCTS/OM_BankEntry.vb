@@ -692,7 +692,7 @@ Public Class OM_BankEntry
             ' For delete, "-1" means failure and is rolled back. Otherwise the pending records for
             ' this bank are removed in the same transaction before the commit.
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

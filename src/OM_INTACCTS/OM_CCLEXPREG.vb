@@ -624,7 +624,7 @@ Public Class OM_CCLEXPREG
 #Region "FnDeleteFrmDB"
     ''' <summary>
     ''' Deletes the entry whose SI_No is in row 0 of the first table, then clears its un-authorised
-    ''' records. Element 0 is "-1" either way; the appended message code tells the outcome.
+    ''' records. Element 0 is "-1" when it is deleted and "0" when not.
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
 
@@ -660,7 +660,7 @@ Public Class OM_CCLEXPREG
 
             strLclRet = objDAL.FnDeleteCCExpiry(strUnqID, strSlNo, strMsgID)
             If strLclRet(0) = "-1" Then
-                strRet(0) = "-1"
+                strRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

@@ -606,8 +606,8 @@ Public Class OM_DelegatioOfLoanSanctioning
         End Try
     End Function
     ''' <summary>
-    ''' Deletes the delegation keyed by TBLCONTROL SLNo. StrRet(0) is "-1" either way; E001 in the
-    ''' message marks failure and P002 marks success.
+    ''' Deletes the delegation keyed by TBLCONTROL SLNo. StrRet(0) is "-1" with P002 on success
+    ''' and "0" with E001 on failure.
     ''' </summary>
     Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Try
@@ -647,7 +647,7 @@ Public Class OM_DelegatioOfLoanSanctioning
             ' whole dsRtn as XML.
             strLclRet = objDAL.FnHO_sDeleteDelegationLoanSanction(strUnqID, strSlNo, strDelDSXML)
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
 
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)

@@ -453,7 +453,7 @@ Namespace OM_INTACCTS
                 Dim Slno As String = CStr(dsOM.Tables("TBLCONTROL").Rows(0)("Slno"))
                 arrVarRet = objDAL.FnDeleteEduAid(strUnqID, Slno, strDelAck)
                 If arrVarRet(0) = "-1" Then
-                    arrValues(0) = "-1"
+                    arrValues(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                     objTxn.FuncRollbackTransaction(strUnqID)
                 Else

@@ -504,7 +504,7 @@ Public Class OM_Educationlon
             Dim strRetXml As String
             strLclRet = objDAL.FnDeleteEduLoan(strUnqID, strId, strRetXml)
             If strLclRet(0) = "-1" Then
-                retArr(0) = "-1"
+                retArr(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                 objTxn.FuncRollbackTransaction(strUnqID)
             Else

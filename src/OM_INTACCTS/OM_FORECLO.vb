@@ -712,7 +712,7 @@ Public Class OM_FORECLO
 
          strLclRet = objDAL.FnDeleteForeClosure(strUnqID, strSlNo, strDelMsg)
          If strLclRet(0) = "-1" Then
-            strRet(0) = "-1"
+            strRet(0) = "0"
             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
             objtxn.FuncRollbackTransaction(strUnqID)
          Else

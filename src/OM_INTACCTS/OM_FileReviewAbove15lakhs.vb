@@ -788,11 +788,11 @@ Namespace OM_INTACCTS
                 Dim StrXMLDoc7 As String
                 StrXMLDoc7 = objTDll.FnDSToXML(dsRtn)
                 ' A "-1" from the delete call is reported as E001 and rolled back; anything else
-                ' is reported as P002 and committed. Element 0 is "-1" either way.
+                ' is reported as P002 and committed. Element 0 is "-1" only when committed.
                 strLclRet = objDAL.FnHO_sDeleteFileReviewAbove15lakhs(strUnqID, strSlNo, StrXMLDoc7)
 
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG")) 'CBS036
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

@@ -679,9 +679,9 @@ Public Class OM_FileReviewupto15lakhs
             strLclRet = objDAL.FnDeleteupto15lakhs(strUnqID, strSlNo, StrXMLStr)
 
             ' A DAL result of "-1" reports E001 and rolls back; any other result reports P002 and
-            ' commits. StrRet(0) is "-1" either way.
+            ' commits. StrRet(0) is "-1" only when committed.
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

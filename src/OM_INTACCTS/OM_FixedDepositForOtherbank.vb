@@ -1196,7 +1196,7 @@ Public Class OM_FixedDepositForOtherbank
 
     ''' <summary>
     ''' Deletes the record keyed by TBLCONTROL AcctNo. A "-1" from the DAL gives E001 and a
-    ''' rollback; any other result gives P002 and a commit. The status is "-1" either way.
+    ''' rollback and status "0"; any other result gives P002, a commit and status "-1".
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Dim strscm As String
@@ -1231,7 +1231,7 @@ Public Class OM_FixedDepositForOtherbank
             strxml1 = objTDll.FnDSToXML(dsRtn)
             strLclRet = objDAL.FnDeleteFixedDepOtrBanks(strUnqID, strPkVal, strxml1)
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

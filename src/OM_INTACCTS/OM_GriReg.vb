@@ -617,7 +617,7 @@ Namespace OM_INTACCTS
                 ' For this DAL call "-1" is handled as failure and rolled back.
                 If strLclRet(0) = "-1" Then
                     'Append message 
-                    StrReturnValStatus(0) = "-1"
+                    StrReturnValStatus(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
 

@@ -740,7 +740,7 @@ Public Class OM_LoanOfSecurity
             ' unauthorised entries under this menu id and commits with P002.
             strLclRet = objdal.FnDeleteLonSec(strUnqID, StrAcct_ID, svcno)
             If strLclRet(0) = "-1" Then
-                strLcl(0) = "-1"
+                strLcl(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
