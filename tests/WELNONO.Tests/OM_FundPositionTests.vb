@@ -50,6 +50,16 @@ Public Class OM_FundPositionTests
     End Sub
 
     <Fact>
+    Public Sub Save_NumberTaken_IsRefused()
+        TestDb.Fresh()
+        Save("1")
+        Dim arrRet() As String = Save("1", "2027")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("2026", CStr(TestDb.Query("SELECT FnYr FROM HO_tFundPosition WHERE SlNo = '1'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub Save_SplitNotTallying_IsRefused()
         TestDb.Fresh()
         Dim arrRet() As String = New OM_FundPosition().FnSetToDB(TestDb.Request("NC", "maker", Fund("1", strOthers:="10")), False)
