@@ -108,6 +108,14 @@ Public Class OM_PanelLawyerTests
     End Sub
 
     <Fact>
+    Public Sub Approve_OfADeletedRecordIsRefusedAndStaysQueued()
+        Save("NC", "MAKER")
+        Call New OM_PanelLawyer().FnDeleteFrmDB(Req("D", "MAKER"))
+        Assert.Equal("E001", TestDb.MsgIds(Save("A", "CHECKER")(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Reject_MarksTheRecordAndClearsTheQueue()
         Save("NC", "MAKER")
         Assert.Equal("P004", TestDb.MsgIds(Save("R", "CHECKER")(1)))
