@@ -91,6 +91,14 @@ Public Class OM_PanelValuersTests
     End Sub
 
     <Fact>
+    Public Sub Modify_OfARecordNoLongerThereIsRefused()
+        Dim arrRet() As String = Save("MC", "MAKER", "9")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ListItem_RunsTheQueryOfThePurpose()
         Save("NC", "MAKER")
         TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('Valuer', 'SELECT SlNo, PanelValuer FROM INT_tPanelValuers')")
