@@ -8,4 +8,9 @@ Public Class OM_SolatiumTests
         MyBase.New(Function() New OM_Solatium, "INT_tSolatium",
             "DelName ExpDate NatDeath SancAmount Branch PaymentDt VouchrNo WheReject Remarks", "P020 P020 P020 P007 0")
     End Sub
+
+    <Fact> Public Sub NumberUsedTwiceIsRefused()
+        SaveApproved()
+        Assert.Equal("0", SetToDB("NC", "other", "second")(0))
+    End Sub
 End Class
