@@ -717,6 +717,8 @@ Public Class OM_MarkToMarketOfGOI
 
             Throw
 
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function
