@@ -627,6 +627,8 @@ Public Class OM_PENWAIREG
 
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
 
