@@ -653,6 +653,8 @@ Public Class  OM_ParisecChrgReg
             Return strScrParams
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)
