@@ -1306,6 +1306,8 @@ Public Class OM_Sarfaesi
             Return (StrRet)
         Catch
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function
