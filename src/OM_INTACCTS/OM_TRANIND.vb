@@ -700,6 +700,8 @@ Public Class OM_TRANIND
             Return StrRet
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
