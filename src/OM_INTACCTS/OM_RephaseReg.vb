@@ -582,7 +582,6 @@ Public Class OM_RephaseReg
             strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
-            objtxn.FuncCreateConnection(strUnqID, strconn)
             strScrMnVal = dsRtn.Tables(0).Rows(0)("SI_No")
 
             strNo = dsRtn.Tables("CRT_tRephaseReg").Rows(0)("SI_No")
@@ -612,6 +611,8 @@ Public Class OM_RephaseReg
 
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 #End Region
