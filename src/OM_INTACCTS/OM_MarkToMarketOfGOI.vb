@@ -572,9 +572,9 @@ Public Class OM_MarkToMarketOfGOI
                         Return strLclRet
                     End If
                 Else
-                    ' The message is filed under code V194 but uses the V038 text, read in en-US
-                    ' whatever strlang is. The reply is serialised from dssb, not from dsRtn.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTDll.FNReadResource("V038", "en-US", "MSG"), "")
+                    ' The message is filed under code V194 and uses its text, read in strlang.
+                    ' The reply is serialised from dssb, not from dsRtn.
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTDll.FNReadResource("V194", strlang, "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dssb, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet
