@@ -423,7 +423,7 @@ Public Class OM_RephaseReg
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
             If strOPRTN = "M" Then
                 objBL.ScrXmlSchema = _ScrXmlSchema
-                ' Only -1 lets the record load for modify. Any other answer appends the V038 text
+                ' Only -1 lets the record load for modify. Any other answer appends the V194 text
                 ' under id V194 and returns 0 without reading the record.
                 strstoredPK = objDAL.FnWhterFrModifyRephase(strUnqID, strNo)
                 If strstoredPK = "-1" Then
@@ -467,7 +467,7 @@ Public Class OM_RephaseReg
                         Return strLclRet
                     End If
                 Else
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"), "")
                     strRetVal(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     strRetVal(0) = "0"
                     Return strRetVal
