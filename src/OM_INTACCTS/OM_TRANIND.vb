@@ -557,9 +557,9 @@ Public Class OM_TRANIND
 
                     End If
                 Else
-                    ' The message is appended under id V194, but its text is read from resource
-                    ' V038 with the fixed culture en-US.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V038", "en-US", "MSG"))
+                    ' The message is appended under id V194, and its text is read from resource
+                    ' V194 in the user's language.
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V194", "VALIDATION", objTTDepr.FNReadResource("V194", strlang, "MSG"))
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     StrRet(0) = "0"
                     Return StrRet
