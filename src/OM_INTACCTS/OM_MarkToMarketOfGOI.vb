@@ -267,9 +267,9 @@ Public Class OM_MarkToMarketOfGOI
 
             Dim strName As String
             Dim strCurMrktPrice, strNoofunit, strCurMrktVal, strBookVal, strMrktLoss, stTrnDt As String
-            ' Nothing in this method changes this flag afterwards. So the Finally block always
-            ' takes the commit path, even after a branch has already committed or rolled back, and
-            ' even when an exception is re-thrown.
+            ' Only an exception changes this flag afterwards. So the Finally block takes the
+            ' commit path, even after a branch has already committed or rolled back, and the
+            ' rollback path when an exception is re-thrown.
             StrCommitFld = "-1"
 
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
@@ -463,6 +463,7 @@ Public Class OM_MarkToMarketOfGOI
 
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs after the early Return in the MC and R branches too, so the connection is
