@@ -148,9 +148,9 @@ Public Class OM_PENWAIREG
             dssup = New DataSet
             DSRcpt = New DataSet
             dsV = New DataSet
-            ' StrCommitFld is set to "-1" here and never changed in this method, so the Finally
-            ' block always calls FuncCommitTransaction after whichever commit or rollback the
-            ' branch already issued, and then closes the connection.
+            ' StrCommitFld is set to "-1" here and changed only by an exception, so the Finally
+            ' block calls FuncCommitTransaction after whichever commit or rollback the branch
+            ' already issued, rolls back after an exception, and then closes the connection.
             StrCommitFld = "-1"
 
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
@@ -334,6 +334,7 @@ Public Class OM_PENWAIREG
             End If
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             If StrCommitFld = "-1" Then
