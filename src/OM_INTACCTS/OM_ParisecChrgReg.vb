@@ -174,8 +174,9 @@ Public Class  OM_ParisecChrgReg
             dsTab = New DataSet
 
             retFlag = "0"
-            ' StrCommitFld stays "-1" in every path shown. The Finally block therefore commits on
-            ' strUnqID and then closes the connection.
+            ' StrCommitFld stays "-1" in every path shown but an exception. The Finally block
+            ' therefore commits on strUnqID, or rolls back after an exception, and then closes
+            ' the connection.
             StrCommitFld = "-1"
 
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
@@ -340,6 +341,7 @@ Public Class  OM_ParisecChrgReg
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             If StrCommitFld = "-1" Then
