@@ -339,11 +339,12 @@ Public Class OM_RephaseReg
                 Return strLclRet
             End If
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to -1 at the start and never changed in this method, so this
-            ' block always takes the commit path before closing the connection. The MC branch has
-            ' no commit of its own and relies on it.
+            ' StrCommitFld is set to -1 at the start and changed only by an exception, so this
+            ' block takes the commit path before closing the connection unless an exception was
+            ' thrown. The MC branch has no commit of its own and relies on it.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
