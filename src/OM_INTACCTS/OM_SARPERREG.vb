@@ -148,7 +148,8 @@ Partial Public Class OM_SARPERREG
             DstCalc = New DataSet()
             dsCalc = New DataSet()
             strLnAcctId = "0"
-            ' Only this line sets StrCommitFld in this method, and the Finally block reads it.
+            ' Only this line and the Catch block set StrCommitFld in this method, and the Finally
+            ' block reads it.
             StrCommitFld = "-1"
             'Asiignning All The Common Values Into Variables.
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
@@ -324,6 +325,7 @@ Partial Public Class OM_SARPERREG
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This Finally block also runs after the early Return statements in the NC/GC, A and R
