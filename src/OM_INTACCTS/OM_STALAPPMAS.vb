@@ -328,6 +328,7 @@ Partial Public Class OM_STALAPPMAS
             End If
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This block runs on every exit path, including the early Returns above and
