@@ -236,9 +236,9 @@ Public Class OM_SanAftPerHO
             Dim strErrMsgArr(2) As String
             Dim strKeyFldVal As String = "0"
 
-            ' StrCommitFld is set to "-1" here and nothing later in this method changes it. The
-            ' Finally block therefore calls commit after whatever commit or rollback the chosen
-            ' branch has already issued.
+            ' StrCommitFld is set to "-1" here and only an exception changes it. The Finally
+            ' block therefore calls commit after whatever commit or rollback the chosen branch has
+            ' already issued, and rolls back after an exception.
             StrCommitFld = "-1"
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsRtn, strerrmsg, _ScrXmlSchema) 'Get the values from XML TO dsRtn
@@ -395,6 +395,7 @@ Public Class OM_SanAftPerHO
 
         Catch ex As Exception
 
+            StrCommitFld = "0"
             Throw
         Finally
             ' Runs on every exit, including the early returns and rethrown exceptions. The
