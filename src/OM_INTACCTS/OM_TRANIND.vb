@@ -418,11 +418,12 @@ Public Class OM_TRANIND
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return StrRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to -1 at the start of this method and nothing changes it later.
-            ' So this block takes the commit branch on every exit path, after any commit or
-            ' rollback already done inside a branch, and then closes the connection.
+            ' StrCommitFld is set to -1 at the start of this method and only an exception changes
+            ' it. So this block takes the commit branch on every exit path but an exception, after
+            ' any commit or rollback already done inside a branch, and then closes the connection.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
