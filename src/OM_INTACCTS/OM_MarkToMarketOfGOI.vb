@@ -267,9 +267,9 @@ Public Class OM_MarkToMarketOfGOI
 
             Dim strName As String
             Dim strCurMrktPrice, strNoofunit, strCurMrktVal, strBookVal, strMrktLoss, stTrnDt As String
-            ' Only an exception changes this flag afterwards. So the Finally block takes the
-            ' commit path, even after a branch has already committed or rolled back, and the
-            ' rollback path when an exception is re-thrown.
+            ' Only an exception or a failed insert changes this flag afterwards. So the Finally
+            ' block takes the commit path, even after a branch has already committed or rolled
+            ' back, and the rollback path after a failed insert or when an exception is re-thrown.
             StrCommitFld = "-1"
 
             FnAssgnEvToStr(strXml, ColnEntVar, ds)
@@ -334,11 +334,12 @@ Public Class OM_MarkToMarketOfGOI
                 End If
                 strapprove = "Y"
                 strLclRet = objdal.FuncINV_sMarkToMarketGOI(stAcctIdTyp, strUnqID, strName)
-                ' Both outcomes leave status "-1". Only the appended message (E001 or P006) tells
-                ' them apart, and execution then falls through to the shared return at the end.
+                ' E001 leaves status "0" and marks the work for rollback in Finally; P006 leaves
+                ' status "-1". Execution then falls through to the shared return at the end.
                 If strLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    StrCommitFld = "0"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
@@ -377,10 +378,10 @@ Public Class OM_MarkToMarketOfGOI
                     End If
                 End If
                 strLclRet = objdal.FuncINV_sMarkToMarketGOIMod(object_DSrtn, strUnqID, strName)
-                ' A DAL result of "-1" appends E001 and rolls back; any other result appends P001 and
-                ' commits. Either way the status is "-1" and the method returns here.
+                ' A DAL result of "-1" appends E001, sets status "0" and rolls back; any other result
+                ' appends P001, sets status "-1" and commits. Either way the method returns here.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -402,7 +403,7 @@ Public Class OM_MarkToMarketOfGOI
                     strLclRet = objdal.ApproveMarkToMarketGOI(strUnqID, strScrMnVal, strName)
                     If strLclRet(0) = "-1" Then
 
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -437,7 +438,7 @@ Public Class OM_MarkToMarketOfGOI
                 strLclRet = objdal.FnRejectMarkToMarketGOI(strUnqID, strScrMnVal, strName)
 
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -668,8 +669,8 @@ Public Class OM_MarkToMarketOfGOI
     End Function
 
     ''' <summary>
-    ''' Deletes the entry and clears its queue under StrMnuId. The status is "-1" on both paths;
-    ''' only the appended message (E001 or P002) tells them apart.
+    ''' Deletes the entry and clears its queue under StrMnuId. The status is "-1" with P002 and
+    ''' "0" with E001.
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
 
@@ -701,7 +702,7 @@ Public Class OM_MarkToMarketOfGOI
 
             strLclRet = objdal.FnDeleteGOI_Market(strUnqID, strDelName, astrChrgId)
             If strLclRet(0) = "-1" Then
-                StrDeleteRet(0) = "-1"
+                StrDeleteRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
