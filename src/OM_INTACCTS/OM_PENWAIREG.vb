@@ -188,11 +188,11 @@ Public Class OM_PENWAIREG
 
                 strEnablebtns = "Y"
                 strLclRet = objDAL.FunCRT_sInsPenWaiReg(sval, strUnqID)
-                ' A DAL result of "-1" (not saved) appends E001 and rolls back. Any other result appends code
-                ' P020 carrying the P006 resource text and commits. In both cases element 0 is
-                ' "-1", so the outcome travels only in the message.
+                ' A DAL result of "-1" (not saved) appends E001, sets element 0 to "0" and rolls back.
+                ' Any other result appends code P020 carrying the P006 resource text, sets element 0
+                ' to "-1" and commits.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -250,7 +250,7 @@ Public Class OM_PENWAIREG
                 strLclRet = objDAL.FuncCRT_sModPenWaiReg(sDNow, strUnqID)
 
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -280,7 +280,7 @@ Public Class OM_PENWAIREG
 
                     strLclRet = objDAL.ApprovePenalty(strUnqID, strScrMnVal, sDApp)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         ' On failure the approval is rolled back and the queue entries stay. On
                         ' success they are deleted within the same transaction before the commit.
@@ -317,7 +317,7 @@ Public Class OM_PENWAIREG
                 ' entries for this record and commits.
                 strLclRet = objDAL.FnRejectPenalty(strUnqID, strScrMnVal, sDRej)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -579,7 +579,7 @@ Public Class OM_PENWAIREG
 
     ''' <summary>
     ''' Reads the event values directly rather than through FnAssgnEvToStr, and takes the business
-    ''' date from evLogDt. Element 0 is "-1" on both outcomes.
+    ''' date from evLogDt. Element 0 is "-1" on success and "0" on failure.
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Dim StrRet(2) As String
@@ -614,7 +614,7 @@ Public Class OM_PENWAIREG
             ' committed.
             strLclRet = objDAL.FnDeletePenalty(strUnqID, strSlNo, strHist)
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
