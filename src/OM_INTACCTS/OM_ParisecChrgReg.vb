@@ -267,13 +267,13 @@ Public Class  OM_ParisecChrgReg
 
                 strLclRet = objDAL.FuncCrd_sUpdPariSecChrgReg(strdsrtn, strTxnID, strTranBrId)
                 ' For the update, "-1" from the DAL leads to commit with P001, and any other value
-                ' leads to rollback with E001. StrRet(0) is "-1" either way.
+                ' leads to rollback with E001. StrRet(0) is "-1" on commit and "0" on rollback.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strTxnID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strTxnID)
                 End If
@@ -294,7 +294,7 @@ Public Class  OM_ParisecChrgReg
                 If strAprRet(0) = "1" Then
                     strLclRet = objDAL.ApprovePariPassu(strTxnID, strScrMnVal, strAprDS)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strTxnID)
                     Else
@@ -326,7 +326,7 @@ Public Class  OM_ParisecChrgReg
                 ' removed and the transaction commits with P004.
                 strLclRet = objDAL.FnRejectPariPassu(strTxnID, strScrMnVal, strRejDS)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strTxnID)
                 Else
@@ -639,7 +639,7 @@ Public Class  OM_ParisecChrgReg
             Dim Prodchangdate As String
             strLclRet = objDAL.FnDeletePariPassu(strUnqID, strSlNo, Prodchangdate)
             If strLclRet(0) = "-1" Then
-                strScrParams(0) = "-1"
+                strScrParams(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
