@@ -213,14 +213,13 @@ Public Class OM_RephaseReg
                 End If
                 strLclRet = objDAL.FunCRT_sInsRephaseReg(strNo, strdsData, strUnqID)
                 ' A -1 from the insert counts as success: the P020 entry is appended and the work
-                ' commits; any other value rolls back. StrRet(0) is -1 either way, so only the
-                ' message tells the caller the outcome.
+                ' commits with StrRet(0) -1; any other value rolls back with StrRet(0) 0.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = -1
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = -1
+                    StrRet(0) = 0
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -263,10 +262,12 @@ Public Class OM_RephaseReg
                     End If
                 End If
                 strLclRet = objDAL.FuncCRT_smodRephaseReg(strNo, strdsData, strUnqID)
-                ' Element 0 leaves as -1 on both paths; P001 is appended only when the modify call
-                ' returns something other than -1.
+                ' A -1 from the modify call sets element 0 to 0 and marks the work for rollback in
+                ' Finally; P001 is appended only when the modify call returns something other than -1.
                 If strLclRet(0) = "-1" Then
                     strMsgID = "E001"
+                    strLclRet(0) = "0"
+                    StrCommitFld = "0"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
@@ -290,7 +291,7 @@ Public Class OM_RephaseReg
                     ' Here -1 from the DAL means failure: E001 and rollback. On success the
                     ' pending entry is removed before the commit; both calls take strUnqID.
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -319,7 +320,7 @@ Public Class OM_RephaseReg
                 ' a successful reject, through objuna.
                 strLclRet = objDAL.HO_sRejectRephaseReg(strUnqID, strNo, strdsData)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -342,9 +343,9 @@ Public Class OM_RephaseReg
             StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to -1 at the start and changed only by an exception, so this
-            ' block takes the commit path before closing the connection unless an exception was
-            ' thrown. The MC branch has no commit of its own and relies on it.
+            ' StrCommitFld is set to -1 at the start and changed only by an exception or a failed
+            ' modify, so this block takes the commit path before closing the connection unless one
+            ' of those happened. The MC branch has no commit of its own and relies on it.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
@@ -593,10 +594,10 @@ Public Class OM_RephaseReg
 
             strdsData = objTDll.FnDSToXML(dsRtn)
             strLclRet = objDAL.FnHO_sDeleteRephaseReg(strUnqID, strNo, strdsData)
-            ' Here -1 from the delete call means failure and rolls back. Element 0 is -1 on both
-            ' paths, so the caller reads the outcome from E001 or P002.
+            ' Here -1 from the delete call means failure, sets element 0 to 0 and rolls back with
+            ' E001; any other answer commits with P002 and element 0 -1.
             If strLclRet(0) = "-1" Then
-                strRetVal(0) = "-1"
+                strRetVal(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
