@@ -226,7 +226,7 @@ Partial Public Class OM_SARPERREG
                     ' a commit. This is the reverse of the reading of "-1" in the other branches.
                     strLclRet = objDAL.FnApprovesarperreg(strUnqID, StrDispFld, strXMLAPPstr)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = Me.objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", Me.objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
