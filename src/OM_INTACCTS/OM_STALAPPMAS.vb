@@ -314,7 +314,7 @@ Partial Public Class OM_STALAPPMAS
                 ' A "-1" from FnApproveEduAid rolls back with E001. Any other value commits and
                 ' reports the P003 text under code P014.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
