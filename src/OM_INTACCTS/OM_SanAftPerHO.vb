@@ -280,8 +280,8 @@ Public Class OM_SanAftPerHO
                     Return (StrRet)
                 End If
                 ' The insert result is overwritten by the queue insert, so only FnInsertUnAuth
-                ' decides the outcome. "-1" commits and anything else rolls back, and both report
-                ' P006 with status "-1".
+                ' decides the outcome. "-1" commits with status "-1" and anything else rolls back with
+                ' status "0"; both report P006.
                 strLclRet = objDAL.FunCRT_sInsSanPerFromHO(strchargsxml, strUnqID)
                 strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrID, strScrMnVal, strbrid, "", strCrtdBy, strCrtdDtTime, strchecksum)
                 If strLclRet(0) = "-1" Then
@@ -289,7 +289,7 @@ Public Class OM_SanAftPerHO
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -342,7 +342,7 @@ Public Class OM_SanAftPerHO
                 If ApproveSet(0) = "1" Then
                     strLclRet = objDAL.FnApproveEduAid(strUnqID, StrDispFld, stringxml)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
