@@ -253,8 +253,8 @@ Public Class OM_TRANIND
             strUsrId = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
-            ' Only NC and GC begin a transaction in this method. StrRet(0) is -1 on both success
-            ' and failure, so callers tell them apart by the P006 or E001 message.
+            ' Only NC and GC begin a transaction in this method. StrRet(0) is -1 on success with
+            ' P006 and 0 on failure with E001.
             If strOPRTN = "NC" Or strOPRTN = "GC" Then
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strMsgXml = objTDll.FnDSToXML(dsRtn)
@@ -275,7 +275,7 @@ Public Class OM_TRANIND
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -335,7 +335,7 @@ Public Class OM_TRANIND
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
 
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -362,7 +362,7 @@ Public Class OM_TRANIND
                     ' E001, and any other status commits. The insert and modify branches read -1
                     ' the other way round.
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -398,7 +398,7 @@ Public Class OM_TRANIND
                 ' As with ApproveIndent, -1 from FnRejectIndent rolls back with E001 and any other
                 ' status commits with P004.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -687,7 +687,7 @@ Public Class OM_TRANIND
             ' Same convention as approve and reject: -1 from FnDeleteIndent rolls back. Any other
             ' status removes the pending records and commits.
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else
