@@ -302,9 +302,12 @@ Public Class OM_PENWAIREG
                     Poprs = "P008"
                 End If
 
-                ' This append runs for every FnApprove outcome. Codes 2 to 5 carry the mapped
-                ' message code.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Poprs, "Process", objstr3.FNReadResource(Poprs, strlang, "MSG"), "")
+                ' Codes 2 to 5 append the mapped message code with status "0"; code 1 appends
+                ' nothing more here.
+                If Poprs <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Poprs, "Process", objstr3.FNReadResource(Poprs, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
 
