@@ -316,7 +316,10 @@ Public Class  OM_ParisecChrgReg
                         strAppOpnOpType = "P008"
                     End If
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppOpnOpType, "Process", objTDllApr.FNReadResource(strAppOpnOpType, strlang, "MSG"), "")
+                If strAppOpnOpType <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppOpnOpType, "Process", objTDllApr.FNReadResource(strAppOpnOpType, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             ElseIf strOPRTN = "R" Then
