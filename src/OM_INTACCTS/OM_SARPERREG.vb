@@ -248,7 +248,10 @@ Partial Public Class OM_SARPERREG
                         StrmsgShow = "P008"
                     End If
                 End If
-                strerrmsg = Me.objXMLMsg.FuncAppendMessage(strerrmsg, StrmsgShow, "Process", Objstr.FNReadResource(StrmsgShow, strlang, "MSG"), "")
+                If StrmsgShow <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = Me.objXMLMsg.FuncAppendMessage(strerrmsg, StrmsgShow, "Process", Objstr.FNReadResource(StrmsgShow, strlang, "MSG"), "")
+                End If
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
