@@ -359,7 +359,10 @@ Public Class OM_SanAftPerHO
                 ElseIf ApproveSet(0) = "5" Then
                     theMsgId = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, theMsgId, "Process", objTheDll.FNReadResource(theMsgId, strlang, "MSG"), "")
+                If theMsgId <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, theMsgId, "Process", objTheDll.FNReadResource(theMsgId, strlang, "MSG"), "")
+                End If
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
