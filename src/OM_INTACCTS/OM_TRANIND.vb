@@ -383,7 +383,10 @@ Public Class OM_TRANIND
                 ElseIf strAppRet(0) = "5" Then
                     strMsgID = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objStrManip.FNReadResource(strMsgID, strlang, "MSG"))
+                If strMsgID <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objStrManip.FNReadResource(strMsgID, strlang, "MSG"))
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             End If
