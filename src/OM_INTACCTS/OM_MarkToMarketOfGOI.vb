@@ -549,6 +549,7 @@ Public Class OM_MarkToMarketOfGOI
                 StrDispFld = dsRtn.Tables("TBLCONTROL").Rows(0)("Name")
                 stSelectwhere = objdal.FnWherForMarketInvestGOI(strUnqID, StrDispFld)
                 If stSelectwhere = "-1" Then
+                    strLclRet(0) = "-1"
                     StrRet = objdal.FuncINV_sMarkToMarketGOISel(strUnqID, StrDispFld)
                     dsAdd = New DataSet
                     dsAdd = objTDll.FnXMLToDS(StrRet(1), "")
@@ -560,9 +561,9 @@ Public Class OM_MarkToMarketOfGOI
                     dsRtn.Tables(0).Rows(0)("TransDt") = dsAdd.Tables("table").Rows(0)("TransDt")
                     dsRtn.Tables(0).Rows(0)("JVNo") = dsAdd.Tables("table").Rows(0)("JVNo")
                     StrRet(0) = "-1"
-                    ' strLclRet is the class field, so this test sees the status left by an
-                    ' earlier call on this instance. A "0" turns the reply into status "1" with
-                    ' V017 appended.
+                    ' strLclRet(0) is reset to "-1" earlier on this path, so this test does not see
+                    ' the status left by an earlier call on this instance. A "0" would turn the
+                    ' reply into status "1" with V017 appended.
                     If strLclRet(0) = "0" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strlang, "MSG"), "")
                         strLclRet(0) = "1"
