@@ -312,6 +312,47 @@ Public Class OM_HOOpeningEntryTests
     End Sub
 
     <Fact>
+    Public Sub RepayAmountEvent_FirstAppropriationIsReckoned()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnCallFrmUIEvent(Req("N", "MAKER", 0, "5000", "LS85"), "TTNRepayAmt", "Change")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains("ApprRec", TestDb.Field(arrRet(1), "ActualApp"))
+    End Sub
+
+    <Fact>
+    Public Sub RepayAmountEvent_NetsWhatTheAccountHadAfterOtherAccounts()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim strApp As String = "<Apprptn><ApprRec AcctID=""L200"" PrdID=""LP1"" BrID=""001"" OptnTypeID=""0"" OptnAmt=""10"" />" &
+            "<ApprRec AcctID=""L100"" PrdID=""LP1"" BrID=""001"" OptnTypeID=""0"" OptnAmt=""3000"" /></Apprptn>"
+        Dim strReq As String = Req("N", "MAKER", 0, "5000", "LS85").Replace("<ActualApp></ActualApp>", "<ActualApp>" & Security.SecurityElement.Escape(strApp) & "</ActualApp>")
+        Dim strRet As String = New OM_HOOpeningEntry().FnCallFrmUIEvent(strReq, "TTNRepayAmt", "Change")(1)
+        Dim drAppr As DataRow = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(TestDb.Field(strRet, "ActualApp")).Tables("ApprRec").Select("AcctID = 'L100'")(0)
+        Assert.Equal(47000.0, CDbl(drAppr("PendAmt")))
+    End Sub
+
+    <Fact>
+    Public Sub Modify_GridEndingInAnAutoRowIsSaved()
+        TestDb.RequireApproval("LM30")
+        Save()
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(Req("MC", "MAKER", 1, "42000").Replace("Manual", "Auto"), False)
+        Assert.Equal("P001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(42000.0, CDbl(TestDb.Query("SELECT TxnAmt FROM INT_tInstLdgrDtl WHERE InsGrpID = 1").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub DraftConfirmedWithoutRows_IsRefusedAndKeepsTheDraft()
+        TestDb.RequireApproval("LM30")
+        Call New OM_HOOpeningEntry().FnSetToDB(Req("NF", "MAKER"), False)
+        Dim strDraft As String = CStr(TestDb.Query("SELECT DRAFTID FROM FRW_tDraft").Rows(0)(0))
+        Dim strReq As String = Req("GC", "MAKER", 0, "50000", "LS30", strDraft)
+        strReq = strReq.Substring(0, strReq.IndexOf("<BOXML>") + 7) & "&lt;NewDataSet /&gt;" & strReq.Substring(strReq.IndexOf("</BOXML>"))
+        Dim arrRet() As String = New OM_HOOpeningEntry().FnSetToDB(strReq, False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tDraft").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub TaskGroup_AppendsARowWhenAsked()
         Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
         Call New OM_HOOpeningEntry().FnTaskGroup(ds, "TTNRepayAmt", "N"c, "N"c, , "Y"c, , "", True)
