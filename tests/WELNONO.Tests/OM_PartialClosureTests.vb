@@ -169,6 +169,33 @@ Public Class OM_PartialClosureTests
     End Sub
 
     <Fact>
+    Public Sub RepayAmountEvent_ReckonsTheFirstAppropriationAndOneBesideAnotherAccounts()
+        Save()
+        Dim arrRet() As String = New OM_PartialClosure().FnCallFrmUIEvent(Req("N", "MAKER"), "TTNRepayAmt", "Change")
+        Assert.Equal("-1", arrRet(0))
+        Dim strApp As String = TestDb.Field(arrRet(1), "ActualApp")
+        Dim drAppr As DataRow = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(strApp).Tables("ApprRec").Rows(0)
+        Assert.Equal({"L100", "12000"}, {CStr(drAppr("AcctID")), CStr(drAppr("PendAmt"))})
+        Dim strReq As String = Req("N", "MAKER").Replace("<ActualApp></ActualApp>", "<ActualApp>" & Security.SecurityElement.Escape(strApp.Replace("L100", "L200")) & "</ActualApp>")
+        strApp = TestDb.Field(New OM_PartialClosure().FnCallFrmUIEvent(strReq, "TTNRepayAmt", "Change")(1), "ActualApp")
+        Dim dtAppr As DataTable = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(strApp).Tables("ApprRec")
+        Assert.Equal({"L200", "L100"}, dtAppr.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("AcctID"))).ToArray())
+        Assert.Equal("12000", CStr(dtAppr.Rows(1)("PendAmt")))
+    End Sub
+
+    <Fact>
+    Public Sub ClosureAndModify_AGridEndingInAnAutoRowIsSaved()
+        TestDb.Execute("UPDATE SAM_tOprtn SET OprtnType = 'Closure'")
+        TestDb.RequireApproval("LM30")
+        Dim strAuto As String = "&lt;Purpose&gt;Auto&lt;/Purpose&gt;"
+        Dim arrRet() As String = New OM_PartialClosure().FnSetToDB(Req("NC", "MAKER").Replace("&lt;Purpose&gt;Manual&lt;/Purpose&gt;", strAuto), False)
+        Assert.Equal("P006,P023", TestDb.MsgIds(arrRet(1)))
+        arrRet = New OM_PartialClosure().FnSetToDB(Req("MC", "MAKER", 1, "9000").Replace("&lt;Purpose&gt;Manual&lt;/Purpose&gt;", strAuto), False)
+        Assert.Equal("P001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(9000.0, CDbl(TestDb.Query("SELECT TxnAmt FROM INT_tInstLdgrDtl WHERE InsGrpID = 1").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub TaskGroup_OverwritesTheLastRow()
         Dim ds As DataSet = New WELNONOFRW.FRW.TTDeveloper.StrManip().FnXMLToDS(Req("N", "MAKER"))
         Call New OM_PartialClosure().FnTaskGroup(ds, "TXTAcctID", , , , , "Y"c, "TXTAcctID")
