@@ -170,6 +170,7 @@ Public Class OM_AcctTransaction
                     ' Only a '-1' from the operation check lets the new entry be defaulted. Any
                     ' other result reports V031 against OprID.
                     If strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strMnuId)
                         If strResult(0) = "-1" Then
                             dsDum = objTdll.FnXMLToDS(strResult(1), "")

@@ -174,6 +174,7 @@ Public Class OM_DebenAndBondsSelling
                     ' with the OprID caption and returns "0" in slot 0.
                     strResult = objDALCom.Fn_SAM_sCHKOperation(strUniqueID, strMnuId, strOprBrID, stroprID)
                     If strResult(0) = "-1" Then
+                        dsDum = New DataSet
                         strResult = objDal.Fn_SAM_sSelOprtnPrdID(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strMnuId)
                         If strResult(0) = "-1" Then
                             dsDum = objTdll.FnXMLToDS(strResult(1), "")
