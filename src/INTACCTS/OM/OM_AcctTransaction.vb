@@ -512,7 +512,7 @@ Public Class OM_AcctTransaction
             strOprtnType = objDal.Fn_SAM_sSelOprtnType(strUniqueID, stroprID)
             strAppDL = dsDep.Tables("TBLCONTROL").Rows(0).Item("PendingApp")
             strAppDS = dsDep.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
-            If strAppDL = "" Then strAppDL = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+            If strAppDL = "" Then strAppDL = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             If strAppDS <> "" Then
                 dsDrd = objTdll.FnXMLToDS(strAppDS, "")
                 dvView = New DataView(dsDrd.Tables(0))
@@ -1327,7 +1327,7 @@ Public Class OM_AcctTransaction
             strOprtnType = objDal.Fn_SAM_sSelOprtnType(strUniqueID, stroprID)
             strPendingApp = dsDep.Tables("TBLCONTROL").Rows(0).Item("PendingApp")
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
-            If strPendingApp = "" Then strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+            If strPendingApp = "" Then strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             If strActualApp <> "" Then
                 dsDrd = objTdll.FnXMLToDS(strActualApp, "")
                 dvView = New DataView(dsDrd.Tables(0))

@@ -623,7 +623,7 @@ Public Class OM_DebenAndBondsSelling
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
             If Not strActualApp = "" Then
 
@@ -1707,7 +1707,7 @@ Public Class OM_DebenAndBondsSelling
             strActualApp = dsDep.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             End If
             If Not strActualApp = "" Then
 
