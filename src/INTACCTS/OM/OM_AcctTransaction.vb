@@ -540,8 +540,7 @@ Public Class OM_AcctTransaction
                 End If
             Else
                 dsAppr = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
-                ' With no table or no row, nothing is assigned, so the function returns Nothing.
-                ' The caller's '-1' test then fails.
+                ' With no table or no row, the function returns '-1'.
                 If dsAppr.Tables.Count <> 0 Then
                     If dsAppr.Tables(0).Rows.Count <> 0 Then
                         ' A result with a single column is an error row. Both caches are cleared,
@@ -560,6 +559,7 @@ Public Class OM_AcctTransaction
                 End If
 
             End If
+            Return "-1"
 
         Catch
             Throw

@@ -542,9 +542,7 @@ Public Class OM_DebenAndBondsSelling
                         End If
                     End If
 
-                    ' FnFetchAppropDet returns "-1" or a message code. When the overdue lookup
-                    ' yields no table or no row it returns Nothing, which also differs from "-1"
-                    ' and so takes the error branch.
+                    ' FnFetchAppropDet returns "-1" or a message code.
                     strResult(0) = FnFetchAppropDet()
                     If strResult(0) <> "-1" Then
 
@@ -698,6 +696,7 @@ Public Class OM_DebenAndBondsSelling
                 End If
 
             End If
+            Return "-1"
 
         Catch
             Throw
