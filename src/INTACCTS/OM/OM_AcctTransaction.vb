@@ -522,6 +522,9 @@ Public Class OM_AcctTransaction
                 If dvView.Table.DefaultView.Count = 0 Then
                     ' The business date is passed as both dates of the lookup.
                     dsAppr = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If dsAppr.Tables.Count <> 0 AndAlso dsAppr.Tables(0).Rows.Count <> 0 AndAlso dsAppr.Tables(0).Columns.Count = 1 Then
+                        Return dsAppr.Tables(0).Rows(0)(0)
+                    End If
                     If strAppDS = "" Then
                         strAppDS = strAppDS & objTdll.FnXMLInAttrFrmt(dsAppr)
                     Else

@@ -637,6 +637,9 @@ Public Class OM_DebenAndBondsSelling
                     dsODAmt = objTdll.FnXMLToDS((ObjApprptn.FnGetODAmt(strUniqueID, dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID"), _
                     dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID"), dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID"), _
                     dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("OprID"), strBusnDt, strBusnDt, strOprtnType)), "")
+                    If Not dsODAmt.Tables.Count = 0 AndAlso Not dsODAmt.Tables(0).Rows.Count = 0 AndAlso dsODAmt.Tables(0).Columns.Count = 1 Then
+                        Return dsODAmt.Tables(0).Rows(0)(0)
+                    End If
 
                     If strActualApp = "" Then
                         strActualApp = strActualApp & objTdll.FnXMLInAttrFrmt(dsODAmt)
