@@ -773,8 +773,8 @@ Public Class OM_AcctTransaction
 
     ''' <summary>
     ''' Confirms a modification (MC). This differs from the insert in three ways. The account type
-    ''' is always looked up through the INT procedure. The approval check runs before the
-    ''' transaction begins. Business validation must return exactly '-1'.
+    ''' is looked up through the INT procedure for every product type but BRS. The approval check
+    ''' runs before the transaction begins. Business validation must return exactly '-1'.
     ''' </summary>
     Private Function FnUpdateTransDet(ByVal strXML As String, ByVal AllowOverride As Boolean) As String()
         Try
@@ -819,7 +819,12 @@ Public Class OM_AcctTransaction
                 strAcctID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID")
                 ' The first cell of the first row is read without a check, so the account must
                 ' resolve.
-                strActyp = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strAcctID)(1), "").Tables(0).Rows(0).Item(0)
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, strPrdID)
+                If StrPrdType = "BRS" Then
+                    strActyp = "BRS"
+                Else
+                    strActyp = objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strBrID, strPrdID, strAcctID)(1), "").Tables(0).Rows(0).Item(0)
+                End If
                 strErr = objApprval.FnChkApprvTXN(strUniqueID, FnRtnXMLForApprvl())
                 If strErr(0) = "0" Then
                     strAppTag = "Y"
@@ -831,16 +836,20 @@ Public Class OM_AcctTransaction
                 If strBsnsErr(0) = "-1" Then
                     ObjILP.ScrXmlCaption = ScrCaptnSchema
                     ' With IDH fetch set, the group is posted as a new entry instead of being
-                    ' updated in place. Only the SUN and INT posting types are used here.
+                    ' updated in place. The SUN, BRS and INT posting types are used here.
                     If strIDHFetch = "Y" Then
                         If strActyp = "SUN" Then
                             strExtParam = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPrdType = "BRS" Then
+                            strExtParam = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             strExtParam = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
                     Else
                         If strActyp = "SUN" Then
                             strExtParam = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPrdType = "BRS" Then
+                            strExtParam = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             strExtParam = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
@@ -852,7 +861,11 @@ Public Class OM_AcctTransaction
                         ' Tag Y writes history, and its result replaces strErr. With tag N,
                         ' strErr(0) stays '-1'.
                         If strAppTag = "Y" Then
-                            strErr = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            If StrPrdType = "BRS" Then
+                                strErr = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            Else
+                                strErr = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            End If
                         End If
                         ' Only an IDH-fetched group is queued for approval, and only when the
                         ' history insert, if one ran, succeeded.

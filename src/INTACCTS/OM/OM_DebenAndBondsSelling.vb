@@ -1052,9 +1052,14 @@ Public Class OM_DebenAndBondsSelling
                 strGetBrID = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("BrID")
                 strGetGLHeadXML = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("PrdID")
                 strGetBsnsXML = dsDep.Tables("INT_tInstLdgrHdr").Rows(0).Item("AcctID")
-                ' Unlike the insert path, the account type is looked up for every product; a
-                ' lookup with no rows throws.
-                strAccttype = (objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strGetBrID, strGetGLHeadXML, strGetBsnsXML)(1), "")).Tables(0).Rows(0).Item(0)
+                ' Unlike the insert path, the account type is looked up for every product but
+                ' BRS; a lookup with no rows throws.
+                StrPrdType = objDal.Fn_SAM_sSelPrdType(strUniqueID, strGetGLHeadXML)
+                If StrPrdType = "BRS" Then
+                    strAccttype = "BRS"
+                Else
+                    strAccttype = (objTdll.FnXMLToDS(objDal.Fn_INT_sSelAcctType(strUniqueID, strGetBrID, strGetGLHeadXML, strGetBsnsXML)(1), "")).Tables(0).Rows(0).Item(0)
+                End If
                 ' The approval check runs before the transaction is begun.
                 StrRtnVal = objApprval.FnChkApprvTXN(strUniqueID, FnRtnXMLForApprvl)
                 '~~~~~
@@ -1075,6 +1080,8 @@ Public Class OM_DebenAndBondsSelling
                     If strIDHFetch = "Y" Then
                         If strAccttype = "SUN" Then
                             ChkJnl = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPrdType = "BRS" Then
+                            ChkJnl = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             ChkJnl = ObjILP.FnInsertInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
@@ -1082,6 +1089,8 @@ Public Class OM_DebenAndBondsSelling
                     Else
                         If strAccttype = "SUN" Then
                             ChkJnl = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "SUN", "", AllowOverride, 0)
+                        ElseIf StrPrdType = "BRS" Then
+                            ChkJnl = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "BRS", "", AllowOverride, 0)
                         Else
                             ChkJnl = ObjILP.FnUpdateInstLdgrEntry(strUniqueID, strXML, "INT", "", AllowOverride, 0)
                         End If
@@ -1096,7 +1105,11 @@ Public Class OM_DebenAndBondsSelling
                         ' For strAppTag "Y" the _H insert result replaces slot 0, and the
                         ' unauthorised insert below runs only while that result is still "-1".
                         If (strAppTag = "Y") Then
-                            StrRtnVal = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            If StrPrdType = "BRS" Then
+                                StrRtnVal = objDal.Func_BRS_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            Else
+                                StrRtnVal = objDal.Func_INT_sINSInstLdgr_H(strOprBrID, intInsGrp, strBusnDt, strUniqueID)
+                            End If
                         End If
 
                         If strIDHFetch = "Y" And StrRtnVal(0) = "-1" Then
