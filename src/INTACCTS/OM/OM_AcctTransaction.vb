@@ -1521,7 +1521,7 @@ Public Class OM_AcctTransaction
                     strRslts = FnInsertTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "MC" Then
                     strRslts = FnUpdateTransDet(XMLStr, AllowOverride)
-                ElseIf strOperation = "A" Then
+                ElseIf strOperation = "A" Or strOperation = "VA" Then
                     strRslts = FnApproveTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "R" Then
                     strRslts = FnReject(XMLStr, AllowOverride)

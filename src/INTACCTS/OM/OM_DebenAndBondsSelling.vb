@@ -1918,7 +1918,7 @@ Public Class OM_DebenAndBondsSelling
                     RtrnArray = FnInsertTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "MC" Then
                     RtrnArray = FnUpdateTransDet(XMLStr, AllowOverride)
-                ElseIf strOperation = "A" Then ''Current Approval Operation
+                ElseIf strOperation = "A" Or strOperation = "VA" Then ''Current Approval Operation
                     RtrnArray = FnApproveTransDet(XMLStr, AllowOverride)
                 ElseIf strOperation = "R" Then
                     RtrnArray = FnReject(XMLStr, AllowOverride)
