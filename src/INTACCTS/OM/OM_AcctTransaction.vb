@@ -1687,10 +1687,10 @@ Public Class OM_AcctTransaction
                 strRslts = objBRVld.FnBrValidation(strMnuId, strXML2, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
 
                 If strRslts(0) = "-1" Then
+                    StrRptCode = ""
                     If Ds.Tables.Count > 0 Then
                         ' Any option other than TCSH or BCSH selects report VCH_Int. For those two
-                        ' options no code is set here, so V245 is reported unless StrRptCode still
-                        ' holds a code from an earlier call on this instance. Table 0 of BOXML
+                        ' options no code is set here, so V245 is reported. Table 0 of BOXML
                         ' must have a row with an Option column.
                         Dim strOpt As String = Ds.Tables(0).Rows(0).Item("Option")
                         If Not UCase(strOpt) = "TCSH" And Not UCase(strOpt) = "BCSH" Then

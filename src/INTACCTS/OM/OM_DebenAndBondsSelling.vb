@@ -2123,13 +2123,14 @@ Public Class OM_DebenAndBondsSelling
                 StrRtnVal = objBRVld.FnBrValidation(strMnuId, Strsauthxml, strOperation, strUniqueID, strLang, False, ScrXmlCaption, strLogDt, strUserID, "", "")
 
                 If StrRtnVal(0) = "-1" Then
+                    StrRptCode = ""
                     If dsOption.Tables.Count > 0 Then
 
                         strGLHeadID = dsOption.Tables(0).Rows(0).Item("Option")
 
 
-                        ' StrRptCode is a class field. For TCSH or BCSH, in any letter case, it
-                        ' keeps its earlier value, and if that value is empty V245 is reported.
+                        ' StrRptCode is cleared for each request. For TCSH or BCSH, in any letter
+                        ' case, no code is set, so V245 is reported.
                         If UCase(strGLHeadID) <> "TCSH" And UCase(strGLHeadID) <> "BCSH" Then
                             StrRptCode = "VCH_Int"
                         End If
