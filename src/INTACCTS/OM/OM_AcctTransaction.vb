@@ -1748,6 +1748,8 @@ Public Class OM_AcctTransaction
 
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
     End Function
 

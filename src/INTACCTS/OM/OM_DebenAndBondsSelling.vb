@@ -2205,6 +2205,8 @@ Public Class OM_DebenAndBondsSelling
 
         Catch ex As Exception
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
 
     End Function
