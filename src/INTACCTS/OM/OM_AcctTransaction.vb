@@ -1872,7 +1872,7 @@ Public Class OM_AcctTransaction
                                         ' failure and shows V017.
                                         strGoodRcrd = FnGetTxnDetForEdit()
                                     End If
-                                    If strGoodRcrd <> "0" Then
+                                    If strErr(0) = "-1" AndAlso strGoodRcrd <> "0" Then
                                         dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strGoodRcrd
                                         strErr(0) = "-1"
                                     Else

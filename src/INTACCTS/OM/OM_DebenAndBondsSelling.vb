@@ -2393,7 +2393,7 @@ Public Class OM_DebenAndBondsSelling
 
 
                                     End If
-                                    If Not strTxnDetXml = "0" Then
+                                    If strArray(0) = "-1" AndAlso Not strTxnDetXml = "0" Then
                                         dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strTxnDetXml
                                         strArray(0) = "-1"
 
