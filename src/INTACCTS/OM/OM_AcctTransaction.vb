@@ -1941,9 +1941,13 @@ Public Class OM_AcctTransaction
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P019", "Process", objTdll.FNReadResource("P019", strLang, "MSG"), "")
                     Case Else
                         With objDal
-                            ' HdrCnt comes from the INT header-count query for the current group.
-                            ' An empty answer leaves it at 0.
-                            strErr = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                            ' HdrCnt comes from the header-count query of the product type for the
+                            ' current group. An empty answer leaves it at 0.
+                            If StrPrdType = "BRS" Then
+                                strErr = .Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                            Else
+                                strErr = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                            End If
                             If strErr(1) <> "" Then
                                 strGrpId = CInt(strErr(1))
                             End If

@@ -2490,7 +2490,13 @@ Public Class OM_DebenAndBondsSelling
 
                 Else
                     With objDal
-                        strArray = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        If StrPrdType = "BRS" Then
+                            strArray = .Func_BRS_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        ElseIf StrPrdType = "LON" Then
+                            strArray = .Func_LON_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        Else
+                            strArray = .Func_INT_sSelHdrCntForInsGrpID(strUniqueID, strOprBrID, intInsGrp, strBusnDt)
+                        End If
                         If Not strArray(1) = "" Then
                             HdrCnt = CType(strArray(1), Integer)
                         End If
