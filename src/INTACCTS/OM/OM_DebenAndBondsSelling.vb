@@ -1422,6 +1422,7 @@ Public Class OM_DebenAndBondsSelling
                     strAcctID = dsDum.Tables(0).Rows(0).Item(0)
                 End If
 
+                dsDum = New DataSet
                 strResult = objDal.FnShareView(strUniqueID, strAcctID)
                 If strResult(0) = "-1" Then
                     dsDum = objTdll.FnXMLToDS(strResult(1), "")
