@@ -16,4 +16,42 @@ Public Class OM_AcctTransaction_TDSTests
         Assert.Equal("70", TestDb.Field(arrRet(1), "AvilUnit"))
     End Sub
 
+    <Fact>
+    Public Sub NewEntry_OperationWithoutAProductLeavesTheProductEmpty()
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES (@M, '001', 'OP2')", "@M", Menu)
+        Dim arrRet() As String = Screen().FnFetchFrmDB(Req("N", strOpr:="OP2"), False)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("", TestDb.Field(arrRet(1), "PrdID"))
+        Assert.Equal("", TestDb.Field(arrRet(1), "AppropReq"))
+    End Sub
+
+    <Fact>
+    Public Sub EmptyPendingAppropriation_IsFilledWithABlankRecord()
+        Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
+        Dim arrRet() As String = Screen().FnCallFrmUIEvent(Req("N"), "TXTAcctID", "LostFocus", False)
+        Assert.Equal("", CStr(objTdll.FnXMLToDS(TestDb.Field(arrRet(1), "PendingApp")).Tables("ApprRec").Rows(0)("OptnType")))
+        TestDb.RequireApproval(Menu)
+        SaveNew()
+        arrRet = Screen().FnFetchFrmDB(Req("M", "MAKER", 1), False)
+        Assert.Equal("", CStr(objTdll.FnXMLToDS(TestDb.Field(arrRet(1), "PendingApp")).Tables("ApprRec").Rows(0)("GLHeadName")))
+    End Sub
+
+    <Fact>
+    Public Sub VerifyApprove_ApprovesTheGroup()
+        TestDb.RequireApproval(Menu)
+        SaveNew()
+        Dim arrRet() As String = Screen().FnSetToDB(Req("VA", "CHECKER", 1), False)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("A", Status(1))
+    End Sub
+
+    <Fact>
+    Public Sub Print_CashOptionAfterAVoucherPrintIsRefused()
+        Dim objScreen As Object = Screen()
+        Assert.Equal("-1", CStr(objScreen.FnSetToDB(Req("P", intGrp:=1), False)(0)))
+        Dim arrRet() As String = objScreen.FnSetToDB(Req("P", intGrp:=1).Replace("TRF", "TCSH"), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V245", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
 End Class
