@@ -57,4 +57,21 @@ Public Class OM_DebenAndBondsSellingTests
         Assert.Equal("1000", TestDb.Field(arrRet(1), "FaceVal"))
     End Sub
 
+    <Fact>
+    Public Sub NewEntry_OperationWithoutAProductLeavesTheProductEmpty()
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES (@M, '001', 'OP2')", "@M", Menu)
+        Dim arrRet() As String = Screen().FnFetchFrmDB(Req("N", strOpr:="OP2"), False)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("", TestDb.Field(arrRet(1), "PrdID"))
+    End Sub
+
+    <Fact>
+    Public Sub VerifyApprove_ApprovesTheGroup()
+        TestDb.RequireApproval(Menu)
+        SaveNew()
+        Dim arrRet() As String = Screen().FnSetToDB(Req("VA", "CHECKER", 1), False)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("A", Status(1))
+    End Sub
+
 End Class
