@@ -1516,7 +1516,7 @@ Partial Public Class OM_BDPSANC
 
             'To attach Audit Columns
             dsTemp = objTDll.FnXMLToDS(strAddsXml)
-            ' bug id 39314 NC - New Clear
+            ' NC - New Clear
             If Oprtn = "NC" Or Oprtn = "GC" Then
                 ' FnChkApprv "0" means the menu needs no approval. The entry is then stamped as
                 ' approved by "Auto".
@@ -1540,13 +1540,13 @@ Partial Public Class OM_BDPSANC
                 Call FnAssignToDS(dsTemp, "PURPOSE", Purp, "ITEMDET")
                 Call FnAssignToDS(dsTemp, "ID", KeyFldID, "ITEMDET")
                 Call FnAssignToDS(dsTemp, "SUBID", SubID, "ITEMDET") '<<***30072007
-                'bug id 39312,39312 MC- Modify Clear
+                'MC- Modify Clear
             ElseIf Oprtn = "MC" Then
                 ' A modify stamps only the last-modified columns. It keeps the existing approval
                 ' columns, and PURPOSE, ID and SUBID are not added.
                 Call FnAssignToDS(dsTemp, "LSTMODBY", AccessdBy, "ITEMDET")
                 Call FnAssignToDS(dsTemp, "LSTMODDT", AccessdDt, "ITEMDET")
-                ' bug id 39314 A- Approve
+                ' A- Approve
             ElseIf Oprtn = "A" Then
                 strChkAuth = objuna.FnChkApprv(strUnqID, StrMnuId)
                 If strChkAuth(0) = "0" Then

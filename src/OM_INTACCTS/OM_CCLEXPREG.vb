@@ -820,7 +820,7 @@ Public Class OM_CCLEXPREG
 
                 End If
             End If
-            If ctrlname = "CBOCustomerType" Then 'Solve The ISSUE 4.01.405.1
+            If ctrlname = "CBOCustomerType" Then
                 If dsRtn.Tables("CUS_tCusMst").Rows(0)("CustomerType") = "Member" Then
                     FntaskMember(dsRtn, "Mem")
                 ElseIf dsRtn.Tables("CUS_tCusMst").Rows(0)("CustomerType") = "Non Member" Then

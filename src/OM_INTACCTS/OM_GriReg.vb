@@ -210,7 +210,7 @@ Namespace OM_INTACCTS
                     ' _ParentMnuId comes from evScrId above, so this branch runs whenever the
                     ' event carries a screen ID. A new unauthorised row is inserted only when the
                     ' fetch returns "0".
-                    If _ParentMnuId <> "" Then '----GAP-102
+                    If _ParentMnuId <> "" Then
                         'checking for PRNT RECORD EXISTING in UNAUTH
                         Ret = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMnVal, StrOprBrId)
                         'Insert into unauth table
@@ -275,7 +275,7 @@ Namespace OM_INTACCTS
                     ' Modify path: the changed record is placed in the unauthorised store before
                     ' the grievance row is updated.
                     strXMLPKValues = objTDll.FnDSToXML(dsRtn)
-                    If _ParentMnuId <> "" Then '----GAP-102
+                    If _ParentMnuId <> "" Then
                         'checking for PRNT RECORD EXISTING in UNAUTH
                         strLclRet = objUnAuth.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMnVal, StrOprBrId)
                         'Insert into unauth table
