@@ -182,12 +182,12 @@ Public Class clsInstLdgrPosting
     ''' <summary>A business date as the ledger keeps it (yyyy-MM-dd), from the forms the screens send (yyyy-MM-dd, dd-MM-yyyy, ...).</summary>
     Public Shared Function FnDt(ByVal strDate As String) As String
         Dim dtValue As Date
-        If Date.TryParseExact(Convert.ToString(strDate).Trim(), {"yyyy-MM-dd", "dd-MM-yyyy", "dd/MM/yyyy", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-dd HH:mm:ss", "dd-MMM-yyyy"},
+        If Date.TryParseExact(strDate.Trim(), {"yyyy-MM-dd", "dd-MM-yyyy", "dd/MM/yyyy", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-dd HH:mm:ss", "dd-MMM-yyyy"},
                               Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtValue) OrElse
-           Date.TryParse(Convert.ToString(strDate), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtValue) Then
+           Date.TryParse(strDate, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtValue) Then
             Return dtValue.ToString("yyyy-MM-dd")
         End If
-        Return Convert.ToString(strDate)
+        Return strDate
     End Function
 
     Private Class GroupKey
