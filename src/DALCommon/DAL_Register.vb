@@ -24,7 +24,7 @@ Namespace DALCommon
         Protected Function FnInsert(ByVal strUnqID As String, ByVal strXml As String, Optional ByVal strSeqPurpose As String = "", Optional ByVal strSeqLoc As String = "") As String()
             Try
                 Return FnAdd(strUnqID, strXml, strSeqPurpose, strSeqLoc)
-            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = SQLitePCL.raw.SQLITE_CONSTRAINT
                 Return FnResult("0")
             End Try
         End Function

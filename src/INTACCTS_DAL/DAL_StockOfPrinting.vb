@@ -14,7 +14,7 @@ Namespace INTACCTS_DAL
         Public Function FnStockMasterDetails(ByVal strUnqID As String, ByVal strXml As String, ByVal allowoverride As String) As String()
             Try
                 Return FnResult(If(objCon.FnInsertTable(strUnqID, "INT_tStockOfPrinting", objTDll.FnXMLToDS(strXml).Tables("TBLCONTROL")) > 0, "-1", "0"))
-            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = SQLitePCL.raw.SQLITE_CONSTRAINT
                 Return FnResult("0")
             End Try
         End Function

@@ -21,7 +21,7 @@ Namespace INTACCTS.DAL
         Public Function FuncINT_sINSBnkGuarReg(ByVal strUnqID As String, ByVal strXml As String, ByVal AllowOverride As String) As String()
             Try
                 Return Done(objDA.FnInsertTable(strUnqID, "INT_tBnkGuarntReg", Stamped(strXml)))
-            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = SQLitePCL.raw.SQLITE_CONSTRAINT
                 Return Done(0)
             End Try
         End Function

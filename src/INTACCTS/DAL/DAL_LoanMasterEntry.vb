@@ -30,7 +30,7 @@ Namespace INTACCTS.DAL
             Dim drLoan As DataRow = LoanRow(strXml)
             Try
                 objDA.FnInsertTable(strUnqID, "HO_tLoanMstEnt", drLoan.Table)
-            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = 19
+            Catch ex As Microsoft.Data.Sqlite.SqliteException When ex.SqliteErrorCode = SQLitePCL.raw.SQLITE_CONSTRAINT
                 Return New String() {"0", ""}
             End Try
             DALCommon.DAL_SeqNo.FnTakeNo(strUnqID, FnGetPurpose(strUnqID, drLoan("LonType").ToString(), False), strBrID, drLoan("LonId").ToString())
