@@ -69,10 +69,10 @@ Public Class DALINTAcctMaster
 
     ''' <summary>
     ''' "-1" with the stored account (table "Table"), or for history (H) the history entry whose
-    ''' HistID is strHduID, with an empty DGLHeadId for the GL head's name; "0" when there is none.
+    ''' HistID is strHistID, with an empty DGLHeadId for the GL head's name; "0" when there is none.
     ''' </summary>
-    Public Function FuncFetchIntAcctsMst(ByVal strUnqID As String, ByVal strOprtn As String, ByVal strMnuID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strHduID As String) As String()
-        If strOprtn = "H" Then Return Rtn(objDA.FnGetDataSet(strUnqID, "SELECT *, '' AS DGLHeadId FROM INT_tAcctMst_H WHERE HistID=@H", "@H", strHduID))
+    Public Function FuncFetchIntAcctsMst(ByVal strUnqID As String, ByVal strOprtn As String, ByVal strMnuID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strHistID As String) As String()
+        If strOprtn = "H" Then Return Rtn(objDA.FnGetDataSet(strUnqID, "SELECT *, '' AS DGLHeadId FROM INT_tAcctMst_H WHERE HistID=@H", "@H", strHistID))
         Return Rtn(Sel(strUnqID, "*, '' AS DGLHeadId", strBrID, strPrdID, strAcctID))
     End Function
 
