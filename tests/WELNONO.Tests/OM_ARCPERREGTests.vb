@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' The jobs shared by the credit register screens, driven as the front end drives them: a new component
+''' The tests shared by the credit register screens, driven as the front end drives them: a new component
 ''' for each call, a request string, then the reply and the rows are checked. Each test gets a fresh
 ''' database with branch 001 and product HL. Record "1" is saved by MAKER; CHECKER approves. A screen's
 ''' tests inherit these with its tables and the field whose value they follow.
@@ -182,7 +182,7 @@ Public MustInherit Class CreditRegisterScreenTests
     End Function
 End Class
 
-''' <summary>The jobs of the registers whose approve, reject and delete work on the stored record itself.</summary>
+''' <summary>The tests of the registers whose approve, reject and delete work on the stored record itself.</summary>
 Public MustInherit Class RecordRegisterScreenTests
     Inherits CreditRegisterScreenTests
 

@@ -36,7 +36,7 @@ Public Class OM_AcctTransactionTests
 End Class
 
 ''' <summary>
-''' The jobs the account transaction screens share (each screen's test class names the screen): a group of ledger rows
+''' The tests the account transaction screens share (each screen's test class names the screen): a group of ledger rows
 ''' posted from the business XML, fetched, modified, approved or rejected through the approval queue, drafted, deleted.
 ''' </summary>
 Public MustInherit Class AcctTransactionScreenTests

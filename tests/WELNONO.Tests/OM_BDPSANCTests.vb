@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' The jobs of the registers that show a record only once no entry of it waits for approval, reject only
+''' The tests of the registers that show a record only once no entry of it waits for approval, reject only
 ''' the queued entry and delete the queued entries of a customer key.
 ''' </summary>
 Public MustInherit Class QueueCheckedRegisterTests
@@ -63,7 +63,7 @@ Public MustInherit Class QueueCheckedRegisterTests
     End Sub
 End Class
 
-''' <summary>BDP sanction register: the jobs of QueueCheckedRegisterTests, and the branch named on the screen must exist.</summary>
+''' <summary>BDP sanction register: the tests of QueueCheckedRegisterTests, and the branch named on the screen must exist.</summary>
 Public Class OM_BDPSANCTests
     Inherits QueueCheckedRegisterTests
 

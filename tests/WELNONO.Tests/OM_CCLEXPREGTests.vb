@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Cash credit limit expiry register: the jobs of RecordRegisterScreenTests (OM_ARCPERREGTests.vb).</summary>
+''' <summary>Cash credit limit expiry register: the tests of RecordRegisterScreenTests (OM_ARCPERREGTests.vb).</summary>
 Public Class OM_CCLEXPREGTests
     Inherits RecordRegisterScreenTests
 

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Clearance register of proposals: the jobs of QueueCheckedRegisterTests (OM_BDPSANCTests.vb).</summary>
+''' <summary>Clearance register of proposals: the tests of QueueCheckedRegisterTests (OM_BDPSANCTests.vb).</summary>
 Public Class OM_CLEARPROTests
     Inherits QueueCheckedRegisterTests
 

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Delegation of loan sanctioning powers: the jobs of a record register with the messages of its screen; its fields live in TBLCONTROL.</summary>
+''' <summary>Delegation of loan sanctioning powers: the tests of a record register with the messages of its screen; its fields live in TBLCONTROL.</summary>
 Public Class OM_DelegatioOfLoanSanctioningTests
     Inherits RecordRegisterTests
 

@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' The jobs of a staff welfare register screen, driven as the front end drives it: a new component for
+''' The tests of a staff welfare register screen, driven as the front end drives it: a new component for
 ''' each call, a request string, then the reply and the register's rows are checked. Each test gets a
 ''' fresh database with branch 001. Saves are made by "maker", approvals by "checker". Each register's
 ''' tests inherit these with the messages its screen gives.
@@ -198,7 +198,7 @@ Public MustInherit Class WelfareRegisterTests
     End Sub
 End Class
 
-''' <summary>The jobs of a register whose screen refuses a record of an unknown branch (V012).</summary>
+''' <summary>The tests of a register whose screen refuses a record of an unknown branch (V012).</summary>
 Public MustInherit Class BranchCheckedRegisterTests
     Inherits WelfareRegisterTests
 

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Education loan register: the jobs of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
+''' <summary>Education loan register: the tests of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
 Public Class OM_EducationlonTests
     Inherits BranchCheckedRegisterTests
 

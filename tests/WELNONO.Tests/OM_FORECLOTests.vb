@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Foreclosure register: the jobs of a record register with the messages of its screen.</summary>
+''' <summary>Foreclosure register: the tests of a record register with the messages of its screen.</summary>
 Public Class OM_FORECLOTests
     Inherits RecordRegisterTests
 
@@ -49,7 +49,7 @@ Public Class OM_FORECLOTests
 End Class
 
 ''' <summary>
-''' The jobs of a credit register screen, driven as the front end drives it: a new component for each
+''' The tests of a credit register screen, driven as the front end drives it: a new component for each
 ''' call, a request string, then the reply and the register's rows are checked. Each test gets a fresh
 ''' database with branch 001. Saves are made by "MAKER", approvals by "CHECKER". The tables XML takes the
 ''' key {0}, the checked field {1}, the queue entry id {2} and the branch {3}.

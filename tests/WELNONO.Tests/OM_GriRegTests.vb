@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Grievance register: the jobs of a record register with the messages of its screen.</summary>
+''' <summary>Grievance register: the tests of a record register with the messages of its screen.</summary>
 Public Class OM_GriRegTests
     Inherits RecordRegisterTests
 

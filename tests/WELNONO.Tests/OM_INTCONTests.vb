@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Interest concession register: the jobs of a queue register with the messages of its screen.</summary>
+''' <summary>Interest concession register: the tests of a queue register with the messages of its screen.</summary>
 Public Class OM_INTCONTests
     Inherits QueueRegisterTests
 

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Loan applications: the jobs of a queue register with the messages of its screen.</summary>
+''' <summary>Loan applications: the tests of a queue register with the messages of its screen.</summary>
 Public Class OM_LoanAppMasterTests
     Inherits QueueRegisterTests
 

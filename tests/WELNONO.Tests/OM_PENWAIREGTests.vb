@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Penalty waiver register: the jobs of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), and a refused save.</summary>
+''' <summary>Penalty waiver register: the tests of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), and a refused save.</summary>
 Public Class OM_PENWAIREGTests
     Inherits RecordRegisterScreenTests
 

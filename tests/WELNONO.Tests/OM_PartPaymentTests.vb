@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCT
 
-''' <summary>Part payments: the jobs of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), keyed on the ledger number.</summary>
+''' <summary>Part payments: the tests of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), keyed on the ledger number.</summary>
 Public Class OM_PartPaymentTests
     Inherits RecordRegisterScreenTests
 

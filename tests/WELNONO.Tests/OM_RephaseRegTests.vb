@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Rephasement register: the jobs of a record register with the messages of its screen.</summary>
+''' <summary>Rephasement register: the tests of a record register with the messages of its screen.</summary>
 Public Class OM_RephaseRegTests
     Inherits RecordRegisterTests
 

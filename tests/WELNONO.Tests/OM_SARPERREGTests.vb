@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' SARFAESI permission register: the jobs of QueueCheckedRegisterTests (OM_BDPSANCTests.vb), and the branch
+''' SARFAESI permission register: the tests of QueueCheckedRegisterTests (OM_BDPSANCTests.vb), and the branch
 ''' and the product on the screen must exist.
 ''' </summary>
 Public Class OM_SARPERREGTests

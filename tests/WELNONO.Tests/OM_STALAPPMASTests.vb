@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' Staff loan applications: the jobs of a queue register with the messages of its screen. The queue
+''' Staff loan applications: the tests of a queue register with the messages of its screen. The queue
 ''' key joins serial number, application number and employee name; approval goes straight to the record.
 ''' </summary>
 Public Class OM_STALAPPMASTests

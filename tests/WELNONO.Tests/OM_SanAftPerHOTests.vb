@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Sanctions after permission from head office: the jobs of a queue register with the messages of its screen.</summary>
+''' <summary>Sanctions after permission from head office: the tests of a queue register with the messages of its screen.</summary>
 Public Class OM_SanAftPerHOTests
     Inherits QueueRegisterTests
 

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Solatium register: the jobs of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
+''' <summary>Solatium register: the tests of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
 Public Class OM_SolatiumTests
     Inherits WelfareRegisterTests
 

@@ -1,7 +1,7 @@
 Imports WELNONO.OM_INTACCTS
 
 ''' <summary>
-''' Indents: the jobs of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), following the quantity of item F12 of
+''' Indents: the tests of RecordRegisterScreenTests (OM_ARCPERREGTests.vb), following the quantity of item F12 of
 ''' the item grid the screen keeps in TBLCONTROL.
 ''' </summary>
 Public Class OM_TRANINDTests

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_INTACCTS
 
-''' <summary>Top scores register: the jobs of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
+''' <summary>Top scores register: the tests of WelfareRegisterTests (OM_EducationAidTests.vb) with the messages of its screen.</summary>
 Public Class OM_TopscoresTests
     Inherits WelfareRegisterTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs every loan master register screen supports, run against the screen a derived class
+''' Tests of what every loan master register screen supports, run against the screen a derived class
 ''' names: one entry per request, keyed by a serial number (or account id) in the first table, queued for approval.
 ''' </summary>
 Public MustInherit Class RegisterScreenTests
