@@ -40,8 +40,8 @@ Namespace INTACCTS.BL
         ''' message P019, which the screen returns as it is.
         ''' </summary>
         Public Function FnChkExists(ByVal strUnqID As String, ByVal strXml As String) As String()
-            Dim obj As Object = New DAComCon().FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKey & "=@K", "@K", FnKeyValue(strXml))
-            If CInt(obj) > 0 Then Return New String() {"-1", "", ""}
+            Dim objCount As Object = New DAComCon().FnExecScalar(strUnqID, "SELECT COUNT(*) FROM " & strTable & " WHERE " & strKey & "=@K", "@K", FnKeyValue(strXml))
+            If CInt(objCount) > 0 Then Return New String() {"-1", "", ""}
             Return FnRefusal(strXml, "P019", "PROCESS")
         End Function
 
