@@ -652,6 +652,8 @@ ByVal ds As DataSet, ByRef strLclRet() As String) As String()
         Catch
             Throw
 
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

@@ -649,6 +649,8 @@ Public Class OM_AMCForProductService
             Return RetStr
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

@@ -856,6 +856,8 @@ Public Class OM_SupplytoBranch
         Catch
 
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

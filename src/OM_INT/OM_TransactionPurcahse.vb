@@ -533,6 +533,8 @@ Public Class OM_TransactionPurcahse
 
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)

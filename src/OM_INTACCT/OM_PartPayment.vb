@@ -773,6 +773,8 @@ Public Class OM_PartPayment
 
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function

@@ -703,6 +703,8 @@ Namespace OM_StationeryMaster
 
                 Throw
 
+            Finally
+                objtxn.FuncCloseConnection(strUnqID)
             End Try
 
 

@@ -788,6 +788,8 @@ Public Class OM_DDCJLARegister
             Return StrRet
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 #End Region

@@ -755,6 +755,8 @@ Public Class OM_FileRevReg
             Return StrRet
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

@@ -858,6 +858,8 @@ Public Class OM_LoanMasterEntry
 
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function

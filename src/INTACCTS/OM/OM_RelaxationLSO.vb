@@ -496,7 +496,6 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
             objtxn.FuncCreateConnection(strUnqID, strconn)
             objBL.ScrXmlSchema = _ScrXmlSchema
 
-            objtxn.FuncCreateConnection(strUnqID, strconn)
 
 
             strLclTblNm = "INT_tAcctMst"
@@ -524,6 +523,8 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
             Return Ret
         Catch ex As Exception
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
 
     End Function

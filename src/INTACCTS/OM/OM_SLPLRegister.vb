@@ -671,6 +671,8 @@ Public Class OM_SLPLRegister
 
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
     Private Function FnAssignDescrFlds(ByVal ds As DataSet)
