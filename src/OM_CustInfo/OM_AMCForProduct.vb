@@ -638,7 +638,7 @@ ByVal ds As DataSet, ByRef strLclRet() As String) As String()
             Dim was As String
             strLclRet = objdal.FnDeleteAMCPrd(strUnqID, strProductCode, was)
             If strLclRet(0) = "-1" Then
-                StrRes(0) = "-1"
+                StrRes(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

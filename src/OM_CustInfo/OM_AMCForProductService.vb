@@ -633,7 +633,7 @@ Public Class OM_AMCForProductService
             ' before the commit.
             strLclRet = objdal.FnDeletePrdService(strUnqID, strPrdCode, strWhr)
             If strLclRet(0) = "-1" Then
-                RetStr(0) = "-1"
+                RetStr(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)
 

@@ -794,8 +794,7 @@ Public Class OM_SupplytoBranch
 
     ''' <summary>
     ''' Deletes the supply entry whose TxnID is in the first table and removes its queue records
-    ''' under StrMnuId. The status is "-1" for both outcomes, so only E001 or P002 in the message
-    ''' tells them apart.
+    ''' under StrMnuId. The status is "-1" with P002 when it is deleted and "0" with E001 when not.
     ''' </summary>
     Public Function FnDeleteFrmDB(ByVal strXml As String, Optional ByVal AllowOverride As Boolean = False) As String()
 
@@ -839,7 +838,7 @@ Public Class OM_SupplytoBranch
 
 
             If strLclRet(0) = "-1" Then
-                strValueArr(0) = "-1"
+                strValueArr(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

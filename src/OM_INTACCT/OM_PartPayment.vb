@@ -751,7 +751,7 @@ Public Class OM_PartPayment
             ' succeeds. A failure rolls back and reports E001.
             If strLclRet(0) = "-1" Then
 
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

@@ -683,7 +683,7 @@ Namespace OM_StationeryMaster
                 ' "-1" from the delete call is treated as an error and rolled back. Any other
                 ' result commits and sends P002.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

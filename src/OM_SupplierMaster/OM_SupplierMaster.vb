@@ -603,10 +603,9 @@ Public Class OM_SupplierMaster
 
             ' A -1 from FnDeleteStatSuply is treated as failure: E001 and a rollback. Otherwise
             ' the queue entries for this menu and code are deleted and committed together with the
-            ' master delete. StrRet(0) is -1 on both paths, so the message code is the only signal
-            ' of the outcome.
+            ' master delete. StrRet(0) is -1 when it is deleted and 0 when not.
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

@@ -742,7 +742,7 @@ Public Class OM_FileRevReg
             Me.strSlNo = dsRtn.Tables(0).Rows(0).Item("SlNo")
             strLclRet = objDAL.FnDeleteFileReg(strUnqID, Me.strSlNo, strScrMnVal)
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

@@ -840,7 +840,7 @@ Public Class OM_LoanMasterEntry
             ' A "-1" from FnDeleteStaffloan is answered with E001 and a rollback. Any other value
             ' continues to the unauthorized cleanup and commit.
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
 

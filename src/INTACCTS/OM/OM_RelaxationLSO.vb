@@ -509,7 +509,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
 
             strLclRet = objDAL.FnHO_sDeleteRelaxationinLSO(strUnqID, strSlNo, StrDetail)
             If strLclRet(0) = "-1" Then
-                Ret(0) = "-1"
+                Ret(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
             Else

@@ -654,7 +654,7 @@ Public Class OM_SLPLRegister
             strLclRet = objDAL.FnDeleteSLPL(strUnqID, strSlNo, strPkId)
 
             If strLclRet(0) = "-1" Then
-                StrRet(0) = "-1"
+                StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                 objTDll.FNReadResource("E001", strlang, "MSG"), "")
                 objtxn.FuncRollbackTransaction(strUnqID)
