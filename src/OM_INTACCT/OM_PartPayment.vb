@@ -340,8 +340,8 @@ Public Class OM_PartPayment
                 strLclRet = objdal.FuncHO_sMasterModification(strUnqID, strCrtdBy, dsRtn.GetXml, strerrmsg, _ScrXmlSchema)
 
 
-                ' Index 0 is "-1" on both paths here too. P001 with commit means the modification
-                ' was saved, and E001 with rollback means it was not.
+                ' P001 with commit and index 0 "-1" mean the modification was saved, and E001
+                ' with rollback and index 0 "0" mean it was not.
                 If strLclRet(0) = "-1" Then
 
                     StrRet(0) = "-1"
@@ -352,7 +352,7 @@ Public Class OM_PartPayment
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
 
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
 
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")

@@ -350,7 +350,7 @@ Namespace OM_INTACCTS
 
 
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
 
@@ -364,8 +364,7 @@ Namespace OM_INTACCTS
 
                     End If
 
-                    ' Element 0 is "-1" on both outcomes; the result reaches the screen only
-                    ' through the message code in element 1.
+                    ' Element 0 is "-1" when the change is saved and "0" when not.
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
 
 

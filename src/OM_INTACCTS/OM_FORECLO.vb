@@ -272,13 +272,12 @@ Public Class OM_FORECLO
             ' back with message text P006.
             strLclRet = objDAL.FunCRT_sInsForeclosure(strRetMsg, strUnqID, strCrtdBy)
             If strLclRet(0) = "-1" Then
-               ' StrRet(0) is "-1" on both outcomes of every branch. Callers tell success from
-               ' failure only by the message code placed in StrRet(1).
+               ' StrRet(0) is "-1" when the record is saved and "0" when it is not.
                StrRet(0) = "-1"
                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                objtxn.FuncCommitTransaction(strUnqID)
             Else
-               StrRet(0) = "-1"
+               StrRet(0) = "0"
                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                objtxn.FuncRollbackTransaction(strUnqID)
             End If
@@ -394,7 +393,7 @@ Public Class OM_FORECLO
                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                objtxn.FuncCommitTransaction(strUnqID)
             Else
-               StrRet(0) = "-1"
+               StrRet(0) = "0"
                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                objtxn.FuncRollbackTransaction(strUnqID)
             End If

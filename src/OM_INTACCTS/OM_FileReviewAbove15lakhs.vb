@@ -216,15 +216,15 @@ Namespace OM_INTACCTS
                             Ret = objuna.FnInsertUnAuth(strUnqID, _ParentMnuId, strScrMnVal, StrOprBrId, strSlNoLcl, StrOPrID, strDtforLog, StrXMLDoc)
                         End If
                     End If
-                    ' Element 0 is "-1" on both outcomes, so success and failure differ only in
-                    ' the message: the P020 text or the P006 text. On "-1" nothing is committed
-                    ' here; the Finally block decides by StrCommitFld.
+                    ' Element 0 is "-1" with the P020 text on success and "0" with the P006 text
+                    ' on failure. On "-1" nothing is committed here; the Finally block decides by
+                    ' StrCommitFld.
                     strLclRet = objDAL.FunIINT_sFileReviewAbove15lakhs_INS(StrXMLDoc, strSlNo, strUnqID)
                     If strLclRet(0) = "-1" Then
                         StrRetventr(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG")) 'CBS036
                     Else
-                        StrRetventr(0) = "-1"
+                        StrRetventr(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -273,7 +273,7 @@ Namespace OM_INTACCTS
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRetventr(0) = "-1"
+                        StrRetventr(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If

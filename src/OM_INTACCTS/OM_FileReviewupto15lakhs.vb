@@ -246,14 +246,13 @@ Public Class OM_FileReviewupto15lakhs
 
                 strLclRet = objDAL.FuncINT_sINSFileReviewupto15lakhs(strXMLData, strSlNo, strUnqID)
 
-                ' StrRet(0) is "-1" on both paths, so the caller tells success from failure only
-                ' by the message text. Success gives P020; failure gives the P006 text under code
-                ' P020 and also rolls back.
+                ' Success gives StrRet(0) "-1" and P020; failure gives "0" and the P006 text
+                ' under code P020, and also rolls back.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -298,7 +297,7 @@ Public Class OM_FileReviewupto15lakhs
                     objtxn.FuncCommitTransaction(strUnqID)
 
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If

@@ -298,13 +298,13 @@ Public Class OM_FixedDepositForOtherbank
                     End If
                 End If
                 strLclRet = objDAL.FuncINT_sFixedDepOtrBanks(strNewXml, strAcctNo, strUnqID, strCrtdBy)
-                ' Both outcomes return status "-1" under message code "P020"; only the resource
-                ' text differs, P020 on success and P006 otherwise.
+                ' Both outcomes come under message code "P020": status "-1" with the P020 text
+                ' on success, and "0" with the P006 text otherwise.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -345,14 +345,14 @@ Public Class OM_FixedDepositForOtherbank
                 ' This call is given dsRtn.GetXml, not the FnDSToXML string that was queued for
                 ' approval.
                 strLclRet = objDAL.FuncINT_sModFixedDepOtrBanks(dsRtn.GetXml, strUnqID, strAcctNo, strCrtdBy)
-                ' Both outcomes return "-1" with message P001. A "-1" from the DAL commits here;
-                ' anything else rolls back.
+                ' Both outcomes come with message P001. A "-1" from the DAL commits here and
+                ' returns "-1"; anything else rolls back and returns "0".
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If

@@ -379,13 +379,13 @@ Partial Public Class OM_LoanAppMaster
                 ' decides commit or rollback.
                 strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrnID, strScrMnVal, stroprbrID, "", strCrtdBy, strCrtdDt, strXml)
                 If strLclRet(0) = "-1" Then
-                    ' Element 0 is "-1" on both outcomes. Callers tell success from failure by the
-                    ' P006 or P020 message appended.
+                    ' Element 0 is "-1" with P006 on success and "0" with the P020 text on
+                    ' failure.
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")  '''Append Error Message
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If

@@ -273,7 +273,7 @@ Public Class OM_SupplierMaster
                 End If
                 strLclRet = objDAL.FuncINS_sUPSupplierMaster(strOldXML, strUnqID, strCode)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

@@ -324,14 +324,13 @@ Public Class OM_LoanMasterEntry
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
 
-                    ' Both branches set StrRet(0) to "-1". The caller learns the outcome only from
-                    ' the message code: P006 after commit or V064 after rollback.
+                    ' StrRet(0) is "-1" with P006 after commit and "0" with V064 after rollback.
                     If strLclRet(0) = "-1" Then
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V064", "Process", objTDll.FNReadResource("V064", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -452,7 +451,7 @@ Public Class OM_LoanMasterEntry
 
                     Else
 
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
 

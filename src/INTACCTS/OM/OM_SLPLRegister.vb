@@ -334,7 +334,7 @@ Public Class OM_SLPLRegister
                 ' means a record was returned.
                 strLclRet = objDAL.FuncCrd_sUPDSLPLRegister(strChrgXml, strUnqID, strsno)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                        objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
