@@ -240,4 +240,9 @@ Public Class OM_ARCPERREGTests
             "<As_On_Date>2026-11-30</As_On_Date><Tot_OverDues>41000</Tot_OverDues><Pri_Int_Penalty>39000</Pri_Int_Penalty><Others>2000</Others>" &
             "<Per_Given_On>2026-12-10</Per_Given_On></CRT_tARCPerReg><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
+
+    <Fact>
+    Public Sub Modify_UnknownKeyAnswersStatus0()
+        Assert.Equal("0", Save("MC", "MAKER", "9")(0))
+    End Sub
 End Class

@@ -89,6 +89,13 @@ Public Class OM_LoanMasterEntryTests
     End Sub
 
     <Fact>
+    Public Sub SaveOfATakenLoanIdAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Loan("L1"))
+        Assert.Equal("0", Save("NC", "MAKER", Loan("L1", "Other"))(0))
+    End Sub
+
+    <Fact>
     Public Sub ModifyFetchLoadsTheStoredLoan()
         TestDb.Fresh()
         Save("NC", "MAKER", Loan("L1"))

@@ -167,6 +167,12 @@ Public MustInherit Class RegisterScreenTests
     End Sub
 
     <Fact>
+    Public Sub DeleteOfAnUnknownSerialAnswersStatus0()
+        TestDb.Fresh()
+        Assert.Equal("0", CStr(NewScreen().FnDeleteFrmDB(TestDb.Request("D", "MAKER", Tables("9")))(0)))
+    End Sub
+
+    <Fact>
     Public Sub ListItemRunsTheStoredQuery()
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('RegBr', 'SELECT DISTINCT " & BranchCol & " FROM " & DbTable & "')")
