@@ -53,7 +53,8 @@ Public Class OM_PanelLawyerTests
         Save("NC", "MAKER")
         Save("A", "CHECKER")
         Dim arrRet() As String = Save("NC", "MAKER", "1", "Other")
-        Assert.Equal(New WELNONOFRW.FRW.TTDeveloper.StrManip().FNReadResource("P006"), TestDb.Field(arrRet(1), "MSGTEXT"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("R. Menon", CStr(TestDb.Query("SELECT PanelLawyersEngaged FROM INT_tPanelLawyer").Rows(0)(0)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
     End Sub
