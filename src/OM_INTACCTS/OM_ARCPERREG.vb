@@ -390,7 +390,7 @@ Namespace OM_INTACCTS
                         strLclRet = objDAL.ApproveARCReg(strUnqID, strScrMnVal, strTmpAppXml)
 
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            StrRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
 
@@ -432,7 +432,7 @@ Namespace OM_INTACCTS
                     strLclRet = objDAL.FnRejectARCReg(strUnqID, strScrMnVal, strTmpRejXml)
                     If strLclRet(0) = "-1" Then
 
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
 

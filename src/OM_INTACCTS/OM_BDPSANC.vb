@@ -283,7 +283,7 @@ Partial Public Class OM_BDPSANC
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -314,7 +314,7 @@ Partial Public Class OM_BDPSANC
                     strLclRet = objDAL.FnApprovepdcsanc(strUnqID, StrDispFld, strreqxml)
 
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

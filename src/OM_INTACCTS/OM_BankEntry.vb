@@ -290,13 +290,13 @@ Public Class OM_BankEntry
                 strLclRet = objDAL.FunINT_sBankMst(strNewXML, strUnqID)
 
 
-                ' StrRet(0) is "-1" on both paths. Only the message (P020 or P006) and the
-                ' rollback tell a failed save apart.
+                ' StrRet(0) is "-1" with the P020 text on success and "0" with the P006 text and a
+                ' rollback on failure.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -359,7 +359,7 @@ Public Class OM_BankEntry
                     objtxn.FuncCommitTransaction(strUnqID)
 
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
 
@@ -433,7 +433,7 @@ Public Class OM_BankEntry
                 ' For reject, "-1" means failure: E001 is shown and the work is rolled back. Any
                 ' other result removes the pending records and commits.
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

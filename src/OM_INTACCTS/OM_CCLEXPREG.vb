@@ -273,7 +273,7 @@ Public Class OM_CCLEXPREG
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -316,7 +316,7 @@ Public Class OM_CCLEXPREG
 
                 strLclRet = objDAL.FuncCRT_smodCClimitExpReg(StrNewXml, strUnqID)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
@@ -342,7 +342,7 @@ Public Class OM_CCLEXPREG
                 If strAppVal(0) = "1" Then
                     strLclRet = objDAL.ApproveCCExpiry(strUnqID, strScrMnVal, strGETXML)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -371,7 +371,7 @@ Public Class OM_CCLEXPREG
                 StrmainXMl = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objDAL.FnRejectCCExpiry(strUnqID, strScrMnVal, StrmainXMl)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

@@ -212,7 +212,7 @@ Partial Public Class OM_CLEARPRO
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -290,7 +290,7 @@ Partial Public Class OM_CLEARPRO
                 If strApprove(0) = "1" Then
                     strLclRet = objDAL.FnApproveEduAid(strUnqID, StrDispFld, StrXml1)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -253,8 +253,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                 End If
                 strLclRet = objDAL.FuncINT_sDelegatioOfLoanSanctioning(strAddsRef, strSlNo, strUnqID)
                 ' On success this branch does not commit itself; the commit comes from the Finally
-                ' block. StrRet(0) is "-1" on both paths, so callers learn the outcome only from
-                ' the message appended to strerrmsg.
+                ' block. StrRet(0) is "-1" on success and "0" on failure.
                 If strLclRet(0) = "-1" Then
                     'Delegation to Employee Created Successfully.."
                     StrRet(0) = "-1"
@@ -262,7 +261,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                 Else
                     'Error in Creating Delegation to Employee Contact Administrator
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -313,7 +312,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
                     'Delegation to Employee Modified Successfully.."
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
 
                     objtxn.FuncRollbackTransaction(strUnqID)
@@ -341,7 +340,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                     ' as failure (E001 and rollback), while the create and modify paths treat "-1"
                     ' as success. Keep this mapping in mind when changing either DAL routine.
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -370,7 +369,7 @@ Public Class OM_DelegatioOfLoanSanctioning
                 StrRejectedXml = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objDAL.HO_sRejectDelegatioOfLoanSanctioning(strUnqID, strSlNo, StrRejectedXml)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)

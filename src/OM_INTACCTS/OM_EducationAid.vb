@@ -326,7 +326,7 @@ Namespace OM_INTACCTS
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "Process", objTDll.FNReadResource("P006", strLang, "MSG"), "")
                             objTxn.FuncCommitTransaction(strUnqID)
                         Else
-                            arrValues(0) = "-1"
+                            arrValues(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         End If
@@ -361,7 +361,7 @@ Namespace OM_INTACCTS
                         End If
                         arrVarRet = objDAL.FnUpEduAid(strUnqID, strSlNo, strXMLString)
                         If arrVarRet(0) = "-1" Then
-                            arrValues(0) = "-1"
+                            arrValues(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -381,7 +381,7 @@ Namespace OM_INTACCTS
                         If strProcErrOutput(0) = "1" Then '1 - Approved Success
                             arrVarRet = objDAL.FnApproveEduAid(strUnqID, strSlNo, strXMLString)
                             If arrVarRet(0) = "-1" Then
-                                arrValues(0) = "-1"
+                                arrValues(0) = "0"
                                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                                 objTxn.FuncRollbackTransaction(strUnqID)
                             Else
@@ -409,7 +409,7 @@ Namespace OM_INTACCTS
 
                         arrVarRet = objDAL.FnRejectEduAid(strUnqID, strSlNo, strXMLString)
                         If arrVarRet(0) = "-1" Then
-                            arrValues(0) = "-1"
+                            arrValues(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"), "")
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else

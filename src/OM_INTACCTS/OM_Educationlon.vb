@@ -324,7 +324,7 @@ Public Class OM_Educationlon
                         End If
                         strLclRet = objDAL.FnInsertEduAid(strUnqID, strSLNo, strData)
                         If strLclRet(0) = "-1" Then
-                            retArr(0) = "-1"
+                            retArr(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -355,7 +355,7 @@ Public Class OM_Educationlon
                     If arrStr(0) = "1" Then
                         strLclRet = objDAL.FnApproveEduLoan(strUnqID, strSLNo, strData)
                         If strLclRet(0) = "-1" Then
-                            retArr(0) = "-1"
+                            retArr(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -398,7 +398,7 @@ Public Class OM_Educationlon
                     strData = objTDll.FnDSToXML(dsOM)
                     strLclRet = objDAL.FnRejectEduLoan(strUnqID, strSLNo, strData)
                     If strLclRet(0) = "-1" Then
-                        retArr(0) = "-1"
+                        retArr(0) = "0"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                         objTxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -446,7 +446,7 @@ Public Class OM_Educationlon
 
                         strLclRet = objDAL.FnUpEduAid(strUnqID, strSLNo, strData)
                         If strLclRet(0) = "-1" Then
-                            retArr(0) = "-1"
+                            retArr(0) = "0"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Error", objTDll.FNReadResource("E001", strLang, "MSG"))
                             objTxn.FuncRollbackTransaction(strUnqID)
                         Else

@@ -306,7 +306,7 @@ Public Class OM_FORECLO
                strLclRet = objDAL.ApproveForeClosure(strUnqID, strScrMnVal, strLclRetMsg)
 
                If strLclRet(0) = "-1" Then
-                  StrRet(0) = "-1"
+                  StrRet(0) = "0"
                   strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                   objtxn.FuncRollbackTransaction(strUnqID)
                Else
@@ -406,7 +406,7 @@ Public Class OM_FORECLO
             strLclRet = objDAL.FnRejectforeClosure(strUnqID, strScrMnVal, strLclRetMsg)
 
             If strLclRet(0) = "-1" Then
-               StrRet(0) = "-1"
+               StrRet(0) = "0"
                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                objtxn.FuncRollbackTransaction(strUnqID)
             Else

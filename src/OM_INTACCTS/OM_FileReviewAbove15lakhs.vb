@@ -300,7 +300,7 @@ Namespace OM_INTACCTS
                         ' other result is reported as P003 and committed.
                         strLclRet = objDAL.FnHO_sApproveFileReviewAbove15lakhs(strUnqID, strSlNo, strXMLDoc)
                         If strLclRet(0) = "-1" Then
-                            StrRetventr(0) = "-1"
+                            StrRetventr(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG")) 'CBS036
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -333,7 +333,7 @@ Namespace OM_INTACCTS
                     ' create branch reads the same code.
                     strLclRet = objDAL.HO_sRejectFileReviewAbove15lakhs(strUnqID, strSlNo, StrXMLDoc8)
                     If strLclRet(0) = "-1" Then
-                        StrRetventr(0) = "-1"
+                        StrRetventr(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG")) 'CBS036
                         objtxn.FuncRollbackTransaction(strUnqID)
 

@@ -351,7 +351,7 @@ Public Class OM_FileReviewupto15lakhs
                 ' committed with P004.
                 strLclRet = objDAL.FnRejectupto15lakhs(strUnqID, strSlNo, strXMLData)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

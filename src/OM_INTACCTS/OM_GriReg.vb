@@ -146,7 +146,7 @@ Namespace OM_INTACCTS
         ''' <summary>
         ''' Saves the grievance according to evOprtnTag: NC or GC creates, A approves, MC modifies
         ''' and R rejects. Each handled branch returns the screen XML with the outcome message in
-        ''' slot 1, and slot 0 is "-1" whether the database step succeeded or not.
+        ''' slot 1, and slot 0 is "-1" when the database step succeeded and "0" when it did not.
         ''' </summary>
         Public Function FnSetToDB(ByVal strXml As String, ByVal AllowOverride As String) As String()
             Dim dsCommon As New DataSet, dsScrHlpFile As New DataSet, strSINo As String
@@ -219,15 +219,15 @@ Namespace OM_INTACCTS
                     ' Runs whether or not the unauthorised insert above took place.
                     strLclRet = objDAL.FunCRT_sInsGrireg(strXMLPKValues, strUnqID)
 
-                    ' For this DAL call "-1" is handled as success. StrRet(0) is "-1" on both
-                    ' outcomes, so the caller learns the result only from the message in
-                    ' StrRet(1). On success no commit is issued here; the Finally block commits.
+                    ' For this DAL call "-1" is handled as success. StrRet(0) is "-1" on success
+                    ' and "0" on failure. On success no commit is issued here; the Finally block
+                    ' commits.
                     If strLclRet(0) = "-1" Then
                         'Append message 
                         StrRet(0) = "-1"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         'Rollback transaction 
                         objtxn.FuncRollbackTransaction(strUnqID)
@@ -248,7 +248,7 @@ Namespace OM_INTACCTS
                         strLclRet = objDAL.ApproveGrievanceReg(strUnqID, strScrMnVal, strXMLPKValues)
                         ' Here "-1" from the DAL means failure and the work is rolled back.
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            StrRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -316,7 +316,7 @@ Namespace OM_INTACCTS
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         'Append message 
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         'Rollback transaction 
@@ -332,7 +332,7 @@ Namespace OM_INTACCTS
                     strXMLPKValues = objTDll.FnDSToXML(dsRtn)
                     strLclRet = objDAL.FnRejectGrievenceReg(strUnqID, strScrMnVal, strXMLPKValues)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -280,7 +280,7 @@ Namespace OM_INTACCTS
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
@@ -329,7 +329,7 @@ Namespace OM_INTACCTS
                     If strRetval(0) = "1" Then
                         strLclRet = objDAL.FnApproveEduAid(strUnqID, StrDispFld, strAccepXML)
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            StrRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else

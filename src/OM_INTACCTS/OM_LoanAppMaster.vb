@@ -457,7 +457,7 @@ Partial Public Class OM_LoanAppMaster
                     strLclRet = objDAL.FnApproveEduAid(strUnqID, StrDispFld, ApprovedDataToRestore)
 
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
 

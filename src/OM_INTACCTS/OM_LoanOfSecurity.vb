@@ -354,14 +354,14 @@ Public Class OM_LoanOfSecurity
 
                 strLclRet = objdal.FuncHO_sMasterModification(strUnqID, strCrtdBy, dsRtn.GetXml(), strerrmsg, _ScrXmlSchema)
                 ' FuncHO_sMasterModification follows the creation convention: "-1" commits with
-                ' P001, anything else rolls back with E001. Element 0 of StrRet is "-1" on both
-                ' paths.
+                ' P001, anything else rolls back with E001. Element 0 of StrRet is "-1" on success
+                ' and "0" on failure.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
@@ -412,7 +412,7 @@ Public Class OM_LoanOfSecurity
                 ' value removes the unauthorised entry and commits with P004.
                 strLclRet = objdal.FnRejectLoanSec(strUnqID, strScrMnVal, strRejXml)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
