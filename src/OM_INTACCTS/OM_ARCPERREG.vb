@@ -419,7 +419,10 @@ Namespace OM_INTACCTS
                         End If
                     End If
 
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppr, "Process", objStr.FNReadResource(strAppr, strlang, "MSG"), "")
+                    If strAppr <> "" Then
+                        StrRet(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppr, "Process", objStr.FNReadResource(strAppr, strlang, "MSG"), "")
+                    End If
 
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
 

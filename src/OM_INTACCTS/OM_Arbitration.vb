@@ -427,6 +427,7 @@ Public Class OM_Arbitration
                     strMsgID = "P008"
                 End If
 
+                If strAppRet(0) <> "1" Then StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
             ElseIf strOPRTN = "R" Then
                 strParamXml = objTDll.FnDSToXML(dsRtn)

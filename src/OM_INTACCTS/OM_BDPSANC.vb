@@ -332,7 +332,10 @@ Partial Public Class OM_BDPSANC
                 ElseIf lclRet(0) = "5" Then
                     StrErr = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrErr, "Process", OBJstr.FNReadResource(StrErr, strlang, "MSG"), "")
+                If StrErr <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrErr, "Process", OBJstr.FNReadResource(StrErr, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
 
 

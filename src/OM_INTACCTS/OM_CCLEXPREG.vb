@@ -364,7 +364,10 @@ Public Class OM_CCLEXPREG
                 ElseIf strAppVal(0) = "5" Then
                     strerror = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strerror, "Process", ObjString.FNReadResource(strerror, strlang, "MSG"))
+                If strerror <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strerror, "Process", ObjString.FNReadResource(strerror, strlang, "MSG"))
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             ElseIf strOPRTN = "R" Then

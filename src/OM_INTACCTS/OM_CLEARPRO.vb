@@ -310,7 +310,10 @@ Partial Public Class OM_CLEARPRO
                         ErrMsgID = "P008"
                     End If
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, ErrMsgID, "Process", objTXMSg.FNReadResource(ErrMsgID, strlang, "MSG"))
+                If ErrMsgID <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, ErrMsgID, "Process", objTXMSg.FNReadResource(ErrMsgID, strlang, "MSG"))
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             End If

@@ -358,7 +358,10 @@ Public Class OM_DelegatioOfLoanSanctioning
                 ElseIf strapprouu(0) = "5" Then
                     strMsgNo = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgNo, "Process", ObjTheDll.FNReadResource(strMsgNo, strlang, "MSG"), "")
+                If strMsgNo <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgNo, "Process", ObjTheDll.FNReadResource(strMsgNo, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
 

@@ -400,7 +400,10 @@ Namespace OM_INTACCTS
                                 strScrTitle = "P008"
                             End If
                         End If
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strScrTitle, "Process", MyStrManip.FNReadResource(strScrTitle, strLang, "MSG"), "")
+                        If strScrTitle <> "" Then
+                            arrValues(0) = "0"
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strScrTitle, "Process", MyStrManip.FNReadResource(strScrTitle, strLang, "MSG"), "")
+                        End If
                         arrValues(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                         Return arrValues
                     Case "R"  'Reject Process

@@ -372,7 +372,10 @@ Public Class OM_Educationlon
                     ElseIf arrStr(0) = "5" Then
                         strMsgNo = "P008"
                     End If
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgNo, "Process", objFWDS.FNReadResource(strMsgNo, strLang, "MSG"))
+                    If strMsgNo <> "" Then
+                        retArr(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgNo, "Process", objFWDS.FNReadResource(strMsgNo, strLang, "MSG"))
+                    End If
                     retArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
                     Return retArr
 

@@ -330,7 +330,10 @@ Public Class OM_FORECLO
                End If
             End If
 
-            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgPrefix, "Process", objTTDeveloper.FNReadResource(strMsgPrefix, strlang, "MSG"), "")
+            If strMsgPrefix <> "" Then
+               StrRet(0) = "0"
+               strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgPrefix, "Process", objTTDeveloper.FNReadResource(strMsgPrefix, strlang, "MSG"), "")
+            End If
 
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
 

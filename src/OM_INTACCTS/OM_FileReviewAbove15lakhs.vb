@@ -322,7 +322,10 @@ Namespace OM_INTACCTS
                             strMode = "P008"
                         End If
                     End If
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMode, "Process", DAL_StrString.FNReadResource(strMode, strlang, "MSG"))
+                    If strMode <> "" Then
+                        StrRetventr(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMode, "Process", DAL_StrString.FNReadResource(strMode, strlang, "MSG"))
+                    End If
                     StrRetventr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRetventr
                 ElseIf strOPRTN = "R" Then  'Reject

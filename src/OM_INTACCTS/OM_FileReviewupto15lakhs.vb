@@ -339,6 +339,7 @@ Public Class OM_FileReviewupto15lakhs
                     StrCommitFld = "0"
                 End If
 
+                If StrApprv(0) <> "1" Then StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrMsgId, "Process", objdescr.FNReadResource(StrMsgId, strlang, "MSG"), "")
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet

@@ -361,7 +361,7 @@ Public Class OM_FixedDepositForOtherbank
             End If
 
             ' Approve. The status from FnApprove picks the path: "1" approves the record and
-            ' clears the queue, while "2" to "5" only choose a message.
+            ' clears the queue, while "2" to "5" only choose a message and answer status "0".
             If strOPRTN = "A" Then
                 Dim strApprXml As String
                 strApprXml = objTDll.FnDSToXML(dsRtn)
@@ -398,6 +398,7 @@ Public Class OM_FixedDepositForOtherbank
                 ElseIf strApprRet(0) = "5" Then
                     strMsgCode = "P008"
                 End If
+                If strApprRet(0) <> "1" Then StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgCode, "Process", objMsgDll.FNReadResource(strMsgCode, strlang, "MSG"), "")
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet

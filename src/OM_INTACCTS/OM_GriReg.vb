@@ -264,9 +264,12 @@ Namespace OM_INTACCTS
                         If strApprvRet(0) = "4" Then strErr1 = "V040"
                         If strApprvRet(0) = "5" Then strErr1 = "P008"
                     End If
-                    ' This append runs on both the approved and the refused path, using whatever
-                    ' strErr1 holds at that point.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strErr1, "Process", objDall.FNReadResource(strErr1, strlang, "MSG"), "")
+                    ' Codes 2 to 5 append the mapped message code with status "0"; code 1 appends
+                    ' nothing more here.
+                    If strErr1 <> "" Then
+                        StrRet(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strErr1, "Process", objDall.FNReadResource(strErr1, strlang, "MSG"), "")
+                    End If
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRet
                     '------------------------------------------------------------------------------------------------

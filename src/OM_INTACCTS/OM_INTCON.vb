@@ -351,7 +351,10 @@ Namespace OM_INTACCTS
                         End If
 
                     End If
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strErrcode, "Process", objst.FNReadResource(strErrcode, strlang, "MSG"), "")
+                    If strErrcode <> "" Then
+                        StrRet(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strErrcode, "Process", objst.FNReadResource(strErrcode, strlang, "MSG"), "")
+                    End If
 
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRet

@@ -479,7 +479,10 @@ Partial Public Class OM_LoanAppMaster
                         Err = "P008"
                     End If
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Err, "Process", objstrmanip.FNReadResource(Err, strlang, "MSG"), "")
+                If Err <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Err, "Process", objstrmanip.FNReadResource(Err, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             End If
