@@ -459,11 +459,12 @@ Namespace OM_INTACCTS
                     Return strLclRet
                 End If
             Catch ex As Exception
+                StrCommitFld = "0"
                 Throw
             Finally
-                ' StrCommitFld is set to "-1" at the start and is not changed anywhere in this
-                ' class, so this branch is always taken. It runs after any commit or rollback done
-                ' in the branches above.
+                ' StrCommitFld is set to "-1" at the start and changed only by an exception, so
+                ' this branch is taken unless an exception was thrown. It runs after any commit or
+                ' rollback done in the branches above.
                 If StrCommitFld = "-1" Then
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else

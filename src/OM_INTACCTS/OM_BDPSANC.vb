@@ -395,12 +395,13 @@ Partial Public Class OM_BDPSANC
             Return strLclRet
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
 
         Finally
-            ' Within this method StrCommitFld is set to "-1" at the start and is not changed.
-            ' Finally therefore takes the commit path on every exit, including after a branch has
-            ' already rolled back or an exception was thrown.
+            ' Within this method StrCommitFld is set to "-1" at the start and changed only by an
+            ' exception. Finally therefore takes the commit path on every exit, including after a
+            ' branch has already rolled back, and the rollback path after an exception.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

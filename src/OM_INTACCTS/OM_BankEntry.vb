@@ -458,11 +458,13 @@ Public Class OM_BankEntry
             End If
 
         Catch
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs on every exit, including each branch's Return and a rethrown exception,
             ' and after any commit or rollback a branch already made. StrCommitFld is set to "-1"
-            ' at the start of this method, so the commit path is taken unless that field changes.
+            ' at the start of this method and to "0" by an exception, so the commit path is taken
+            ' unless an exception was thrown.
             If StrCommitFld = "-1" Then objtxn.FuncCommitTransaction(strUnqID) Else objtxn.FuncRollbackTransaction(strUnqID) 'Explicit 'rollback when there is no commitment
             objtxn.FuncCloseConnection(strUnqID)
         End Try

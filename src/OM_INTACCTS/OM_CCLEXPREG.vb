@@ -396,12 +396,14 @@ Public Class OM_CCLEXPREG
             End If
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
 
         Finally
-            ' StrCommitFld is assigned only at the top of FnSetToDB, and always to "-1". This
-            ' Finally therefore always takes the commit path, after the branch above has already
-            ' committed or rolled back, and then closes the connection keyed by strUnqID.
+            ' StrCommitFld is set to "-1" at the top of FnSetToDB and to "0" only by an exception.
+            ' This Finally therefore takes the commit path, after the branch above has already
+            ' committed or rolled back, or the rollback path after an exception, and then closes
+            ' the connection keyed by strUnqID.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

@@ -319,6 +319,7 @@ Partial Public Class OM_CLEARPRO
             End If
             '#End Region
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs on every exit, including a rethrown exception, and always closes the

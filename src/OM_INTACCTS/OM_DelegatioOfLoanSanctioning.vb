@@ -390,12 +390,13 @@ Public Class OM_DelegatioOfLoanSanctioning
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
 
-            ' StrCommitFld is set to "-1" near the top of this method and nothing in it changes
-            ' that value, so this block always commits under strUnqID before the connection is
-            ' closed, whichever branch ran.
+            ' StrCommitFld is set to "-1" near the top of this method and only an exception
+            ' changes that value, so this block commits under strUnqID before the connection is
+            ' closed, whichever branch ran, and rolls back after an exception.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

@@ -217,7 +217,7 @@ Public Class OM_FORECLO
          Dim strLcPKID, strLcChkSum, strLcBusnsDt, strLcCrtdBy As String
 
          ' StrCommitFld decides whether the Finally block commits or rolls back. It is set here
-         ' and not changed anywhere else in this method.
+         ' and changed only by an exception.
          StrCommitFld = "-1"
          FnAssgnEvToStr(strXml, ColnEntVar, ds)
 
@@ -429,6 +429,7 @@ Public Class OM_FORECLO
          strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
          Return strLclRet
       Catch ex As Exception
+         StrCommitFld = "0"
          Throw
 
       Finally

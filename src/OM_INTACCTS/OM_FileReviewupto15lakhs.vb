@@ -366,6 +366,7 @@ Public Class OM_FileReviewupto15lakhs
 
             End If
         Catch
+            StrCommitFld = "0"
             Throw
         Finally
             ' This reads the local StrCommitFld declared in this method, not the class field. Only

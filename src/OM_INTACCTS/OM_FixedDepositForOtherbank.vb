@@ -432,12 +432,13 @@ Public Class OM_FixedDepositForOtherbank
                 Return StrRet
             End If
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' The outcome is decided here from StrCommitFld alone. It is set to "-1" on entry and
-            ' only the reject branch sets "0", so every other path commits, including one that
-            ' ends in an exception. Branches above that already called commit or rollback still
-            ' pass through here before the connection is closed.
+            ' only the reject branch and an exception set "0", so every other path commits.
+            ' Branches above that already called commit or rollback still pass through here
+            ' before the connection is closed.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

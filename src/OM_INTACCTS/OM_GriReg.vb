@@ -155,9 +155,9 @@ Namespace OM_INTACCTS
             Dim dsRet, dsOnUpdation As New DataSet
             Try
                 tempflagref = "0"
-                ' StrCommitFld is set here and not changed anywhere in this method, so the Finally
-                ' block takes the commit path on every exit, after the commits and rollbacks
-                ' issued inside the branches.
+                ' StrCommitFld is set here and changed only by an exception, so the Finally block
+                ' takes the commit path on every other exit, after the commits and rollbacks issued
+                ' inside the branches.
                 StrCommitFld = "-1"
                 FnAssgnEvToStr(strXml, ColnEntVar, ds)
                 objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsRtn, strerrmsg, _ScrXmlSchema)
@@ -354,6 +354,7 @@ Namespace OM_INTACCTS
 
 
             Catch ex As Exception
+                StrCommitFld = "0"
                 Throw
             Finally
                 If StrCommitFld = "-1" Then

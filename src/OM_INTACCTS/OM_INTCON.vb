@@ -385,6 +385,7 @@ Namespace OM_INTACCTS
                     Return StrRejRet
                 End If
             Catch ex As Exception
+                StrCommitFld = "0"
                 Throw
             Finally
                 ' This block runs on every exit, including early returns and rethrown exceptions.

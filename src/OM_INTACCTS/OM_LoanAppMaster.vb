@@ -487,11 +487,13 @@ Partial Public Class OM_LoanAppMaster
                 Return StrRet
             End If
         Catch ex As System.Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' Runs after every branch, including those that already committed or rolled back.
-            ' StrCommitFld is set to "-1" at the start and not changed in this method, so this
-            ' takes the commit path. The connection for strUnqID is closed in every case.
+            ' StrCommitFld is set to "-1" at the start and changed only by an exception, so this
+            ' takes the commit path unless an exception was thrown. The connection for strUnqID
+            ' is closed in every case.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

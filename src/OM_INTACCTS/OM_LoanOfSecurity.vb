@@ -434,11 +434,12 @@ Public Class OM_LoanOfSecurity
 
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to "-1" at the top of FnSetToDB and is written nowhere else in
-            ' this class. So this branch commits on every exit, including after an exception. The
-            ' MC, A and R branches have already committed or rolled back by the time it runs.
+            ' StrCommitFld is set to "-1" at the top of FnSetToDB and to "0" only by an exception.
+            ' So this branch commits on every exit but an exception. The MC, A and R branches have
+            ' already committed or rolled back by the time it runs.
             If (StrCommitFld = "-1") Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
