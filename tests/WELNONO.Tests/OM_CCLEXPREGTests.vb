@@ -14,4 +14,18 @@ Public Class OM_CCLEXPREGTests
             "<Valid_Limit>2026-12-31</Valid_Limit><Due_Dat_Limit>2027-01-15</Due_Dat_Limit><Remarks>Renewal awaited</Remarks></CRT_tCClimitExpReg>" &
             "<TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
+
+    <Fact>
+    Public Sub Modify_UnknownKeyAnswersStatus0()
+        Assert.Equal("0", Save("MC", "MAKER", "9")(0))
+    End Sub
+
+    <Fact>
+    Public Sub Approve_AnswersOnlyItsOwnMessageAndARefusalAnswersStatus0()
+        Save("NC", "MAKER")
+        Assert.Equal("0", Save("A", "MAKER")(0))
+        Dim arrRet() As String = Save("A", "CHECKER")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
+    End Sub
 End Class
