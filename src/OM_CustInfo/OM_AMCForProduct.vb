@@ -267,7 +267,8 @@ Public Class OM_AMCForProduct
                     strLclRet(0) = "-1"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 End If
             ElseIf strOPRTN = "MC" Then
 

@@ -45,6 +45,17 @@ Public Class OM_AMCForProductTests
     End Sub
 
     <Fact>
+    Public Sub SecondContractOfAnApprovedProductIsRefusedAndNotQueued()
+        TestDb.Fresh()
+        Save("NC", "U1", Contract("PR1"))
+        Save("A", "U2", Contract("PR1"))
+        Dim arrRet() As String = Save("NC", "U1", Contract("PR1", "99"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewGivesThePeriodAndRefusesAProductUnderContract()
         TestDb.Fresh()
         Dim arrRet() As String = Fetch("N", Contract("PR1"))
