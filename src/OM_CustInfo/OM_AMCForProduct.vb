@@ -370,6 +370,7 @@ Public Class OM_AMCForProduct
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             If StrCommitFld = "-1" Then
