@@ -222,8 +222,8 @@ Public Class OM_AMCForProductService
 
 
                 strScrChangAppr = "Y"
-                ' Both outcomes set status "-1". Success and failure differ only in the message
-                ' appended: P006 when the DAL returns "-1", E001 otherwise.
+                ' Status "-1" with P006 when the DAL returns "-1"; otherwise status "0" with E001,
+                ' and the pending copy is rolled back.
                 strLclRet = objdal.FuncHO_sMasterCreation(strUnqID, strCrtdBy, strDtTime, dsRtn.GetXml, strerrmsg, _ScrXmlSchema)
 
                 If strLclRet(0) = "-1" Then
@@ -231,7 +231,8 @@ Public Class OM_AMCForProductService
                     strLclRet(0) = "-1"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 End If
             ElseIf strOPRTN = "MC" Then
                 strScrChangOp = objTDll.FnDSToXML(dsRtn)

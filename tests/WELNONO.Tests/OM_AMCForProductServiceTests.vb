@@ -44,6 +44,17 @@ Public Class OM_AMCForProductServiceTests
     End Sub
 
     <Fact>
+    Public Sub SecondServiceOfAnApprovedProductIsRefusedAndNotQueued()
+        TestDb.Fresh()
+        Save("NC", "U1", Service("PR1"))
+        Save("A", "U2", Service("PR1"))
+        Dim arrRet() As String = Save("NC", "U1", Service("PR1", "Motor"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewTakesExpiryAndPartyFromTheContract()
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO CUS_tAMCForProduct (ProductCode, PartyCode, PartyName, AMCEndDate) VALUES ('PR1', 'PTY9', 'Globex', '2029-06-30')")
