@@ -353,6 +353,7 @@ Public Class OM_AMCForProductService
             Return strLclRet
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' The Finally block runs on every exit from FnSetToDB, including a rethrown exception,
