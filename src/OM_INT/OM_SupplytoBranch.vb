@@ -330,12 +330,13 @@ Public Class OM_SupplytoBranch
                         Dim strAcptFwdDt As String
                         strAcptFwdDt = "Y"
 
-                        ' Both outcomes set status "-1"; which one happened shows only in the
-                        ' appended message, E001 or P006.
+                        ' Status "0" with E001 and the queue record rolled back when the supply
+                        ' is not saved, else status "-1" with P006.
                         strLclRet = objDAL.FunINT_sUPDSupplytoBranch(strXMLtoDB, strUnqID)
                         If strLclRet(0) = "-1" Then
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                            strLclRet(0) = "-1"
+                            strLclRet(0) = "0"
+                            objtxn.FuncRollbackTransaction(strUnqID)
                         Else
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                             strLclRet(0) = "-1"

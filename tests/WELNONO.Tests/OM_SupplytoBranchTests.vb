@@ -58,6 +58,17 @@ Public Class OM_SupplytoBranchTests
     End Sub
 
     <Fact>
+    Public Sub NewSupplyWithTheNumberOfAnApprovedOneIsRefusedAndNotQueued()
+        TestDb.Fresh()
+        Save("NC", "U1", Supply("T1"))
+        Save("A", "U2", Supply("T1"))
+        Dim arrRet() As String = Save("NC", "U1", Supply("T1", "R1", "IND2"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewNumberIsTheNextSupplyValue()
         TestDb.Fresh()
         Assert.Equal("1", TestDb.Field(Fetch("N", Supply(""))(1), "TBLCONTROL/TxnID"))
