@@ -510,12 +510,13 @@ Public Class OM_SupplytoBranch
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
 
         Finally
-            ' StrCommitFld is set to "-1" at the start and is not changed in this method, so this
-            ' commit runs on every path. That includes after an exception and after an explicit
-            ' commit or rollback above. The connection keyed by strUnqID is closed afterwards.
+            ' StrCommitFld is set to "-1" at the start and to "0" only by an exception, so this
+            ' commit runs on every path but an exception, which rolls back. That includes after an
+            ' explicit commit or rollback above. The connection keyed by strUnqID is closed afterwards.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
