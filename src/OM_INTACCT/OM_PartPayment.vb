@@ -270,8 +270,8 @@ Public Class OM_PartPayment
 
                 strLclRet = objdal.FuncHO_sMasterCreation(strUnqID, strCrtdBy, dsRtn.GetXml, strerrmsg, _ScrXmlSchema)
 
-                ' Both outcomes set index 0 to "-1". The caller learns success or failure only
-                ' from the appended P006 or E001 message.
+                ' Index 0 "-1" with P006 means the entry was created; index 0 "0" with E001 and
+                ' rollback mean it was not, and the pending copy is not kept.
                 If strLclRet(0) = "-1" Then
 
 
@@ -281,7 +281,8 @@ Public Class OM_PartPayment
 
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
 
                 End If
             ElseIf strOPRTN = "MC" Then

@@ -33,4 +33,14 @@ Public Class OM_PartPaymentTests
         Assert.Equal("E001", TestDb.MsgIds(Save("NC", "MAKER", "1", "LOD9")(1)))
         Assert.Equal("LOD5", StoredValue())
     End Sub
+
+    <Fact>
+    Public Sub SaveNew_LedgerNumberOfAnApprovedEntryIsRefusedAndNotQueued()
+        Save("NC", "MAKER")
+        Save("A", "CHECKER")
+        Dim arrRet() As String = Save("NC", "MAKER", "1", "LOD9")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
 End Class
