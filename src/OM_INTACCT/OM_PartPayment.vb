@@ -454,11 +454,13 @@ Public Class OM_PartPayment
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to "-1" at the start of FnSetToDB and nowhere else, so this
-            ' always takes the commit branch. Any commit or rollback inside the branches runs
-            ' first, and the connection is closed in every case.
+            ' StrCommitFld is set to "-1" at the start of FnSetToDB and to "0" only by an
+            ' exception, so this takes the commit branch unless an exception was thrown. Any
+            ' commit or rollback inside the branches runs first, and the connection is closed in
+            ' every case.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
