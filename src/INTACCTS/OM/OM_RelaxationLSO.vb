@@ -340,6 +340,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
             End If
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             If StrCommitFld = "-1" Then
