@@ -121,6 +121,17 @@ Public Class OM_RelaxationLSOTests
     End Sub
 
     <Fact>
+    Public Sub Approve_AfterReject_AndReject_Unknown_AnswerStatus0()
+        TestDb.Fresh()
+        Save("1")
+        Call New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("1")), "False")
+        Assert.Equal("0", New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")(0))
+        Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("9")), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Delete_RemovesRelaxation()
         TestDb.Fresh()
         Save("1")

@@ -294,7 +294,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
                 If strSplStr(0) = "1" Then
                     strLclRet = objDAL.FnHO_sApproveRelaxationinLSO(strUnqID, strSlNo, Strxml)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -323,7 +323,7 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
                 Strxml = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objDAL.HO_sRejectRelaxationinLSO(strUnqID, strSlNo, Strxml)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
