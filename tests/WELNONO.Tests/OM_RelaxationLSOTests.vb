@@ -94,6 +94,16 @@ Public Class OM_RelaxationLSOTests
     End Sub
 
     <Fact>
+    Public Sub Approve_AnswersOnlyP003_AndByTheMakerStatus0()
+        TestDb.Fresh()
+        Save("1")
+        Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "maker", Relax("1")), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("P003", TestDb.MsgIds(New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")(1)))
+    End Sub
+
+    <Fact>
     Public Sub Approve_NothingPending_AnswersP007()
         TestDb.Fresh()
         Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("5")), "False")

@@ -316,7 +316,10 @@ Dim objBbkConfig As New CBS_Config.CBS_Config
 
                     End If
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsg, "Process", objstr.FNReadResource(strMsg, strlang, "MSG"), "")
+                If strMsg <> "" Then
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsg, "Process", objstr.FNReadResource(strMsg, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             ElseIf strOPRTN = "R" Then
