@@ -353,7 +353,7 @@ Public Class OM_AMCForProduct
                 strReject = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objdal.FnRejectAMCPrd(strUnqID, strScrMnVal, strReject)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

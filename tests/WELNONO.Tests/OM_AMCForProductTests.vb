@@ -109,6 +109,14 @@ Public Class OM_AMCForProductTests
     End Sub
 
     <Fact>
+    Public Sub RejectOfAnUnknownContractAnswersStatus0()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Contract("PR404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheContractAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Contract("PR1", "777"))
