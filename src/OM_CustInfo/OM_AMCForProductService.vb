@@ -334,7 +334,7 @@ Public Class OM_AMCForProductService
                 ' committed.
                 strLclRet = objdal.FnRejectPrdService(strUnqID, strScrMnVal, strScrChangAuthor)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

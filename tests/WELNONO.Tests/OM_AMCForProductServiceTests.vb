@@ -104,6 +104,14 @@ Public Class OM_AMCForProductServiceTests
     End Sub
 
     <Fact>
+    Public Sub RejectOfAnUnknownServiceAnswersStatus0()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Service("PR404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheServiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Service("PR1", "Belt"))
