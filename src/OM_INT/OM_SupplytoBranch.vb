@@ -493,7 +493,7 @@ Public Class OM_SupplytoBranch
                 ' when FnRejectSupply does not return "-1".
                 strLclRet = objDAL.FnRejectSupply(strUnqID, strScrMnVal, strRejectXMl)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

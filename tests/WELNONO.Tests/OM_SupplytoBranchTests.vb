@@ -120,6 +120,14 @@ Public Class OM_SupplytoBranchTests
     End Sub
 
     <Fact>
+    Public Sub RejectOfAnUnknownSupplyAnswersStatus0()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Supply("T404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheSupplyAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supply("T1", "R1", "IND5"))
