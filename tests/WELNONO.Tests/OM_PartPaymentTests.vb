@@ -43,4 +43,11 @@ Public Class OM_PartPaymentTests
         Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub Reject_UnknownLedgerNumberAnswersStatus0()
+        Dim arrRet() As String = Save("R", "CHECKER", "9")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
 End Class
