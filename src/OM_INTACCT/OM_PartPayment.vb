@@ -413,7 +413,10 @@ Public Class OM_PartPayment
                 ElseIf strLclAppRet(0) = "5" Then
                     StrFldXML = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrFldXML, "Process", objStr.FNReadResource(StrFldXML, strlang, "MSG"), "")
+                If StrFldXML <> "" Then
+                    strLclRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrFldXML, "Process", objStr.FNReadResource(StrFldXML, strlang, "MSG"), "")
+                End If
             End If
 
             'FORREJECT

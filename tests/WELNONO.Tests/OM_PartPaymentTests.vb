@@ -45,6 +45,13 @@ Public Class OM_PartPaymentTests
     End Sub
 
     <Fact>
+    Public Sub Approve_AnswersOnlyP003_AndByTheMakerStatus0()
+        Save("NC", "MAKER")
+        Assert.Equal("0", Save("A", "MAKER")(0))
+        Assert.Equal("P003", TestDb.MsgIds(Save("A", "CHECKER")(1)))
+    End Sub
+
+    <Fact>
     Public Sub Reject_UnknownLedgerNumberAnswersStatus0()
         Dim arrRet() As String = Save("R", "CHECKER", "9")
         Assert.Equal("0", arrRet(0))
