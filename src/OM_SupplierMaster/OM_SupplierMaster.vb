@@ -349,14 +349,15 @@ Public Class OM_SupplierMaster
             Return strLclRet
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
 
 
         Finally
 
-            ' StrCommitFld is set to -1 at the top and is not changed anywhere in this method, so
-            ' this block takes the commit path after every operation. That includes after a
-            ' branch's own commit or rollback, and while an exception is being rethrown. The
+            ' StrCommitFld is set to -1 at the top and to 0 only by an exception, so this block
+            ' takes the commit path after every operation, including after a branch's own commit
+            ' or rollback, and the rollback path while an exception is being rethrown. The
             ' connection is closed in every case.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)

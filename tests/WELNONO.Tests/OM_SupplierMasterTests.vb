@@ -46,6 +46,15 @@ Public Class OM_SupplierMasterTests
     End Sub
 
     <Fact>
+    Public Sub NewSupplierThatThrowsKeepsNothing()
+        TestDb.Fresh()
+        TestDb.Execute("INSERT INTO FRW_tSeq (Purpose, Location, CurVal, Incr, MaxVal) VALUES ('SupplierCode', '', 9, 1, 9)")
+        Assert.ThrowsAny(Of Exception)(Function() Save("NC", "U1", Supplier("S1")))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tSupplierMst").Rows.Count)
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewNumberIsTheNextSupplierCode()
         TestDb.Fresh()
         Assert.Equal("1", TestDb.Field(Fetch("N", Supplier(""))(1), "TBLCONTROL/SupplierCode"))
