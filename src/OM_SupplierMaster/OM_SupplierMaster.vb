@@ -327,9 +327,8 @@ Public Class OM_SupplierMaster
                 Dim strAppXml As String = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objDAL.FnRejectSupplierMst(strUnqID, strScrMnVal, strAppXml)
                 If strLclRet(0) = "-1" Then
-                    ' StrRet(0) is -1 on both the success and failure paths. Callers tell the
-                    ' outcome apart only by the message code in the returned XML.
-                    StrRet(0) = "-1"
+                    ' StrRet(0) is -1 when it is rejected and 0 when not.
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 ElseIf strLclRet(0) <> "-1" Then

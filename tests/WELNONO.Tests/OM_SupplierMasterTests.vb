@@ -120,6 +120,14 @@ Public Class OM_SupplierMasterTests
     End Sub
 
     <Fact>
+    Public Sub RejectOfAnUnknownSupplierAnswersStatusZero()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Supplier("S404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheSupplierAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supplier("S1", "Umbrella"))
