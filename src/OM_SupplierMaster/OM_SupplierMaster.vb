@@ -296,7 +296,7 @@ Public Class OM_SupplierMaster
                 If ArrStrRet(0) = "1" Then
                     strLclRet = objDAL.ApproveSupplierMst(strUnqID, strScrMnVal, strAppXml)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     ElseIf strLclRet(0) <> "-1" Then
@@ -317,6 +317,9 @@ Public Class OM_SupplierMaster
                     StrErrCode = "V040"
                 ElseIf ArrStrRet(0) = "5" Then
                     StrErrCode = "P008"
+                End If
+                If StrErrCode <> "" Then
+                    strLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrErrCode, "Process", objstrmanip.FNReadResource(StrErrCode, strlang, "MSG"))
                 End If
             End If
@@ -341,8 +344,8 @@ Public Class OM_SupplierMaster
                 Return StrRet
             End If
             ' New, copy and approve fall through to here and return strLclRet. Their status slot
-            ' is therefore the code of the last DAL or queue call (for approve, FnDelUnAuthRecs),
-            ' not StrRet(0).
+            ' is therefore the code of the last DAL or queue call (for approve, FnDelUnAuthRecs, or
+            ' 0 when the approval is refused), not StrRet(0).
             strScrChangXML = objTDll.FnDSToXML(dsRtn)
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet

@@ -112,6 +112,27 @@ Public Class OM_SupplierMasterTests
     End Sub
 
     <Fact>
+    Public Sub ApproveByTheMakerAnswersStatusZeroWithItsMessage()
+        TestDb.Fresh()
+        Save("NC", "U1", Supplier("S1"))
+        Dim arrRet() As String = Save("A", "U1", Supplier("S1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ApproveOfARejectedSupplierAnswersStatusZero()
+        TestDb.Fresh()
+        Save("NC", "U1", Supplier("S1"))
+        Save("R", "U2", Supplier("S1"))
+        Save("MC", "U1", Supplier("S1", "Initech"))
+        Dim arrRet() As String = Save("A", "U2", Supplier("S1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", Approve("S1"))
+    End Sub
+
+    <Fact>
     Public Sub RejectMarksTheSupplierRejected()
         TestDb.Fresh()
         Save("NC", "U1", Supplier("S1"))
