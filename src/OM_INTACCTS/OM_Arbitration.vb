@@ -396,8 +396,8 @@ Public Class OM_Arbitration
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 ' FnApprove's status selects the message. "1" runs the approval posting, "2" gives
-                ' P014, "3" P007, "4" V040 and "5" P008. In this branch only status "1" can set
-                ' StrRet(0) to "-1", so no other status leads to a commit.
+                ' P014, "3" P007, "4" V040 and "5" P008. In this branch only status "1" with P003
+                ' leaves StrRet(0) at "-1", so nothing else leads to a commit.
                 strAppRet = objuna.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strCrtdBy, strCrtdDtTime)
                 Dim strflg As String = "N"
                 Dim strtrnfound As String = "Y"
@@ -427,7 +427,7 @@ Public Class OM_Arbitration
                     strMsgID = "P008"
                 End If
 
-                If strAppRet(0) <> "1" Then StrRet(0) = "0"
+                If strAppRet(0) <> "1" OrElse strLclRet(0) <> "-1" Then StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
             ElseIf strOPRTN = "R" Then
                 strParamXml = objTDll.FnDSToXML(dsRtn)
