@@ -315,7 +315,7 @@ Public Class OM_Sarfaesi
                 If strAppRet(0) = "1" Then
                     strLclRet = objDAL.FuncFAM_sPurchaseAPP(strUnqID, StrBrId, strPrdId, strAcctID, strOPNo)
                     ' The pending entry is removed only after the approval was applied, and
-                    ' StrRet(0) is set to "-1" so Finally commits both steps.
+                    ' StrRet(0) is set to "-1" so Finally commits both steps unless the removal fails.
                     If strLclRet(0) = "-1" Then
                         strLclRet = objuna.FnDeleteUnAuth(strUnqID, StrMnuId, strScrMnVal, StrOprBrId)
                         StrRet(0) = "-1"
@@ -344,6 +344,7 @@ Public Class OM_Sarfaesi
 
                 End If
 
+                If strAppRet(0) <> "1" OrElse strLclRet(0) <> "-1" Then StrRet(0) = "0"
                 ' strMsgID is set only for codes "1" to "5". Any other code passes the value left
                 ' from an earlier call, or Nothing.
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"))
