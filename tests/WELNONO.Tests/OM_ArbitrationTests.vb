@@ -134,6 +134,34 @@ Public Class OM_ArbitrationTests
     End Sub
 
     <Fact>
+    Public Sub Approve_FailingAfterAnApprovalOnTheSameScreen_Answers0AndKeepsQueue()
+        TestDb.Fresh()
+        Save("1")
+        Save("2")
+        Dim objScreen As Object = NewScreen()
+        Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("2")), "False")
+        Assert.Equal("-1", arrRet(0))
+        NewScreen().FnSetToDB(TestDb.Request("R", "checker", Screen("1")), "False")
+        NewScreen().FnSetToDB(TestDb.Request("MC", "maker", Screen("1", "BroName=Ravi Kumar")), "False")
+        arrRet = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("1")), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.EndsWith("E014", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("U", CStr(TestDb.Query("SELECT STATUS FROM FRW_tUnAuth WHERE SCRMNVAL = '1'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Approve_ByMakerAfterAnApprovalOnTheSameScreen_Answers0()
+        TestDb.Fresh()
+        Save("1")
+        Save("2")
+        Dim objScreen As Object = NewScreen()
+        Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("2")), "False")
+        Assert.Equal("-1", arrRet(0))
+        arrRet = objScreen.FnSetToDB(TestDb.Request("A", "maker", Screen("1")), "False")
+        Assert.Equal("0", arrRet(0))
+    End Sub
+
+    <Fact>
     Public Sub Reject_RejectsCaseAndClearsQueue()
         TestDb.Fresh()
         Save("1")
