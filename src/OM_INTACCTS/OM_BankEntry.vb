@@ -396,7 +396,7 @@ Public Class OM_BankEntry
                     ' A "-1" result is reported with E001 and rolled back here. Any other result
                     ' removes the pending records, reports P003 and commits.
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
 
@@ -448,12 +448,11 @@ Public Class OM_BankEntry
                 Return StrRet
             Else
 
-                ' Approve and any unrecognised tag end here. The reply is strLclRet with only
-                ' element 1 rebuilt, so element 0 holds whatever the last strLclRet assignment
-                ' left, not StrRet(0).
+                ' Approve and any unrecognised tag end here. The reply is StrRet with element 1
+                ' rebuilt; element 0 holds what the approve branch set, else what an earlier call left.
                 strScrChangXML = objTDll.FnDSToXML(dsRtn)
-                strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
-                Return strLclRet
+                StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                Return StrRet
 
             End If
 
