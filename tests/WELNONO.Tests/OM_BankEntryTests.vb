@@ -76,6 +76,18 @@ Public Class OM_BankEntryTests
     End Sub
 
     <Fact>
+    Public Sub Approve_OfARejectedBankModifiedSince_IsRefusedWithE001()
+        TestDb.Fresh()
+        Saved("B01", "State Bank")
+        Call New OM_BankEntry().FnSetToDB(Req("R", "U2", "B01", "State Bank"), "False")
+        Call New OM_BankEntry().FnSetToDB(Req("MC", "U1", "B01", "State Bank of India"), "False")
+        Dim arrRet() As String = New OM_BankEntry().FnSetToDB(Req("A", "U2", "B01", "State Bank of India"), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE SCRMNVAL = 'B01' AND STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Reject_MarksTheBankRejected()
         TestDb.Fresh()
         Saved("B01", "State Bank")
