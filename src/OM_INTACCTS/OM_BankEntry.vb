@@ -409,8 +409,8 @@ Public Class OM_BankEntry
 
 
                 ElseIf unAuthRslts(0) = "2" Then
-                    ' For "2", "3" and "4" only the message id is chosen. Nothing is appended to
-                    ' strerrmsg, so the reply carries no message for these results.
+                    ' For "2" to "5" the message id is chosen here; it is appended below with
+                    ' status "0".
                     strMsgID3 = "P014"
                 ElseIf unAuthRslts(0) = "3" Then
                     strMsgID3 = "P007"
@@ -418,6 +418,9 @@ Public Class OM_BankEntry
                     strMsgID3 = "V040"
                 ElseIf unAuthRslts(0) = "5" Then
                     strMsgID3 = "P008"
+                End If
+                If strMsgID3 <> "" Then
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID3, "Process", test.FNReadResource(strMsgID3, strlang, "MSG"), "")
                 End If
 
