@@ -67,10 +67,12 @@ Public Class OM_BankEntryTests
     End Sub
 
     <Fact>
-    Public Sub Approve_ByTheMaker_ChangesNothing()
+    Public Sub Approve_ByTheMaker_IsRefusedWithP014AndChangesNothing()
         TestDb.Fresh()
         Saved("B01", "State Bank")
-        Call New OM_BankEntry().FnSetToDB(Req("A", "U1", "B01", "State Bank"), "False")
+        Dim arrRet() As String = New OM_BankEntry().FnSetToDB(Req("A", "U1", "B01", "State Bank"), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("N", CStr(Bank("B01").Rows(0)("Approve")))
         Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE SCRMNVAL = 'B01' AND STATUS = 'U'").Rows.Count)
     End Sub
