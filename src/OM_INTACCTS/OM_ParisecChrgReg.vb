@@ -219,11 +219,12 @@ Public Class  OM_ParisecChrgReg
                 End If
                 Totamt = "Y"
                 strLclRet = objDAL.FuncCrd_sINTPariSecChrgReg(dsRtn.GetXml, strTranBrId, strTxnID)
-                ' Both outcomes set strLclRet(0) to "-1". Success and failure differ only in the
-                ' appended message: E001 on error, P006 otherwise.
+                ' A "-1" from the DAL (nothing written) rolls back the queue entry and answers "0"
+                ' with E001; otherwise strLclRet(0) is "-1" with P006.
                 If strLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strTxnID)
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
