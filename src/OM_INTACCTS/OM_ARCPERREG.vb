@@ -293,8 +293,9 @@ Namespace OM_INTACCTS
 
 
                     Else
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
-                        strLclRet(0) = "-1"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                        strLclRet(0) = "0"
+                        objtxn.FuncRollbackTransaction(strUnqID)
 
 
                     End If
