@@ -245,4 +245,15 @@ Public Class OM_ARCPERREGTests
     Public Sub Modify_UnknownKeyAnswersStatus0()
         Assert.Equal("0", Save("MC", "MAKER", "9")(0))
     End Sub
+
+    <Fact>
+    Public Sub SaveNew_UnderATakenNumberAnswersE001AndQueuesNothing()
+        Save("NC", "MAKER")
+        Save("A", "CHECKER")
+        Dim arrRet() As String = Save("NC", "OTHER", "1", Value2)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+        Assert.Equal(Value1, StoredValue())
+    End Sub
 End Class
