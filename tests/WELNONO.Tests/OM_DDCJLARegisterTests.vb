@@ -21,4 +21,16 @@ Public Class OM_DDCJLARegisterTests
             "<TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
+    <Fact>
+    Public Sub SaveUnderATakenSerialAnswersStatus0WithE001AndQueuesNothing()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Tables("5"))
+        Save("A", "CHECKER", Tables("5"))
+        Dim arrRet() As String = Save("NC", "MAKER", Tables("5", "Other"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("Ravi Kumar", CStr(Stored("5").Rows(0)(NameCol)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
 End Class

@@ -279,8 +279,9 @@ Public Class OM_DDCJLARegister
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
                 Else
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 End If
             ElseIf strOPRTN = "MC" Then
                 strscreenxml = objTDll.FnDSToXML(dsRtn)
