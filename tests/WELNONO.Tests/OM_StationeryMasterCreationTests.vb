@@ -83,6 +83,17 @@ Public Class OM_StationeryMasterCreationTests
     End Sub
 
     <Fact>
+    Public Sub ApproveByTheMakerIsRefusedAndKeepsThePendingEntry()
+        TestDb.Fresh()
+        Save("NC", "U1", Item("C1"))
+        Dim arrRet() As String = Save("A", "U1", Item("C1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E014", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+        Assert.Equal("-1", Save("A", "U2", Item("C1"))(0))
+    End Sub
+
+    <Fact>
     Public Sub RejectClearsThePendingEntry()
         TestDb.Fresh()
         Save("NC", "U1", Item("C1"))

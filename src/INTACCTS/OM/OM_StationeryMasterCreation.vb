@@ -243,7 +243,7 @@ Namespace INTACCTS.OM
                     FnApprove()
                 End If
 
-                If StrLclRet(0) = 0 Then   '''Commit Transaction
+                If StrLclRet(0) = "-1" Then   '''Commit Transaction
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
                     objtxn.FuncRollbackTransaction(struniqueid)
@@ -273,8 +273,10 @@ Namespace INTACCTS.OM
             objuna.FnDeleteUnAuth(struniqueid, strMnuid, strKey, OprBrID)
             If StrRejRet(0) = "-1" Then
                 strMsgID = "P004"
+                StrLclRet(0) = "-1"
             Else
                 strMsgID = "E001"
+                StrLclRet(0) = "0"
             End If
             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "PROCESS", objthedll.FNReadResource(strMsgID, "en-US", "MSG"), "")
         End Function
@@ -293,8 +295,10 @@ Namespace INTACCTS.OM
                     objuna.FnDeleteUnAuth(struniqueid, strMnuid, strKey, OprBrID)
                     If StrApprRet(0) = "1" Then
                         strMsgID = "P003"
+                        StrLclRet(0) = "-1"
                     Else
                         strMsgID = "E014"
+                        StrLclRet(0) = "0"
                     End If
                 ElseIf StrApprRet(0) = "2" Then
                     strMsgID = "P003"
