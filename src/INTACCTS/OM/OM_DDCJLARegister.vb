@@ -362,6 +362,7 @@ Public Class OM_DDCJLARegister
                         objtxn.FuncCommitTransaction(strUnqID)
                     End If
                 Else
+                    StrRet(0) = "0"
                     ' Status codes map to messages: 2 to P014, 3 to P007, 4 to V040, 5 to P008.
                     If strAppRet(0) = "2" Then
                         sretmsgid = "P014"
@@ -374,7 +375,9 @@ Public Class OM_DDCJLARegister
                     End If
                 End If
 
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, sretmsgid, "Process", objSplCharStr.FNReadResource(sretmsgid, strlang, "MSG"), "")
+                If sretmsgid <> "" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, sretmsgid, "Process", objSplCharStr.FNReadResource(sretmsgid, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
 
