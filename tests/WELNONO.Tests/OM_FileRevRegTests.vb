@@ -32,4 +32,14 @@ Public Class OM_FileRevRegTests
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ApproveAnswersOnlyItsOwnMessageAndARefusalAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Tables("5"))
+        Assert.Equal("0", Save("A", "MAKER", Tables("5"))(0))
+        Dim arrRet() As String = Save("A", "CHECKER", Tables("5"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
 End Class

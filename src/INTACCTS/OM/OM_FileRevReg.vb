@@ -345,6 +345,7 @@ Public Class OM_FileRevReg
                     End If
 
                 Else
+                    StrRet(0) = "0"
                     ' Codes 2 to 5 each pick the message shown in place of the approval: 2 gives
                     ' P014, 3 gives P007, 4 gives V040 and 5 gives P008.
                     If strLclRet1(0) = "2" Then
@@ -358,7 +359,9 @@ Public Class OM_FileRevReg
                     End If
 
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppMode, "Process", objstrmanip.FNReadResource(strAppMode, strlang, "MSG"), "")
+                If strAppMode <> "" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAppMode, "Process", objstrmanip.FNReadResource(strAppMode, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             End If
