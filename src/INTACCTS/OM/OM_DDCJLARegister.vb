@@ -350,7 +350,7 @@ Public Class OM_DDCJLARegister
                 If strAppRet(0) = "1" Then
                     strLclRet = objDAL.ApproveDDCJL(strUnqID, strScrMnVal, strscreenxml)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -388,7 +388,7 @@ Public Class OM_DDCJLARegister
                 strLclRet = objDAL.FnRejectDDCJL(strUnqID, strScrMnVal, strscreenxml)
 
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
