@@ -42,4 +42,19 @@ Public Class OM_FileRevRegTests
         Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
     End Sub
 
+    <Fact>
+    Public Sub FailedApprovalOrRejectionAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "CHECKER", Tables("9"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Save("NC", "MAKER", Tables("5"))
+        Save("R", "CHECKER", Tables("5"))
+        Save("MC", "MAKER", Tables("5", "Ravi K. Nair"))
+        arrRet = Save("A", "CHECKER", Tables("5"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", CStr(Stored("5").Rows(0)("Approve")))
+    End Sub
+
 End Class

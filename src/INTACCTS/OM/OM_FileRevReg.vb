@@ -332,7 +332,7 @@ Public Class OM_FileRevReg
                     strLclRet = objDAL.ApproveFileReg(strUnqID, strScrMnVal, strData1)
 
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -374,7 +374,7 @@ Public Class OM_FileRevReg
                 strLclRet = objDAL.FnRejectFileReg(strUnqID, strScrMnVal, strData1)
 
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else
