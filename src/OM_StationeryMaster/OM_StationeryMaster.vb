@@ -248,16 +248,16 @@ Namespace OM_StationeryMaster
                             End If
                             Dim strAddFlag As String
                             strAddFlag = "Y"
-                            ' For the insert, a "-1" result leads to the success message P006.
-                            ' Both branches leave strLclRet(0) as "-1", so the caller tells the
-                            ' outcome apart only by the message.
+                            ' For the insert, a "-1" result leads to the success message P006;
+                            ' any other result answers status "0" with E001 and rolls back.
                             strLclRet = objDAL.FunINT_sInsStationery(strUnqID, strStatPrdId, strTblRCBXml)
                             If strLclRet(0) = "-1" Then
                                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                                 strLclRet(0) = "-1"
                             Else
                                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                                strLclRet(0) = "-1"
+                                strLclRet(0) = "0"
+                                objtxn.FuncRollbackTransaction(strUnqID)
                             End If
                         Else
 

@@ -46,6 +46,18 @@ Public Class OM_StationeryMasterTests
     End Sub
 
     <Fact>
+    Public Sub NewItemWithATakenProductAnswersStatus0WithE001AndQueuesNothing()
+        TestDb.Fresh()
+        Save("NC", "U1", Item("P1"))
+        Save("A", "U2", Item("P1"))
+        Dim arrRet() As String = Save("NC", "U1", Item("P1", "R1", "Other"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("Pen", CStr(TestDb.Query("SELECT ItemName FROM INT_tStationeryMst WHERE Product = 'P1'").Rows(0)(0)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewNumberIsTheNextProductValue()
         TestDb.Fresh()
         Dim arrRet() As String = Fetch("N", Item(""))
