@@ -362,6 +362,7 @@ Namespace OM_StationeryMaster
                         ElseIf strAppRetunauth(0) = "5" Then
                             strApvMsgId = "P008"
                         End If
+                        strLclRet(0) = "0"
                         ' strApvMsgId is Nothing when no code matched. In Visual Basic, Nothing
                         ' compares equal to "", so this check skips the message in that case.
                         If strApvMsgId <> "" Then
@@ -394,7 +395,7 @@ Namespace OM_StationeryMaster
                     Return StrRet
                 End If
                 ' NC, GC and A reach this point. Their status is whatever the last DAL or queue
-                ' call left in strLclRet(0).
+                ' call left in strLclRet(0), or "0" for an approval that was not let through.
                 strScrChangXML = objTDll.FnDSToXML(dsRtn)
                 strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return strLclRet

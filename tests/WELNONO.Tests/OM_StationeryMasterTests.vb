@@ -97,6 +97,15 @@ Public Class OM_StationeryMasterTests
     End Sub
 
     <Fact>
+    Public Sub ApproveByTheMakerAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "U1", Item("P1"))
+        Dim arrRet() As String = Save("A", "U1", Item("P1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ApproveWithNothingPendingSaysSo()
         TestDb.Fresh()
         Assert.Equal("P007", TestDb.MsgIds(Save("A", "U2", Item("P1"))(1)))
