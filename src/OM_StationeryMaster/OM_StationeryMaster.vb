@@ -341,7 +341,7 @@ Namespace OM_StationeryMaster
                         ' Unlike the insert and update calls above, a "-1" from ApproveStatMst
                         ' leads to the error path and a rollback.
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            strLclRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -380,7 +380,7 @@ Namespace OM_StationeryMaster
                     ' rolled back.
                     strLclRet = objDAL.FnRejectStatMst(strUnqID, strScrMnVal, strXmlRejds)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -395,7 +395,7 @@ Namespace OM_StationeryMaster
                     Return StrRet
                 End If
                 ' NC, GC and A reach this point. Their status is whatever the last DAL or queue
-                ' call left in strLclRet(0), or "0" for an approval that was not let through.
+                ' call left in strLclRet(0), or "0" for an approval refused or failed.
                 strScrChangXML = objTDll.FnDSToXML(dsRtn)
                 strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return strLclRet

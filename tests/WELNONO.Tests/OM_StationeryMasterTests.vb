@@ -121,6 +121,21 @@ Public Class OM_StationeryMasterTests
     End Sub
 
     <Fact>
+    Public Sub FailedApprovalOrRejectionAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Item("P9"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Save("NC", "U1", Item("P1"))
+        Save("R", "U2", Item("P1"))
+        Save("MC", "U1", Item("P1", "R1", "Pencil"))
+        arrRet = Save("A", "U2", Item("P1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", CStr(TestDb.Query("SELECT Approve FROM INT_tStationeryMst WHERE Product = 'P1'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub ViewOfAnUnknownItemIsRefused()
         TestDb.Fresh()
         Dim arrRet() As String = Fetch("V", Item("P404"))
