@@ -214,15 +214,12 @@ Public Class OM_TDS_VendorMaster
                     StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
 
                     ' "0" means no pending entry exists for this branch and vendor, so a new one
-                    ' is inserted. Otherwise the existing pending entry is overwritten.
+                    ' is inserted. Otherwise the existing pending entry is overwritten. The vendor
+                    ' itself changes only when the entry is approved.
                     If StrRet(0) = "0" Then
                         dsby = ds.Copy
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                        StrLclRet = objdal.FuncBRS_sUpdInstrType(struniqueid, strXml, allowoverride)
-                        If StrLclRet(0) = "0" Then
-                            EFlag = True
-                        End If
                         ' Under a parent menu, the parent's entry is queued first, using the
                         ' parent XML. This screen's entry is queued only if that parent insert
                         ' succeeded.

@@ -73,6 +73,18 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub ModifyUnderApprovalOfAnApprovedVendorWaitsForTheApproval()
+        TestDb.Fresh()
+        TestDb.RequireApproval("M1")
+        Save("NC", "U1", Vendor("V1"))
+        Save("A", "U2", Vendor("V1", "Acme", QueueId()))
+        Assert.Equal("P001", TestDb.MsgIds(Save("MC", "U1", Vendor("V1", "Initech"))(1)))
+        Assert.Equal("Acme", CStr(TestDb.Query("SELECT VendorName FROM INT_tTDSVendorMst").Rows(0)(0)))
+        Assert.Equal("P003", TestDb.MsgIds(Save("A", "U2", Vendor("V1", "Acme", QueueId()))(1)))
+        Assert.Equal("Initech", CStr(TestDb.Query("SELECT VendorName FROM INT_tTDSVendorMst").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub ApproveApprovesTheVendorAndClearsItsEntry()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1"))
