@@ -510,6 +510,9 @@ Public Class OM_TDS_VendorMaster
                     ' FuncSetXMLString to bind the columns.
                     dss.Tables(0).TableName = "SAM_tInstrType"
                     dss.DataSetName = "DETAIL"
+                    ' The status call answers nothing here, so the check below must not read the
+                    ' result an earlier call left in StrLclRet.
+                    StrLclRet(0) = "0"
                     ObjWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strScreen, strScrMnVal, ColnEntVar, strOperation, StrOprBrID, "N", "N")
                     Dim ds2 As New DataSet
                     If StrLclRet(0) = "-1" Then

@@ -149,6 +149,16 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub HistoryLoadAfterAQueuedCopyLoadOnTheSameScreenShowsTheVendor()
+        TestDb.Fresh()
+        Save("NC", "U1", Vendor("V1", "Queued"))
+        Dim objScreen As New Screen()
+        objScreen.FnFetchFrmDB(TestDb.Request("U", "U1", Vendor("V1", "", QueueId())))
+        Dim strHist As String = objScreen.FnFetchFrmDB(TestDb.Request("H", "U1", Vendor("V1", "", QueueId())))(1)
+        Assert.Equal("Queued", XElement.Parse(strHist).Descendants("SAM_tInstrType").First().Element("VendorName").Value)
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheVendor()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Hooli"))
