@@ -705,6 +705,9 @@ Public Class OM_MedicalAid
                 End If
                 FnAssignToDS(dsTmp, "CRTDBY", strUsrID)
                 FnAssignToDS(dsTmp, "CRTDDT", strLogDt)
+                objTxn.FuncBeginTransaction(strUnqID, FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
+                strTxnFlg = "Y"
+                strTemp1 = objDAL.FnChngAcctStatus_UPD(objXMLMsg.FuncSetXMLString(ColnEntVar, dsTmp, StrErrMsg), AllowOverride)
                 StrErrMsg = strTemp1(1)
                 If strOPRTN = "GC" And strTemp1(0) = "-1" Then
                     strTemp1 = objDrafts.FnDeleteDraft(strUnqID, strKeyID)
