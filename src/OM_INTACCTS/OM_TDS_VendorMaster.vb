@@ -108,6 +108,7 @@ Public Class OM_TDS_VendorMaster
     ''' </summary>
     Public Function FnSetToDB(ByVal strXml As String, ByVal allowoverride As String) As String()
         Try
+            EFlag = False
             'Populating XML from Entity collection for transaction tables start here
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
 

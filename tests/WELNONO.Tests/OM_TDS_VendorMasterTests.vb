@@ -61,6 +61,15 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub NewVendorAfterARefusedModifyOnTheSameScreenIsSaved()
+        TestDb.Fresh()
+        Dim objScreen As New Screen()
+        objScreen.FnSetToDB(TestDb.Request("MC", "U1", Vendor("V404")), "")
+        Assert.Equal("-1", objScreen.FnSetToDB(TestDb.Request("NC", "U1", Vendor("V1")), "")(0))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM INT_tTDSVendorMst WHERE VendorID = 'V1'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ModifyUnderApprovalUpdatesThePendingEntryWhichTheApprovalStores()
         TestDb.Fresh()
         TestDb.RequireApproval("M1")
