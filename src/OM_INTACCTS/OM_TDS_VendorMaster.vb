@@ -102,7 +102,7 @@ Public Class OM_TDS_VendorMaster
     End Function
 
     ''' <summary>
-    ''' Handles the save modes carried in evOprtnTag: NC, MC, NF, GF, R and A. Each branch commits
+    ''' Handles the save modes carried in evOprtnTag: NC, GC, MC, NF, GF, R and A. Each branch commits
     ''' only when no step reported "0". Any exception rolls back, and the connection is always
     ''' closed in Finally.
     ''' </summary>
@@ -141,9 +141,9 @@ Public Class OM_TDS_VendorMaster
             strconn = objBbkConfig.GetCnStr
             tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
             strXml = objTDll.FnDSToXML(ds)
-            ' In NC mode, a new vendor is checked for duplicates, queued for authorisation and
-            ' written to the master table.
-            If mode = "NC" Then
+            ' In NC mode, and in GC mode from a draft, a new vendor is checked for duplicates,
+            ' queued for authorisation and written to the master table.
+            If mode = "NC" Or mode = "GC" Then
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 objBL.ScrXmlCaption = _ScrXmlCaption
                 StrLclRet = objdal.FnChkAcctMst(struniqueid, StrOprBrID, strManOrLowPriority, strCrtdBy)

@@ -126,6 +126,16 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub DraftConfirmedAsNewSavesTheVendorAndDropsTheDraft()
+        TestDb.Fresh()
+        Save("NF", "U1", Vendor("V1", "Drafted"))
+        Dim strId As String = CStr(TestDb.Query("SELECT DRAFTID FROM FRW_tDraft").Rows(0)(0))
+        Assert.Equal("P006", TestDb.MsgIds(Save("GC", "U1", Vendor("V1", "Drafted", strId))(1)))
+        Assert.Equal("Drafted", CStr(TestDb.Query("SELECT VendorName FROM INT_tTDSVendorMst").Rows(0)(0)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tDraft").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub FetchForModifyLoadsThePendingEntry()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Pending"))
