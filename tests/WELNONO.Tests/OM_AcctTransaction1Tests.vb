@@ -38,6 +38,23 @@ Public Class OM_AcctTransaction1Tests
     End Sub
 
     <Fact>
+    Public Sub ShareApproval_WhoseShareEntryOrPostingFailsIsRefusedAndStaysQueued()
+        TestDb.RequireApproval("PSH")
+        TestDb.Execute("INSERT INTO SAM_tMnuOprtn (MnuID, BrID, OprID) VALUES ('PSH', '001', 'OP1')")
+        Call Screen().FnSetToDB(Req("NC").Replace(">" & Menu & "<", ">PSH<"), False)
+        TestDb.Execute("DELETE FROM INV_tShareEntry")
+        Dim arrRet() As String = Screen().FnSetToDB(Req("A", "CHECKER", 1).Replace(">" & Menu & "<", ">PSH<"), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("U", Status(1))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+        TestDb.Execute("UPDATE INT_tInstLdgr SET Status = 'R'")
+        arrRet = Screen().FnSetToDB(Req("A", "CHECKER", 1).Replace(">" & Menu & "<", ">PSH<"), False)
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("V017", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ShareSale_AboveTheHoldingIsRefusedAndAnApprovedOneLowersIt()
         SaleSetUp()
         TestDb.Execute("INSERT INTO INV_tShareEntry (EntryType, AcctID, InsGrpID, BusnDt, Units, Status) VALUES ('B', 'A1', 9, '2026-12-01', 120, 'A')")

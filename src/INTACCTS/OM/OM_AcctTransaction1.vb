@@ -1443,19 +1443,19 @@ Public Class OM_AcctTransaction1
                             End If
 
 
-                        End If
-                        StrApprMsg = objApprval.FnDeleteUnAuthTXN(strUniqueID, FnRtnXMLForApprvl())
-                    Else
-                        'No error occur but may be all information not posted
-                        If StrInstLdgrRet(0) = "0" And StrInstLdgrRet(1) = "0" Then
-                            StrApprMsg(0) = "0" 'Info Captured
-                            strMsgID = ""
-                        ElseIf StrInstLdgrRet(0) = "0" Then  'Error occure need to rollback
+                        Else
+                            'No error occur but may be all information not posted
+                            If StrInstLdgrRet(0) = "0" And StrInstLdgrRet(1) = "0" Then
+                                StrApprMsg(0) = "0" 'Info Captured
+                                strMsgID = ""
+                            ElseIf StrInstLdgrRet(0) = "0" Then  'Error occure need to rollback
 
-                            strerrmsg = StrInstLdgrRet(1)
-                            StrApprMsg(0) = StrInstLdgrRet(0)
-                        End If
+                                strerrmsg = StrInstLdgrRet(1)
+                                StrApprMsg(0) = StrInstLdgrRet(0)
+                            End If
 
+                        End If
+                        If StrApprMsg(0) = "-1" Then StrApprMsg = objApprval.FnDeleteUnAuthTXN(strUniqueID, FnRtnXMLForApprvl())
                     End If
                     If StrApprMsg(0) <> "0" Then
                         strMsgs = ""
