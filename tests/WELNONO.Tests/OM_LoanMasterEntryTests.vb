@@ -81,6 +81,16 @@ Public Class OM_LoanMasterEntryTests
     End Sub
 
     <Fact>
+    Public Sub SaveKeepsANameWithAmpersandAndBracketsAsTyped()
+        TestDb.Fresh()
+        Assert.Equal("-1", Save("NC", "MAKER", Loan("L1", "A &amp; B &lt;Ltd&gt;"))(0))
+        Assert.Equal("A & B <Ltd>", CStr(Stored("L1").Rows(0)("Name")))
+        Dim strId As String = TestDb.Query("SELECT UNAUTHID FROM FRW_tUnAuth").Rows(0)(0).ToString()
+        Dim arrRet() As String = Fetch("U", Loan("L1", "").Replace("<HDU_PK_ID></HDU_PK_ID>", "<HDU_PK_ID>" & strId & "</HDU_PK_ID>"))
+        Assert.Equal("A & B <Ltd>", TestDb.Field(arrRet(1), "Name"))
+    End Sub
+
+    <Fact>
     Public Sub SaveOfATakenLoanIdIsAnsweredV064()
         TestDb.Fresh()
         Save("NC", "MAKER", Loan("L1"))

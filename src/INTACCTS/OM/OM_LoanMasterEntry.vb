@@ -300,10 +300,6 @@ Public Class OM_LoanMasterEntry
 
                     Dim strXml1 As String
                     strXml1 = objTDll.FnDSToXML(dsRtn)
-                    ' FnDSToXML escapes nested markup. Turning &lt; and &gt; back into brackets
-                    ' passes the embedded XML on as elements rather than as escaped text.
-                    strXml1 = Replace(strXml1, "&lt;", "<")
-                    strXml1 = Replace(strXml1, "&gt;", ">")
                     If _ParentMnuId <> "" Then
                         ' A pending record is inserted under the parent menu only when the fetch
                         ' for the same key returns "0". Any other result leaves the store as it
