@@ -159,6 +159,18 @@ Public Class OM_LoanMasterEntryTests
     End Sub
 
     <Fact>
+    Public Sub RefusedOrFailedApprovalAndRejectionAnswerStatus0()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Loan("L1"))
+        Assert.Equal("0", Save("A", "MAKER", Loan("L1"))(0))
+        TestDb.Execute("DELETE FROM HO_tLoanMstEnt")
+        Dim arrRet() As String = Save("A", "CHECKER", Loan("L1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("0", Save("R", "CHECKER", Loan("L1"))(0))
+    End Sub
+
+    <Fact>
     Public Sub RejectMarksTheLoanAndItsQueuedEntryRejected()
         TestDb.Fresh()
         Save("NC", "MAKER", Loan("L1"))

@@ -358,7 +358,7 @@ Public Class OM_LoanMasterEntry
                         ' In this branch a "-1" from FnApproveStaffloan is answered with E001 and
                         ' a rollback. Any other value commits with P003.
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            StrRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -374,7 +374,10 @@ Public Class OM_LoanMasterEntry
                         straprrec = "V040"
                     End If
 
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, straprrec, "Process", objTDll.FNReadResource(straprrec, strlang, "MSG"), "")
+                    If straprrec <> "" Then
+                        StrRet(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, straprrec, "Process", objTDll.FNReadResource(straprrec, strlang, "MSG"), "")
+                    End If
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRet
 
@@ -393,7 +396,7 @@ Public Class OM_LoanMasterEntry
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
