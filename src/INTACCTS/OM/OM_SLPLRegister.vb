@@ -285,16 +285,16 @@ Public Class OM_SLPLRegister
                 End If
                 strtem = "Y"
                 strLclRet = objDAL.FuncCrd_sINTSLPLRegister(dsRtn.GetXml, strUnqID, strsno)
-                ' Both outcomes leave status "-1"; only the appended message differs, P006 or
-                ' E001. The comparison here is between strings, not numbers.
-                If strLclRet(0) >= "-1" Then
+                ' "-1" is answered with P006. Anything else rolls back and answers "0" with E001.
+                If strLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", _
                            objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                            objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 End If
 
             End If
@@ -358,7 +358,7 @@ Public Class OM_SLPLRegister
                 If strReturn(0) = "1" Then
                     strLclRet = objDAL.ApproveSLPL(strUnqID, strScrMnVal, strApprvXml)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        StrRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                         objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
@@ -377,7 +377,10 @@ Public Class OM_SLPLRegister
                 ElseIf strReturn(0) = "5" Then
                     strmsg = "P008"
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strmsg, "Process", stu.FNReadResource(strmsg, strlang, "MSG"), "")
+                If strReturn(0) <> "1" Then StrRet(0) = "0"
+                If strmsg <> "" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strmsg, "Process", stu.FNReadResource(strmsg, strlang, "MSG"), "")
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
 
@@ -387,7 +390,7 @@ Public Class OM_SLPLRegister
                 ' does not return "-1".
                 strLclRet = objDAL.FnRejectSLPL(strUnqID, strScrMnVal, strapby)
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", _
                     objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
@@ -405,11 +408,12 @@ Public Class OM_SLPLRegister
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to "-1" at the start of FnSetToDB and no path here changes it.
-            ' This block therefore always takes the commit branch, on every exit, including when
-            ' an exception is rethrown. It then closes the connection keyed by strUnqID.
+            ' StrCommitFld is set to "-1" at the start of FnSetToDB and to "0" only by an exception.
+            ' This block therefore takes the commit branch on every exit but a rethrown exception,
+            ' which rolls back. It then closes the connection keyed by strUnqID.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
