@@ -300,15 +300,15 @@ Public Class OM_LoanOfSecurity
                 End If
                 strCommit = "Y"
                 ' For FuncHO_sMasterCreation a "-1" in element 0 is success and appends P006; any
-                ' other value appends E001. Both paths leave "-1" in element 0, so the caller
-                ' learns the outcome only from the message code.
+                ' other value rolls back and appends E001 with "0" in element 0.
                 strLclRet = objdal.FuncHO_sMasterCreation(strUnqID, strCrtdBy, dsRtn.GetXml(), strerrmsg, _ScrXmlSchema)
                 If strLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                    strLclRet(0) = "-1"
+                    strLclRet(0) = "0"
+                    objtxn.FuncRollbackTransaction(strUnqID)
                 End If
 
             ElseIf strOPRTN = "MC" Then
@@ -377,14 +377,14 @@ Public Class OM_LoanOfSecurity
                 Dim TTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
                 ' FnApprove returns "1" to proceed; "2", "3", "4" and "5" map to P014, P007, V040
-                ' and P008. Only "5" appends its message here.
+                ' and P008, appended with "0" in element 0.
                 strResult = appobj.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, StrTdy)
                 If strResult(0) = "1" Then
                     ' Here the convention is reversed. A "-1" from ApproveLoanSec rolls back with
                     ' E001; any other value deletes the unauthorised entry and commits with P003.
                     strLclRet = objdal.ApproveLoanSec(strUnqID, strScrMnVal, StrXmlNewCode)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else
@@ -403,6 +403,9 @@ Public Class OM_LoanOfSecurity
                     strError = "V040"
                 ElseIf strResult(0) = "5" Then
                     strError = "P008"
+                End If
+                If strError <> "" Then
+                    strLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strError, "Process", TTDll.FNReadResource(strError, strlang, "MSG"), "")
                 End If
 
