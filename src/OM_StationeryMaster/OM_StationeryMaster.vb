@@ -401,7 +401,7 @@ Namespace OM_StationeryMaster
                 Return strLclRet
 
             Catch ex As Exception
-
+                StrCommitFld = "0"
                 Throw
             Finally
                 If StrCommitFld = "-1" Then

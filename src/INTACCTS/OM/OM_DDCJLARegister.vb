@@ -408,10 +408,11 @@ Public Class OM_DDCJLARegister
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs on every exit, early returns and rethrown exceptions included, and is the
-            ' only place this method closes the connection.
+            ' only place this method closes the connection. An exception rolls back.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

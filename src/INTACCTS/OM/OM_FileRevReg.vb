@@ -394,10 +394,11 @@ Public Class OM_FileRevReg
             Return strLclRet
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
             ' This runs on every exit path, including the Returns above and a rethrown exception,
-            ' so the connection keyed by strUnqID is always closed.
+            ' so the connection keyed by strUnqID is always closed. An exception rolls back.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
