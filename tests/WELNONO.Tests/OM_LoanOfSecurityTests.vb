@@ -13,7 +13,6 @@ Public Class OM_LoanOfSecurityTests
     Protected Overrides ReadOnly Property AmountCol As String = "LoanAmount"
     Protected Overrides ReadOnly Property Amount As String = "200000"
     Protected Overrides ReadOnly Property BranchCol As String = "LienBrID"
-    Protected Overrides ReadOnly Property OwnApprovalMsgs As String = ""
     Protected Overrides ReadOnly Property HasCustomerEvent As Boolean = False
 
     Protected Overrides Function Tables(ByVal strSlNo As String, Optional ByVal strName As String = "Ravi Kumar") As String

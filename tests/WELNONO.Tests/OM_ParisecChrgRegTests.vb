@@ -20,16 +20,4 @@ Public Class OM_ParisecChrgRegTests
             "<AmtSanc>450000</AmtSanc><OprBrID></OprBrID><ConstypeHdn></ConstypeHdn></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF>"
     End Function
 
-    <Fact>
-    Public Sub SaveUnderATakenSerialAnswers0AndQueuesNothing()
-        TestDb.Fresh()
-        Save("NC", "MAKER", Tables("5"))
-        Save("A", "CHECKER", Tables("5"))
-        Dim arrRet() As String = Save("NC", "OTHER", Tables("5", "Sita Devi"))
-        Assert.Equal("0", arrRet(0))
-        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
-        Assert.Equal("Ravi Kumar", CStr(Stored("5").Rows(0)(NameCol)))
-    End Sub
-
 End Class

@@ -12,8 +12,6 @@ Public MustInherit Class RegisterScreenTests
     Protected MustOverride ReadOnly Property AmountCol As String
     Protected MustOverride ReadOnly Property Amount As String
     Protected MustOverride ReadOnly Property BranchCol As String
-    ''' <summary>The messages a maker's approval of their own entry is answered with.</summary>
-    Protected Overridable ReadOnly Property OwnApprovalMsgs As String = "P014"
     ''' <summary>Whether a change of the customer type lays out the member controls.</summary>
     Protected Overridable ReadOnly Property HasCustomerEvent As Boolean = True
 
@@ -125,6 +123,43 @@ Public MustInherit Class RegisterScreenTests
     End Sub
 
     <Fact>
+    Public Sub SaveUnderATakenSerialAnswersStatus0WithE001AndQueuesNothing()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Tables("5"))
+        Save("A", "CHECKER", Tables("5"))
+        Dim arrRet() As String = Save("NC", "MAKER", Tables("5", "Other"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("Ravi Kumar", CStr(Stored("5").Rows(0)(NameCol)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ApproveAnswersOnlyItsOwnMessageAndARefusalAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "MAKER", Tables("5"))
+        Assert.Equal("0", Save("A", "MAKER", Tables("5"))(0))
+        Dim arrRet() As String = Save("A", "CHECKER", Tables("5"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
+    Public Sub FailedApprovalOrRejectionAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "CHECKER", Tables("9"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Save("NC", "MAKER", Tables("5"))
+        Save("R", "CHECKER", Tables("5"))
+        Save("MC", "MAKER", Tables("5", "Ravi K. Nair"))
+        arrRet = Save("A", "CHECKER", Tables("5"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", CStr(Stored("5").Rows(0)("Approve")))
+    End Sub
+
+    <Fact>
     Public Sub ApproveByAnotherUserMarksTheEntryApproved()
         TestDb.Fresh()
         Save("NC", "MAKER", Tables("5"))
@@ -138,7 +173,7 @@ Public MustInherit Class RegisterScreenTests
     Public Sub MakerMayNotApproveOwnEntry()
         TestDb.Fresh()
         Save("NC", "MAKER", Tables("5"))
-        Assert.Equal(OwnApprovalMsgs, TestDb.MsgIds(Save("A", "MAKER", Tables("5"))(1)))
+        Assert.Equal("P014", TestDb.MsgIds(Save("A", "MAKER", Tables("5"))(1)))
         Assert.Equal("N", CStr(Stored("5").Rows(0)("Approve")))
     End Sub
 
