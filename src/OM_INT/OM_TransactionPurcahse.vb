@@ -169,7 +169,8 @@ Public Class OM_TransactionPurcahse
 
                         If strLclRet(0) = "-1" Then
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
-                            strLclRet(0) = "-1"
+                            strLclRet(0) = "0"
+                            objtxn.FuncRollbackTransaction(strUnqID)
                         Else
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                             strLclRet(0) = "-1"

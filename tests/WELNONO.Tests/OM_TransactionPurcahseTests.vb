@@ -43,6 +43,17 @@ Public Class OM_TransactionPurcahseTests
     End Sub
 
     <Fact>
+    Public Sub NewInvoiceWithTheNumberOfAnApprovedOneIsRefusedAndNotQueued()
+        TestDb.Fresh()
+        Save("NC", "U1", Invoice("I1", "10"))
+        Save("A", "U2", Invoice("I1"))
+        Dim arrRet() As String = Save("NC", "U1", Invoice("I1", "20"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub PurchasePastTheMaximumStockIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Invoice("I1", "70"))
