@@ -298,6 +298,7 @@ Public Class OM_TransactionPurcahse
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
 
         Finally
