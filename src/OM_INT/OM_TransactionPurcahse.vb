@@ -280,7 +280,7 @@ Public Class OM_TransactionPurcahse
                 strLclRet = objDAL.FnRejectStattrans(strUnqID, strScrMnVal, vstrTxn)
                 '''for rejection
                 If strLclRet(0) = "-1" Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 Else

@@ -117,6 +117,14 @@ Public Class OM_TransactionPurcahseTests
     End Sub
 
     <Fact>
+    Public Sub RejectOfAnUnknownInvoiceAnswersStatus0()
+        TestDb.Fresh()
+        Dim arrRet() As String = Save("R", "U2", Invoice("I404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheInvoiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Invoice("I1"))
