@@ -272,6 +272,9 @@ Public Class OM_TransactionPurcahse
                     strAuthMsg = "V040"
                 ElseIf StrApprove(0) = "5" Then
                     strAuthMsg = "P008"
+                End If
+                If strAuthMsg <> "" Then
+                    strLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strAuthMsg, "Process", objstrmanip.FNReadResource(strAuthMsg, strlang, "MSG"), "")
                 End If
             ElseIf strOPRTN = "R" Then

@@ -117,6 +117,18 @@ Public Class OM_TransactionPurcahseTests
     End Sub
 
     <Fact>
+    Public Sub ApproveByTheMakerOrWithNothingPendingAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "U1", Invoice("I1"))
+        Dim arrRet() As String = Save("A", "U1", Invoice("I1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+        arrRet = Save("A", "U2", Invoice("I404"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P007", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub RejectOfAnUnknownInvoiceAnswersStatus0()
         TestDb.Fresh()
         Dim arrRet() As String = Save("R", "U2", Invoice("I404"))
