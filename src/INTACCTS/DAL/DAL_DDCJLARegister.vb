@@ -7,7 +7,7 @@ Namespace INTACCTS.DAL
             MyBase.New("INT_tDDCJLARegister", "SlNo")
         End Sub
 
-        ''' <summary>Stores a new entry: "-1".</summary>
+        ''' <summary>Stores a new entry: "-1", or "0" when the serial is taken.</summary>
         Public Function FuncCrd_sDDCJLARegister(ByVal strXml As String, ByVal strUnqID As String, ByVal strSlNo As String) As String()
             Return FnInsert(strUnqID, strXml, "DDCJLASLNo")
         End Function
