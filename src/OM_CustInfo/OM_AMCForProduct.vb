@@ -271,6 +271,7 @@ Public Class OM_AMCForProduct
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
             ElseIf strOPRTN = "MC" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
 
 
                 strEntTypeXML = objTDll.FnDSToXML(dsRtn)
@@ -318,6 +319,7 @@ Public Class OM_AMCForProduct
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
             ElseIf strOPRTN = "A" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 Dim strAuthorize As String
                 strAuthorize = objTDll.FnDSToXML(dsRtn)
                 objUnAuthApp = New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
@@ -349,6 +351,7 @@ Public Class OM_AMCForProduct
                 End If
 
             ElseIf strOPRTN = "R" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 Dim strReject As String
                 strReject = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objdal.FnRejectAMCPrd(strUnqID, strScrMnVal, strReject)

@@ -205,7 +205,7 @@ Public Class OM_AMCForProductService
             strchkLstItems = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
 
-            ' "NC" and "GC" both create. In this method only this branch begins a transaction, at
+            ' "NC" and "GC" both create. Each branch that writes begins a transaction, at
             ' read-uncommitted level.
             If strOPRTN = "NC" Or strOPRTN = "GC" Then
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.TnxLvl_ReadUnCommitted)
@@ -235,6 +235,7 @@ Public Class OM_AMCForProductService
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
             ElseIf strOPRTN = "MC" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.TnxLvl_ReadUnCommitted)
                 strScrChangOp = objTDll.FnDSToXML(dsRtn)
                 strScrChangUnathorz = objTDll.FnDSToXML(dsRtn)
                 ' The screen snapshot goes to the pending store under the parent menu only when
@@ -285,6 +286,7 @@ Public Class OM_AMCForProductService
                 Return StrRet
 
             ElseIf strOPRTN = "A" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.TnxLvl_ReadUnCommitted)
                 strScrChangAuthor = objTDll.FnDSToXML(dsRtn)
 
 
@@ -326,6 +328,7 @@ Public Class OM_AMCForProductService
 
 
             If strOPRTN = "R" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.TnxLvl_ReadUnCommitted)
 
                 strScrChangAuthor = objTDll.FnDSToXML(dsRtn)
 

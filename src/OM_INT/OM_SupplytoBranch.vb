@@ -293,7 +293,7 @@ Public Class OM_SupplytoBranch
 
             If strOPRTN = "NC" Or strOPRTN = "GC" Then
 
-                ' Read-uncommitted transaction; only the NC and GC path begins one in this method.
+                ' Read-uncommitted transaction; the MC, A and R paths begin one the same way.
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ttReadUnCom)
 
                 Dim strValue(2) As String
@@ -358,6 +358,7 @@ Public Class OM_SupplytoBranch
 
                 End If
             ElseIf strOPRTN = "MC" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ttReadUnCom)
 
 
                 Dim strXMLtoDB As String
@@ -431,6 +432,7 @@ Public Class OM_SupplytoBranch
                 Return StrRet
 
             ElseIf strOPRTN = "A" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ttReadUnCom)
 
                 Dim strApproveXMl As String
                 strApproveXMl = objTDll.FnDSToXML(dsRtn)
@@ -483,6 +485,7 @@ Public Class OM_SupplytoBranch
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strApperrid, "Process", ObjtTheMdllApp.FNReadResource(strApperrid, strlang, "MSG"), "")
                 End If
             ElseIf strOPRTN = "R" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ttReadUnCom)
 
 
                 Dim strRejectXMl As String
