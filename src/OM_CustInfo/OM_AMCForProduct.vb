@@ -330,7 +330,7 @@ Public Class OM_AMCForProduct
                 If StrAuth(0) = "1" Then
                     strLclRet = objdal.ApproveAMCProduct(strUnqID, strProductCode, strAMCStartDate, strAMCEndDate)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -303,7 +303,7 @@ Public Class OM_AMCForProductService
                         ' pending records are removed before the commit.
                         strLclRet = objdal.ApprovePrdService(strUnqID, strScrMnVal, strScrChangAuthor)
                         If strLclRet(0) = "-1" Then
-                            StrRet(0) = "-1"
+                            strLclRet(0) = "0"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         Else
@@ -350,7 +350,7 @@ Public Class OM_AMCForProductService
                 Return StrRet
             End If
             ' Create, approve and any other operation tag end here. strLclRet holds what the last
-            ' call that filled it returned, with slot 1 replaced by the response XML.
+            ' call that filled it returned ("0" for a failed approval), with slot 1 replaced by the response XML.
             strScrChangXML = objTDll.FnDSToXML(dsRtn)
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet

@@ -453,7 +453,7 @@ Public Class OM_SupplytoBranch
                     ' not return "-1". On "-1" the transaction is rolled back and E001 appended.
                     strLclRet = objDAL.ApproveSupply(strUnqID, strScrMnVal, strApproveXMl)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -112,6 +112,18 @@ Public Class OM_AMCForProductServiceTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalOfARejectedServiceAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Save("NC", "U1", Service("PR1"))
+        Save("R", "U2", Service("PR1"))
+        Save("MC", "U1", Service("PR1", "Pump"))
+        Dim arrRet() As String = Save("A", "U2", Service("PR1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", Approve("PR1"))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheServiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Service("PR1", "Belt"))

@@ -117,6 +117,18 @@ Public Class OM_AMCForProductTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalOfARejectedContractAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Save("NC", "U1", Contract("PR1"))
+        Save("R", "U2", Contract("PR1"))
+        Save("MC", "U1", Contract("PR1", "1500"))
+        Dim arrRet() As String = Save("A", "U2", Contract("PR1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", Approve("PR1"))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheContractAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Contract("PR1", "777"))

@@ -128,6 +128,18 @@ Public Class OM_SupplytoBranchTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalOfARejectedSupplyAnswersStatus0WithE001()
+        TestDb.Fresh()
+        Save("NC", "U1", Supply("T1"))
+        Save("R", "U2", Supply("T1"))
+        Save("MC", "U1", Supply("T1", "R1", "IND2"))
+        Dim arrRet() As String = Save("A", "U2", Supply("T1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", Approve("T1"))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheSupplyAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supply("T1", "R1", "IND5"))
