@@ -341,14 +341,18 @@ Public Class OM_AMCForProduct
                     End If
                 ElseIf StrAuth(0) = "2" Then
                     Dim strMsgString As String = "P014"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgString, "Process", objstrmanip.FNReadResource(strMsgString, strlang, "MSG"), "")
                 ElseIf StrAuth(0) = "3" Then
                     Dim strMsgString As String = "P007"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgString, "Process", objstrmanip.FNReadResource(strMsgString, strlang, "MSG"), "")
                 ElseIf StrAuth(0) = "4" Then
                     Dim strMsgString As String = "V040"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgString, "Process", objstrmanip.FNReadResource(strMsgString, strlang, "MSG"), "")
                 ElseIf StrAuth(0) = "5" Then
                     Dim strMsgString As String = "P008"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgString, "Process", objstrmanip.FNReadResource(strMsgString, strlang, "MSG"), "")
                 End If
+                If StrAuth(0) <> "1" Then strLclRet(0) = "0"
 
             ElseIf strOPRTN = "R" Then
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)

@@ -294,8 +294,7 @@ Public Class OM_AMCForProductService
                 Dim dsRet As New DataSet
                 Dim Objtranxml As New WELNONOFRW.FRW.TTDeveloper.StrManip
                 ' FnApprove's status decides everything below, and only "1" writes to the
-                ' database. "2" to "5" only choose a message code, and only "5" appends its
-                ' message to the response.
+                ' database. "2" to "5" append their message and answer status "0".
                 Dim AuthorStatus() As String = objAuth.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, strBusDate)
                 Select Case AuthorStatus(0)
                     Case "1"
@@ -314,14 +313,18 @@ Public Class OM_AMCForProductService
                         End If
                     Case "2"
                         strWhr = "P014"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "3"
                         strWhr = "P007"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "4"
                         strWhr = "V040"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "5"
                         strWhr = "P008"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                 End Select
+                If AuthorStatus(0) <> "1" Then strLclRet(0) = "0"
 
 
             End If
@@ -350,7 +353,7 @@ Public Class OM_AMCForProductService
                 Return StrRet
             End If
             ' Create, approve and any other operation tag end here. strLclRet holds what the last
-            ' call that filled it returned ("0" for a failed approval), with slot 1 replaced by the response XML.
+            ' call that filled it returned ("0" for a refused or failed approval), with slot 1 replaced by the response XML.
             strScrChangXML = objTDll.FnDSToXML(dsRtn)
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet

@@ -445,7 +445,7 @@ Public Class OM_SupplytoBranch
                 Dim strAprRetval() As String
 
                 ' Approval is checked against StrMnuId, not the parent menu. Only result "1"
-                ' writes the approval, and "5" appends P008.
+                ' writes the approval; any other appends its message and answers status "0".
                 strAprRetval = ObjUnAuth1.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strCrtdBy, strDOI)
 
                 If strAprRetval(0) = "1" Then
@@ -467,16 +467,19 @@ Public Class OM_SupplytoBranch
                     Dim strApperrid As String
 
                     strApperrid = "P014"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strApperrid, "Process", ObjtTheMdllApp.FNReadResource(strApperrid, strlang, "MSG"), "")
                 ElseIf strAprRetval(0) = "3" Then
 
                     Dim strApperrid As String
                     strApperrid = "P007"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strApperrid, "Process", ObjtTheMdllApp.FNReadResource(strApperrid, strlang, "MSG"), "")
 
                 ElseIf strAprRetval(0) = "4" Then
 
 
                     Dim strApperrid As String
                     strApperrid = "V040"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strApperrid, "Process", ObjtTheMdllApp.FNReadResource(strApperrid, strlang, "MSG"), "")
 
                 ElseIf strAprRetval(0) = "5" Then
 
@@ -484,6 +487,7 @@ Public Class OM_SupplytoBranch
                     strApperrid = "P008"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strApperrid, "Process", ObjtTheMdllApp.FNReadResource(strApperrid, strlang, "MSG"), "")
                 End If
+                If strAprRetval(0) <> "1" Then strLclRet(0) = "0"
             ElseIf strOPRTN = "R" Then
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ttReadUnCom)
 

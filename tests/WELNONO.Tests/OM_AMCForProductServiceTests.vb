@@ -124,6 +124,15 @@ Public Class OM_AMCForProductServiceTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalByTheMakerAnswersStatus0WithP014()
+        TestDb.Fresh()
+        Save("NC", "U1", Service("PR1"))
+        Dim arrRet() As String = Save("A", "U1", Service("PR1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheServiceAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Service("PR1", "Belt"))

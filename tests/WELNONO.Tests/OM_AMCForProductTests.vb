@@ -129,6 +129,15 @@ Public Class OM_AMCForProductTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalByTheMakerAnswersStatus0WithP014()
+        TestDb.Fresh()
+        Save("NC", "U1", Contract("PR1"))
+        Dim arrRet() As String = Save("A", "U1", Contract("PR1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheContractAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Contract("PR1", "777"))

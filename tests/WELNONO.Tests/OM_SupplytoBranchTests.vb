@@ -140,6 +140,15 @@ Public Class OM_SupplytoBranchTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalByTheMakerAnswersStatus0WithP014()
+        TestDb.Fresh()
+        Save("NC", "U1", Supply("T1"))
+        Dim arrRet() As String = Save("A", "U1", Supply("T1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ViewShowsTheSupplyAndUnknownIsRefused()
         TestDb.Fresh()
         Save("NC", "U1", Supply("T1", "R1", "IND5"))
