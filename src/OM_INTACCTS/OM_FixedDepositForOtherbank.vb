@@ -376,17 +376,19 @@ Public Class OM_FixedDepositForOtherbank
                         Dim strDelRet() As String = New String(3) {}
                         ' Queue records are removed only after the record approval reports "-1".
                         ' Both calls must report "-1" for P003; otherwise E001 is sent with status
-                        ' "0".
+                        ' "0" and the approval is rolled back.
                         strDelRet = objuna.FnDelUnAuthRecs(strUnqID, StrMnuId, strScrMnVal, strlang)
                         If strDelRet(0) = "-1" Then
                             StrCommitFld = "-1"
                             strMsgCode = "P003"
                         Else
                             StrRet(0) = "0"
+                            StrCommitFld = "0"
                             strMsgCode = "E001"
                         End If
                     Else
                         StrRet(0) = "0"
+                        StrCommitFld = "0"
                         strMsgCode = "E001"
                     End If
                 ElseIf strApprRet(0) = "2" Then
@@ -436,9 +438,9 @@ Public Class OM_FixedDepositForOtherbank
             Throw
         Finally
             ' The outcome is decided here from StrCommitFld alone. It is set to "-1" on entry and
-            ' only the reject branch and an exception set "0", so every other path commits.
-            ' Branches above that already called commit or rollback still pass through here
-            ' before the connection is closed.
+            ' only a failed approval or rejection and an exception set "0", so every other path
+            ' commits. Branches above that already called commit or rollback still pass through
+            ' here before the connection is closed.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else

@@ -64,6 +64,17 @@ Public Class OM_FixedDepositForOtherbankTests
     End Sub
 
     <Fact>
+    Public Sub Approve_ThatFails_LeavesTheChangeQueued()
+        TestDb.Fresh()
+        Saved("FD1")
+        Call New OM_FixedDepositForOtherbank().FnSetToDB(Req("R", "U2", "FD1"), "False")
+        Call New OM_FixedDepositForOtherbank().FnSetToDB(Req("MC", "U1", "FD1", "NameOfBank=Canara Bank", "Roi=7.50"), "False")
+        Dim arrRet() As String = New OM_FixedDepositForOtherbank().FnSetToDB(Req("A", "U2", "FD1"), "False")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE SCRMNVAL = 'FD1' AND STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Reject_MarksTheDepositRejected()
         TestDb.Fresh()
         Saved("FD1")
