@@ -345,15 +345,15 @@ Public Class OM_FixedDepositForOtherbank
                 ' This call is given dsRtn.GetXml, not the FnDSToXML string that was queued for
                 ' approval.
                 strLclRet = objDAL.FuncINT_sModFixedDepOtrBanks(dsRtn.GetXml, strUnqID, strAcctNo, strCrtdBy)
-                ' Both outcomes come with message P001. A "-1" from the DAL commits here and
-                ' returns "-1"; anything else rolls back and returns "0".
+                ' A "-1" from the DAL commits here and returns "-1" with message P001; anything
+                ' else rolls back and returns "0" with E001.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
                     StrRet(0) = "0"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)

@@ -46,6 +46,13 @@ Public Class OM_FixedDepositForOtherbankTests
     End Sub
 
     <Fact>
+    Public Sub Modify_OfAnUnknownDeposit_IsRefusedWithE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = New OM_FixedDepositForOtherbank().FnSetToDB(Req("MC", "U1", "FD9", "NameOfBank=Canara Bank"), "False")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Approve_ByAnotherUser_ApprovesAndClearsTheQueue()
         TestDb.Fresh()
         Saved("FD1")
