@@ -255,7 +255,7 @@ Public Class OM_TransactionPurcahse
                 If StrApprove(0) = "1" Then
                     strLclRet = objDAL.ApproveStatTrans(strUnqID, strScrMnVal, validdata)
                     If strLclRet(0) = "-1" Then
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -117,6 +117,16 @@ Public Class OM_TransactionPurcahseTests
     End Sub
 
     <Fact>
+    Public Sub ApproveOfARejectedInvoiceChangedSinceAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "U1", Invoice("I1"))
+        Save("R", "U2", Invoice("I1"))
+        Save("MC", "U1", Invoice("I1", "20"))
+        Dim arrRet() As String = Save("A", "U2", Invoice("I1"))
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub ApproveByTheMakerOrWithNothingPendingAnswersStatus0()
         TestDb.Fresh()
         Save("NC", "U1", Invoice("I1"))
