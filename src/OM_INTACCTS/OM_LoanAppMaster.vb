@@ -375,18 +375,17 @@ Partial Public Class OM_LoanAppMaster
 
                 strmasterData = objTDll.FnDSToXML(dsRtn)
                 strLclRet = objDAL.FunCRT_sLoanAPPMaster(strmasterData, strUnqID) '' To insert master and history data
-                ' This overwrites the master insert's result, so only the unauthorised insert
-                ' decides commit or rollback.
-                strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrnID, strScrMnVal, stroprbrID, "", strCrtdBy, strCrtdDt, strXml)
+                ' The entry is queued only once the master insert is done ("-1"), so a failure
+                ' of either insert decides the rollback below.
+                If strLclRet(0) = "-1" Then strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrnID, strScrMnVal, stroprbrID, "", strCrtdBy, strCrtdDt, strXml)
                 If strLclRet(0) = "-1" Then
-                    ' Element 0 is "-1" with P006 on success and "0" with the P020 text on
-                    ' failure.
+                    ' Element 0 is "-1" with P006 on success and "0" with E001 on failure.
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
                     StrRet(0) = "0"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"), "")  '''Append Error Message
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")  '''Append Error Message
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
