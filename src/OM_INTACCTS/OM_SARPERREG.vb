@@ -182,16 +182,16 @@ Partial Public Class OM_SARPERREG
                     ' lets the insert go ahead.
                     If objDAL.FnChkProductID_VAL(strUnqID, strProd) <> "" Then
                         strLclRet = objDAL.FunCRT_sInsSARFPERREG(StrXMLDet, strUnqID)
-                        ' This result replaces the insert result in strLclRet, so only the
-                        ' FnInsertUnAuth status decides commit or rollback.
-                        strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrID, StrSldId, strBrWs, "", strCrtdBy, strlogdate, strXMLStr)
+                        ' The record is queued only once its insert is done ("-1"), so a failure
+                        ' of either decides the rollback (status "0", E001) below.
+                        If strLclRet(0) = "-1" Then strLclRet = objuna.FnInsertUnAuth(strUnqID, strScrID, StrSldId, strBrWs, "", strCrtdBy, strlogdate, strXMLStr)
                         If strLclRet(0) = "-1" Then
                             StrRet(0) = "-1"
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                             objtxn.FuncCommitTransaction(strUnqID)
                         Else
-                            StrRet(0) = "-1"
-                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
+                            StrRet(0) = "0"
+                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                             objtxn.FuncRollbackTransaction(strUnqID)
                         End If
                     Else
