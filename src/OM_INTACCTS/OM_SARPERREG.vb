@@ -199,7 +199,7 @@ Partial Public Class OM_SARPERREG
                         StrRet(0) = "0"
                     End If
                 Else
-                    strLclRet(0) = "0"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V012", "Validation", objTDll.FNReadResource("V012", strlang, "MSG"), "")
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -312,7 +312,7 @@ Partial Public Class OM_SARPERREG
                         End If
                     Else
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strlang, "MSG"), "")
-                        StrRet(0) = "0"
+                        strLclRet(0) = "0"
                     End If
                 Else
 

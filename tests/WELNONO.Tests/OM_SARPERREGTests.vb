@@ -27,6 +27,12 @@ Public Class OM_SARPERREGTests
     End Sub
 
     <Fact>
+    Public Sub SaveNew_UnknownBranchAnswersStatus0()
+        Dim arrRet() As String = Run("FnSetToDB", Req("NC", "MAKER").Replace("<Branch_ID>001<", "<Branch_ID>999<"), "")
+        Assert.Equal("0", arrRet(0))
+    End Sub
+
+    <Fact>
     Public Sub SaveNew_UnknownProductIsRefused()
         Dim arrRet() As String = Run("FnSetToDB", Req("NC", "MAKER").Replace("Housing", "Gold"), "")
         Assert.Equal("0", arrRet(0))
