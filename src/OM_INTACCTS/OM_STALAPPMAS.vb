@@ -201,6 +201,7 @@ Partial Public Class OM_STALAPPMAS
             Str_ChargeId = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
             STrAcctVal = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBrID")
             Me.tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
+            Me.tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
 
 
             ' xmlstr is the request as first parsed into Me.ds and is the copy stored with a new
@@ -223,20 +224,19 @@ Partial Public Class OM_STALAPPMAS
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg)
                     Return StrRet
                 End If
-                ' The result of this insert is overwritten on the next line, so only
-                ' FnInsertUnAuth decides between commit and rollback below.
+                ' The application is queued only once this insert is done ("-1").
                 strLclRet = objDAL.FunCRT_sInsStaff_Loan_App_Master(strTransXML, strUnqID)
 
-                strLclRet = objuna.FnInsertUnAuth(strUnqID, Str_ChargeId, strScrMnVal, STrAcctVal, StrDispFld, strCrtdBy, strCrtdDtTime, xmlstr)
+                If strLclRet(0) = "-1" Then strLclRet = objuna.FnInsertUnAuth(strUnqID, Str_ChargeId, strScrMnVal, STrAcctVal, StrDispFld, strCrtdBy, strCrtdDtTime, xmlstr)
 
-                ' A "-1" from FnInsertUnAuth commits; anything else rolls back.
+                ' A "-1" from both commits; anything else rolls back and answers "0" with E001.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
+                    StrRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                     objtxn.FuncRollbackTransaction(strUnqID)
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg)
