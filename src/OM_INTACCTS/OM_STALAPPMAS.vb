@@ -218,7 +218,7 @@ Partial Public Class OM_STALAPPMAS
                 ' row is written and returns V012 with the screen data unchanged.
                 strLclRet = objDAL.FunCRT_sBranchval(strUnqID, StrComn)
                 If (strLclRet(0) = "0") Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V012", "Process", objTDll.FNReadResource("V012", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg)
@@ -249,7 +249,7 @@ Partial Public Class OM_STALAPPMAS
 
                 strLclRet = objDAL.FunCRT_sBranchval(strUnqID, StrComn)
                 If (strLclRet(0) = "0") Then
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V012", "Process", objTDll.FNReadResource("V012", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg)

@@ -23,6 +23,11 @@ Public Class OM_STALAPPMASTests
     End Sub
 
     <Fact>
+    Public Sub SaveNew_UnknownBranchAnswersStatus0()
+        Assert.Equal("0", Save("NC", "MAKER", "1", "first", "999")(0))
+    End Sub
+
+    <Fact>
     Public Sub FetchForModify_UnknownSerialNumberIsRefused()
         Assert.Equal("0 V015", ModifyRefusal())
     End Sub
