@@ -397,8 +397,8 @@ Public Class OM_MarkToMarketOfGOI
                 TmpDs = New DataSet
                 objApprvDll = New WELNONOFRW.FRW.TTDeveloper.StrManip
                 strApprvRet = objUnAuthApprv.FnApprove(strUnqID, StrMnuId, strScrMnVal, StrOprBrId, strUsrID, strBusnsDt)
-                ' Only code "1" goes on to the DAL approval. Codes "2" to "4" just pick a message
-                ' code and append nothing; only "5" appends its message (P008).
+                ' Only code "1" goes on to the DAL approval. Codes "2" to "5" are refused: status
+                ' "0" with message P014, P007, V040 or P008.
                 If strApprvRet(0) = "1" Then
                     strLclRet = objdal.ApproveMarkToMarketGOI(strUnqID, strScrMnVal, strName)
                     If strLclRet(0) = "-1" Then
@@ -425,6 +425,9 @@ Public Class OM_MarkToMarketOfGOI
                     stmsgXfr = "V040"
                 ElseIf strApprvRet(0) = "5" Then
                     stmsgXfr = "P008"
+                End If
+                If stmsgXfr <> "" Then
+                    strLclRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, stmsgXfr, "Process", objApprvDll.FNReadResource(stmsgXfr, strlang, "MSG"), "")
                 End If
 
@@ -457,7 +460,7 @@ Public Class OM_MarkToMarketOfGOI
 
             strScrChangXML = objTDll.FnDSToXML(dsRtn)
             ' strLclRet is a class field. When a branch above did not assign element 0 (an
-            ' approval code other than "1", or an unknown tag), the status returned is whatever an
+            ' approval code other than "1" to "5", or an unknown tag), the status returned is whatever an
             ' earlier call on this instance left there.
             strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return strLclRet

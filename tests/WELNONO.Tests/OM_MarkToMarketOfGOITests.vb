@@ -71,6 +71,14 @@ Public Class OM_MarkToMarketOfGOITests
     End Sub
 
     <Fact>
+    Public Sub Approve_ByTheMaker_IsRefusedWithP014()
+        TestDb.Fresh()
+        Saved("GS2030")
+        Dim arrRet() As String = New OM_MarkToMarketOfGOI().FnSetToDB(Req("A", "U1", "GS2030"), "False")
+        Assert.Equal("0 P014", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Reject_MarksTheValuationRejected()
         TestDb.Fresh()
         Saved("GS2030")
