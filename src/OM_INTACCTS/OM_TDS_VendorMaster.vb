@@ -155,7 +155,7 @@ Public Class OM_TDS_VendorMaster
                     ' request stops here with message P020, before any insert.
                     If dsnc.Tables(0).Rows(0).Item(0) = "Y" Then
                         strerrmsg = "<ERRMSG><Process><ID>P020</ID><CTRLID /><MSGVALUE>Already Exists </MSGVALUE></Process></ERRMSG>"
-                        StrLclRet(0) = "-1"
+                        StrLclRet(0) = "0"
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
                     End If

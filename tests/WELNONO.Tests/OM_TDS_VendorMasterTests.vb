@@ -47,6 +47,13 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub NewVendorThatExistsAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "U1", Vendor("V1"))
+        Assert.Equal("0", Save("NC", "U1", Vendor("V1", "Other"))(0))
+    End Sub
+
+    <Fact>
     Public Sub ModifyChangesTheVendor()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1"))
