@@ -349,6 +349,7 @@ Public Class OM_TDS_VendorMaster
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 Else
+                    EFlag = True
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", "en-US", "MSG"), "")
                     StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)

@@ -124,6 +124,12 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub RejectWithNothingPendingAnswersStatus0()
+        TestDb.Fresh()
+        Assert.Equal("0", Save("R", "U2", Vendor("V1"))(0))
+    End Sub
+
+    <Fact>
     Public Sub DraftIsSavedChangedAndLoaded()
         TestDb.Fresh()
         Assert.Equal("P005", TestDb.MsgIds(Save("NF", "U1", Vendor("V1", "Draft1"))(1)))
