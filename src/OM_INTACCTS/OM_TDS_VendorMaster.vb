@@ -570,8 +570,8 @@ Public Class OM_TDS_VendorMaster
             strScrMnVal = ds.Tables("TBLCONTROL").Rows(0).Item("BrID") + "|" + ds.Tables("TBLCONTROL").Rows(0).Item("VendorID")
             passval = objTDll.FnDSToXML(ds)
             strconn = objBbkConfig.GetCnStr
-            ' Element 0 is set before the mode check and is not changed afterwards. The outcome is
-            ' carried by the message in element 1.
+            ' Element 0 is set before the mode check and becomes "0" only when the delete is
+            ' refused. The message in element 1 says why.
             StrRet(0) = "-1"
             tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
             tranmode2 = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.Serializable)
@@ -609,6 +609,7 @@ Public Class OM_TDS_VendorMaster
                     Else
                         objtxn.FuncRollbackTransaction(struniqueid)
                         TxnFlag = False
+                        StrRet(0) = "0"
                     End If
             End Select
             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)

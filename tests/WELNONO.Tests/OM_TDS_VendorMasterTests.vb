@@ -213,6 +213,12 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub DeleteOfAnUnknownVendorAnswersStatus0()
+        TestDb.Fresh()
+        Assert.Equal("0", New Screen().FnDeleteFrmDB(TestDb.Request("D", "U1", Vendor("V404")))(0))
+    End Sub
+
+    <Fact>
     Public Sub ListOfVendors()
         TestDb.Fresh()
         TestDb.Execute("INSERT INTO GEN_tListItem (Purpose, ListSQL) VALUES ('TDSVendor', 'SELECT VendorID, VendorName FROM INT_tTDSVendorMst')")
