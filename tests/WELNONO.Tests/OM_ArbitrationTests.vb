@@ -102,6 +102,14 @@ Public Class OM_ArbitrationTests
     End Sub
 
     <Fact>
+    Public Sub ModifyConfirm_Unknown_AnswersE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = NewScreen().FnSetToDB(TestDb.Request("MC", "u1", Screen("9")), "False")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub QueueView_ReadsQueuedScreen()
         TestDb.Fresh()
         Save("1")
