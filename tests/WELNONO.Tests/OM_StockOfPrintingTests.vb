@@ -69,9 +69,18 @@ Public Class OM_StockOfPrintingTests
     End Sub
 
     <Fact>
+    Public Sub ApproveByTheMakerLeavesTheStockPending()
+        TestDb.Fresh()
+        Save("NC", "U1", Stock("C1"))
+        Assert.Equal("P014", TestDb.MsgIds(Save("A", "U1", Stock("C1"))(1)))
+        Assert.Equal("N", CStr(TestDb.Query("SELECT Approve FROM INT_tStockOfPrinting").Rows(0)(0)))
+        Assert.Equal(1, TestDb.Query("SELECT * FROM FRW_tUnAuth WHERE STATUS = 'U'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ApproveOfUnknownStockIsAnError()
         TestDb.Fresh()
-        Assert.Equal("E014", TestDb.MsgIds(Save("A", "U2", Stock("C404"))(1)))
+        Assert.Equal("P007", TestDb.MsgIds(Save("A", "U2", Stock("C404"))(1)))
     End Sub
 
     <Fact>

@@ -265,7 +265,7 @@ Partial Public Class OM_StockOfPrinting
             strHiststatus = FnIsHistory(struniqueid, strScreen, strMnuid)
             DeleteUnAuthtbl = ds.Tables("TBLCONTROL").Rows(0).Item("Code")
             StrRetValap = objuna.FnApprove(struniqueid, strMnuid, Ctrlval, OprBrID, strCrtdBy, strCrtdDt)
-            If Not StrRetValap(0) = "-1" Then
+            If StrRetValap(0) = "1" Then
                 StrRetValap = objdal.FnUpdate(struniqueid, strbrid, Ctrlval)
                 Call objuna.FnDeleteUnAuth(struniqueid, strMnuid, Ctrlval, OprBrID)
                 If StrRetValap(0) = "-1" Then
@@ -274,7 +274,7 @@ Partial Public Class OM_StockOfPrinting
                     strMsgID = "E014"
                 End If
             ElseIf StrRetValap(0) = "2" Then
-                strMsgID = "P003"
+                strMsgID = "P014"
                 StrRetValap(0) = "-1"
             ElseIf StrRetValap(0) = "3" Then
                 strMsgID = "P007"
