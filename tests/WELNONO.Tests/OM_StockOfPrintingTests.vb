@@ -92,6 +92,14 @@ Public Class OM_StockOfPrintingTests
     End Sub
 
     <Fact>
+    Public Sub ApprovalAnswersDoneAndARejectionOfNothingPendingAnswersStatus0()
+        TestDb.Fresh()
+        Save("NC", "U1", Stock("C1"))
+        Assert.Equal("-1", Save("A", "U2", Stock("C1"))(0))
+        Assert.Equal("0", Save("R", "U2", Stock("C1"))(0))
+    End Sub
+
+    <Fact>
     Public Sub FetchForModifyGivesTheBranchsStock()
         TestDb.Fresh()
         Save("NC", "U1", Stock("C1", "42"))

@@ -220,7 +220,7 @@ Partial Public Class OM_StockOfPrinting
             ElseIf mode = "A" Then
                 FnApprove()
             End If
-            If StrLclRet(0) = 0 Then
+            If StrLclRet(0) = "-1" Then
                 Call objtxn.FuncCommitTransaction(struniqueid)
             Else
                 Call objtxn.FuncRollbackTransaction(struniqueid)
@@ -247,8 +247,10 @@ Partial Public Class OM_StockOfPrinting
         Call objuna.FnDeleteUnAuth(struniqueid, strMnuid, Ctrlval, OprBrID)
         If StrRetValrj(0) = "-1" Then
             strMsgID = "P004"
+            StrLclRet(0) = "-1"
         Else
             strMsgID = "E001"
+            StrLclRet(0) = "0"
         End If
         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "PROCESS", objthedll.FNReadResource(strMsgID, "en-US", "MSG"))
     End Function
@@ -265,11 +267,13 @@ Partial Public Class OM_StockOfPrinting
             strHiststatus = FnIsHistory(struniqueid, strScreen, strMnuid)
             DeleteUnAuthtbl = ds.Tables("TBLCONTROL").Rows(0).Item("Code")
             StrRetValap = objuna.FnApprove(struniqueid, strMnuid, Ctrlval, OprBrID, strCrtdBy, strCrtdDt)
+            StrLclRet(0) = "0"
             If StrRetValap(0) = "1" Then
                 StrRetValap = objdal.FnUpdate(struniqueid, strbrid, Ctrlval)
                 Call objuna.FnDeleteUnAuth(struniqueid, strMnuid, Ctrlval, OprBrID)
                 If StrRetValap(0) = "-1" Then
                     strMsgID = "P003"
+                    StrLclRet(0) = "-1"
                 Else
                     strMsgID = "E014"
                 End If
