@@ -801,7 +801,7 @@ Namespace OM_StationeryMaster
 
                 objXMLMsg.FuncGetXMLString(xmlstr, ColnEntVar, dsRtn, strerrmsg, _ScrXmlSchema)
                 Dim strEntScripNm As String = dsRtn.Tables("TBLCONTROL").Rows(0)("ScripName")
-                tranmode1 = objtxn.FuncCreateConnection(strUnqID, strEntScripNm)
+                tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
                 dsLcl = objTDll.FnXMLToDS(strLclRet(1), "")
                 ' The DAL names BuyDate, Quantity and TotalValue are mapped onto the screen names
                 ' BuyingDt, TotQuant and TotalAmt.
