@@ -1361,6 +1361,7 @@ Public Class OM_Arbitration
             strUnqID = strUsrID & StrMnuId & strDateTime
             strconn = objBbkConfig.GetCnStr
             objtxn.FuncCreateConnection(strUnqID, strconn)
+            tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
             ' The same opno column supplies both the record to delete and the key of the pending
             ' records to clear.
             strDelOPNo = dsRtn.Tables(0).Rows(0)("opno")

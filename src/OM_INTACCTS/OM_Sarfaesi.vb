@@ -1275,6 +1275,7 @@ Public Class OM_Sarfaesi
             strUnqID = strID & StrMnuId & strDateTime
             strconn = objBbkConfig.GetCnStr
             objTxn.FuncCreateConnection(strUnqID, strconn)
+            tranmode2 = objTxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
             strOPNo = dsRtn.Tables(0).Rows(0).Item("opno")
             strScrMnVal = dsRtn.Tables(0).Rows(0).Item("opno")
 
