@@ -313,18 +313,17 @@ Public Class OM_AMCForProductService
                         End If
                     Case "2"
                         strWhr = "P014"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "3"
                         strWhr = "P007"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "4"
                         strWhr = "V040"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                     Case "5"
                         strWhr = "P008"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
                 End Select
-                If AuthorStatus(0) <> "1" Then strLclRet(0) = "0"
+                If strWhr <> "" Then
+                    strLclRet(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strWhr, "Process", Objtranxml.FNReadResource(strWhr, strlang, "MSG"), "")
+                End If
 
 
             End If
