@@ -89,18 +89,17 @@ Public Class OM_RelaxationLSOTests
         Save("1")
         Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")
         Assert.Equal("-1", arrRet(0))
-        Assert.Contains("P003", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("Y", CStr(TestDb.Query("SELECT Approve FROM HO_tRelaxationLSO").Rows(0)(0)))
     End Sub
 
     <Fact>
-    Public Sub Approve_AnswersOnlyP003_AndByTheMakerStatus0()
+    Public Sub Approve_ByTheMaker_AnswersStatus0WithP014()
         TestDb.Fresh()
         Save("1")
         Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "maker", Relax("1")), "False")
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
-        Assert.Equal("P003", TestDb.MsgIds(New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")(1)))
     End Sub
 
     <Fact>
@@ -126,16 +125,14 @@ Public Class OM_RelaxationLSOTests
         Save("1")
         Call New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("1")), "False")
         Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")
+        Assert.Equal("0", arrRet(0))
         Assert.DoesNotContain("P003", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("R", CStr(TestDb.Query("SELECT Approve FROM HO_tRelaxationLSO").Rows(0)(0)))
     End Sub
 
     <Fact>
-    Public Sub Approve_AfterReject_AndReject_Unknown_AnswerStatus0()
+    Public Sub Reject_Unknown_AnswersStatus0WithE001()
         TestDb.Fresh()
-        Save("1")
-        Call New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("1")), "False")
-        Assert.Equal("0", New OM_RelaxationLSO().FnSetToDB(TestDb.Request("A", "checker", Relax("1")), "False")(0))
         Dim arrRet() As String = New OM_RelaxationLSO().FnSetToDB(TestDb.Request("R", "checker", Relax("9")), "False")
         Assert.Equal("0", arrRet(0))
         Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))

@@ -63,7 +63,9 @@ Public Class OM_StockOfPrintingTests
     Public Sub ApproveMarksTheStockApproved()
         TestDb.Fresh()
         Save("NC", "U1", Stock("C1"))
-        Assert.Equal("P003", TestDb.MsgIds(Save("A", "U2", Stock("C1"))(1)))
+        Dim arrRet() As String = Save("A", "U2", Stock("C1"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("Y", CStr(TestDb.Query("SELECT Approve FROM INT_tStockOfPrinting").Rows(0)(0)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
@@ -92,11 +94,9 @@ Public Class OM_StockOfPrintingTests
     End Sub
 
     <Fact>
-    Public Sub ApprovalAnswersDoneAndARejectionOfNothingPendingAnswersStatus0()
+    Public Sub RejectWithNothingPendingAnswersStatus0()
         TestDb.Fresh()
-        Save("NC", "U1", Stock("C1"))
-        Assert.Equal("-1", Save("A", "U2", Stock("C1"))(0))
-        Assert.Equal("0", Save("R", "U2", Stock("C1"))(0))
+        Assert.Equal("0", Save("R", "U2", Stock("C404"))(0))
     End Sub
 
     <Fact>

@@ -107,17 +107,10 @@ Public Class OM_SupplierMasterTests
     Public Sub ApproveByTheMakerChangesNothing()
         TestDb.Fresh()
         Save("NC", "U1", Supplier("S1"))
-        Save("A", "U1", Supplier("S1"))
-        Assert.Equal("N", Approve("S1"))
-    End Sub
-
-    <Fact>
-    Public Sub ApproveByTheMakerAnswersStatusZeroWithItsMessage()
-        TestDb.Fresh()
-        Save("NC", "U1", Supplier("S1"))
         Dim arrRet() As String = Save("A", "U1", Supplier("S1"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("N", Approve("S1"))
     End Sub
 
     <Fact>

@@ -135,16 +135,6 @@ Public MustInherit Class RegisterScreenTests
     End Sub
 
     <Fact>
-    Public Sub ApproveAnswersOnlyItsOwnMessageAndARefusalAnswersStatus0()
-        TestDb.Fresh()
-        Save("NC", "MAKER", Tables("5"))
-        Assert.Equal("0", Save("A", "MAKER", Tables("5"))(0))
-        Dim arrRet() As String = Save("A", "CHECKER", Tables("5"))
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
-    End Sub
-
-    <Fact>
     Public Sub FailedApprovalOrRejectionAnswersStatus0WithE001()
         TestDb.Fresh()
         Dim arrRet() As String = Save("R", "CHECKER", Tables("9"))
@@ -164,7 +154,8 @@ Public MustInherit Class RegisterScreenTests
         TestDb.Fresh()
         Save("NC", "MAKER", Tables("5"))
         Dim arrRet() As String = Save("A", "CHECKER", Tables("5"))
-        Assert.StartsWith("P003", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("Y", CStr(Stored("5").Rows(0)("Approve")))
         Assert.Equal(0, TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
     End Sub
@@ -173,7 +164,9 @@ Public MustInherit Class RegisterScreenTests
     Public Sub MakerMayNotApproveOwnEntry()
         TestDb.Fresh()
         Save("NC", "MAKER", Tables("5"))
-        Assert.Equal("P014", TestDb.MsgIds(Save("A", "MAKER", Tables("5"))(1)))
+        Dim arrRet() As String = Save("A", "MAKER", Tables("5"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("P014", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("N", CStr(Stored("5").Rows(0)("Approve")))
     End Sub
 
