@@ -255,10 +255,13 @@ Partial Public Class OM_CLEARPRO
                 If StrRet(0) = "-1" Then
                     StrRet = objUnAuth.FnUpdateUnAuth(strUnqID, ScrId, strScrMnVal, StrBrId, StrDispFld, StrXML1, strCrtdBy, strAccessdBy)
                 End If
-                ' This branch neither commits nor rolls back. The Finally block commits, because
-                ' StrCommitFld is still "-1".
+                ' This branch neither commits nor rolls back. The Finally block commits a done
+                ' modify and rolls back a failed one, for which StrCommitFld is set to "0".
                 If strLclRet(0) = "-1" Then
                     strMsgID = "E001"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Error", objTheDll.FNReadResource(strMsgID, strlang, "MSG"))
+                    strLclRet(0) = "0"
+                    StrCommitFld = "0"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"))
                     strLclRet(0) = "-1"

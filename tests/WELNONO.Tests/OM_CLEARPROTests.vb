@@ -13,4 +13,12 @@ Public Class OM_CLEARPROTests
             "<Amount>1000000</Amount><Amount_Recommended>900000</Amount_Recommended><Date>2026-12-08</Date><InPrincipleGivenBy>Regional office</InPrincipleGivenBy>" &
             "</CRT_tCleaRegProposal><TBLCONTROL><OprBrID></OprBrID></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & strPK & "</HDU_PK_ID></TBLCONTROLDEF>"
     End Function
+
+    <Fact>
+    Public Sub Modify_UnknownKeyAnswersStatus0WithE001AndKeepsTheQueuedCopy()
+        TestDb.Execute("INSERT INTO FRW_tUnAuth (SCRXML, MNUID, SCRMNVAL) VALUES ('<D/>', @M, '9')", "@M", Menu)
+        Dim arrRet() As String = Save("MC", "MAKER", "9")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("<D/>", CStr(TestDb.Query("SELECT SCRXML FROM FRW_tUnAuth").Rows(0)(0)))
+    End Sub
 End Class
