@@ -406,6 +406,7 @@ Partial Public Class OM_LoanAppMaster
                 End If
                 If StrRet(0) = "-1" Then
                     strMsgID = "E001"
+                    StrRet(0) = "0"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"), "")
                     StrRet(0) = "-1"
