@@ -292,7 +292,7 @@ Partial Public Class OM_SARPERREG
                 If NoErr1 = True Then
                     strProd = dsRtn.Tables(0).Rows(0).Item("nam_of_product")
                     If objDAL.FnChkProductID_VAL(strUnqID, strProd) <> "" Then
-                        strLclRet = objDAL.FuncCRT_smodSARFPERREG(Modxml, strUnqID)
+                        StrRet = objDAL.FuncCRT_smodSARFPERREG(Modxml, strUnqID)
                         ' ***unauth block***
                         strLclRet = objUnAuth.FnFetchFrmUnAuth(strUnqID, strScrID, StrDispFld, StrOprBrId)
                         If strLclRet(0) = "-1" Then
@@ -300,7 +300,11 @@ Partial Public Class OM_SARPERREG
                         End If
                         ' ***unauth block***
 
-                        If strLclRet(0) = "-1" Then
+                        ' A modify that found no record ("0") answers "0" with E001.
+                        If StrRet(0) <> "-1" Then
+                            strLclRet(0) = "0"
+                            strerrmsg = Me.objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", Me.objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                        ElseIf strLclRet(0) = "-1" Then
                             strerrmsg = Me.objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", Me.objTDll.FNReadResource("P001", strlang, "MSG"), "")
                             objtxn.FuncCommitTransaction(strUnqID)
 

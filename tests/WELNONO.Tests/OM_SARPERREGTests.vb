@@ -39,4 +39,10 @@ Public Class OM_SARPERREGTests
         Assert.Equal("V009", TestDb.MsgIds(arrRet(1)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM CRT_tSARFPERREG").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub Modify_UnknownKeyAnswersStatus0WithE001()
+        Dim arrRet() As String = Save("MC", "MAKER", "9")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
 End Class
