@@ -263,9 +263,8 @@ Namespace OM_INTACCTS
                             strretval = "0"
                         End If
                     End If
-                    ' The record is modified whatever the queue inserts returned. The same P001
-                    ' message is shown on both outcomes, with a commit on "-1" and a rollback
-                    ' otherwise.
+                    ' The record is modified whatever the queue inserts returned. A "-1" commits
+                    ' with the P001 message; anything else rolls back with E001.
                     strLclRet = objDAL.FunINT_sFileReviewAbove15lakhs_MOD(strUnqID, strSlNo, StrXMLDoc1)
 
                     If strLclRet(0) = "-1" Then
@@ -274,7 +273,7 @@ Namespace OM_INTACCTS
                         objtxn.FuncCommitTransaction(strUnqID)
                     Else
                         StrRetventr(0) = "0"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P001", strlang, "MSG"))
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"))
                         objtxn.FuncRollbackTransaction(strUnqID)
                     End If
 

@@ -68,6 +68,13 @@ Public Class OM_FileReviewAbove15lakhsTests
     End Sub
 
     <Fact>
+    Public Sub Modify_OfAnUnknownReview_AnswersStatus0WithE001()
+        TestDb.Fresh()
+        Dim arrRet() As String = New OM_FileReviewAbove15lakhs().FnSetToDB(Req("MC", "U1", "9", "PresentStatusTheProject=Closed"), "False")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Approve_ByAnotherUser_ApprovesTheReview()
         TestDb.Fresh()
         Saved("7")
