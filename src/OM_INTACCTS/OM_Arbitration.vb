@@ -463,6 +463,7 @@ Public Class OM_Arbitration
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
             Return StrRet
         Catch ex As Exception
+            StrRet(0) = "0"
             Throw
         Finally
             ' The transaction opened under strUnqID is committed only when StrRet(0) is "-1" on

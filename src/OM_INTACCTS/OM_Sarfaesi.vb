@@ -382,6 +382,7 @@ Public Class OM_Sarfaesi
             Return (StrRet)
 
         Catch ex As Exception
+            StrRet(0) = "0"
             Throw
         Finally
             ' The commit decision rests only on StrRet(0): "-1" commits and any other value rolls

@@ -79,6 +79,17 @@ Public Class OM_ArbitrationTests
     End Sub
 
     <Fact>
+    Public Sub Save_ThrowingAfterASaveOnTheSameScreen_RollsBack()
+        TestDb.Fresh()
+        Dim objScreen As Object = NewScreen()
+        Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("NC", "maker", Screen("1")), "False")
+        Assert.Equal("-1", arrRet(0))
+        TestDb.Execute("UPDATE FRW_tSeq SET MaxVal = 1 WHERE Purpose = @Purpose", "@Purpose", SeqPurpose)
+        Assert.ThrowsAny(Of Exception)(Function() objScreen.FnSetToDB(TestDb.Request("NC", "maker", Screen("2")), "False"))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM " & CaseTable & " WHERE OPNo = '2'").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Modify_ReadsCaseUnderScreenNames()
         TestDb.Fresh()
         Save("1")
