@@ -307,7 +307,7 @@ Public Class OM_Arbitration
             ' branches below.
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
             ' strOPRTN selects the action: NC and GC save a new entry, MC modifies, A authorises
-            ' and R rejects. NC, GC, MC and A each begin a ReadCommitted transaction on the
+            ' and R rejects. NC, GC, MC, A and R each begin a ReadCommitted transaction on the
             ' connection opened above.
             If strOPRTN = "NC" Or strOPRTN = "GC" Then
                 tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
@@ -430,6 +430,7 @@ Public Class OM_Arbitration
                 If strAppRet(0) <> "1" OrElse strLclRet(0) <> "-1" Then StrRet(0) = "0"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
             ElseIf strOPRTN = "R" Then
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strParamXml = objTDll.FnDSToXML(dsRtn)
                 ' A rejection status of "0" reports E001 and rolls back. A status of "-1" removes
                 ' the pending records, and the commit then depends on that removal also returning

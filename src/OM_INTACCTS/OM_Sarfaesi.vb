@@ -350,6 +350,7 @@ Public Class OM_Sarfaesi
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"))
                 '******************************************************************************************************
             ElseIf strOPRTN = "R" Then
+                tranmode2 = objTxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
                 Dim strarray1() As String
                 Dim strCusXml As String
                 strCusXml = objTDll.FnDSToXML(dsRtn)
