@@ -169,7 +169,12 @@ Public Class OM_TDS_VendorMaster
                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, strMnuid, strScrMnVal, StrOprBrID, strDispFields, strCrtdBy, strCrtdDt, strXml)
                         If StrLclRet(0) = "-1" Then
                             StrLclRet = objdal.FnInsAcctMst(struniqueid, StrOprBrID, strManOrLowPriority, strXml, strCrtdBy)
-                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", "en-US", "MSG"), "")
+                            If StrLclRet(0) = "-1" Then
+                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", "en-US", "MSG"), "")
+                            Else
+                                EFlag = True
+                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", "en-US", "MSG"), "")
+                            End If
                             StrLclRet(1) = strerrmsg
                             StrRet(0) = "-1"
                         End If
@@ -188,7 +193,7 @@ Public Class OM_TDS_VendorMaster
                         objtxn.FuncCommitTransaction(struniqueid)
                     End If
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
+                    StrLclRet(0) = If(EFlag, "0", "-1")
                     Return StrLclRet
                 End If
             ElseIf mode = "MC" Then

@@ -149,6 +149,13 @@ Public Class OM_TDS_VendorMasterTests
     End Sub
 
     <Fact>
+    Public Sub DraftConfirmedWhoseDraftIsGoneAnswersStatus0AndSavesNothing()
+        TestDb.Fresh()
+        Assert.Equal("0", Save("GC", "U1", Vendor("V1", "Drafted", "99"))(0))
+        Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tTDSVendorMst").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub FetchForModifyLoadsThePendingEntry()
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1", "Pending"))
