@@ -865,6 +865,9 @@ Public Class OM_FundPosition
                 End If
                 FnAssignToDS(dsOneRec, "CRTDBY", strUsrID)
                 FnAssignToDS(dsOneRec, "CRTDDT", strLogDt)
+                objTxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommited)
+                strTxnFlg = "Y"
+                lclRstArray = objDAL.FnChngAcctStatus_UPD(objXMLMsg.FuncSetXMLString(ColnEntVar, dsOneRec, StrErrMsg), AllowOverride)
                 StrErrMsg = lclRstArray(1)
 
                 If strOPRTN = "GC" And lclRstArray(0) = "-1" Then
