@@ -387,7 +387,7 @@ Public Class OM_PartPayment
                     strLclRet = objdal.ApprovePartPay(strUnqID, strScrMnVal, strdal)
                     If strLclRet(0) = "-1" Then
 
-                        StrRet(0) = "-1"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

@@ -52,6 +52,17 @@ Public Class OM_PartPaymentTests
     End Sub
 
     <Fact>
+    Public Sub Approve_OfARejectedEntryModifiedSinceAnswersStatus0WithE001()
+        Save("NC", "MAKER")
+        Save("R", "CHECKER")
+        Save("MC", "MAKER", "1", "LOD6")
+        Dim arrRet() As String = Save("A", "CHECKER")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal("E001", TestDb.MsgIds(arrRet(1)))
+        Assert.Equal("R", Stored("Approve"))
+    End Sub
+
+    <Fact>
     Public Sub Reject_UnknownLedgerNumberAnswersStatus0()
         Dim arrRet() As String = Save("R", "CHECKER", "9")
         Assert.Equal("0", arrRet(0))
