@@ -308,6 +308,7 @@ Namespace OM_INTACCTS
                     End If
                     If strLclRet(0) = "-1" Then
                         strMsgID = "E001"
+                        strLclRet(0) = "0"
                     Else
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"), "")
                         strLclRet(0) = "-1"

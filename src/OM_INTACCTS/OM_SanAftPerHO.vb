@@ -318,6 +318,7 @@ Public Class OM_SanAftPerHO
                 End If
                 If strLclRet(0) = "-1" Then
                     strMsgID = "E001"
+                    strLclRet(0) = "0"
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"), "")
                     strLclRet(0) = "-1"

@@ -299,7 +299,8 @@ Public MustInherit Class QueueRegisterTests
 
     <Fact>
     Public Sub Modify_UnknownSerialNumberIsNotReportedAsModified()
-        Assert.Equal("", TestDb.MsgIds(Save("MC", "MAKER", "9")(1)))
+        Dim arrRet() As String = Save("MC", "MAKER", "9")
+        Assert.Equal("0 ", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
     End Sub
 
     <Fact>

@@ -30,11 +30,6 @@ Public Class OM_LoanAppMasterTests
     End Sub
 
     <Fact>
-    Public Sub Modify_UnknownSerialNumberAnswersStatus0()
-        Assert.Equal("0", Save("MC", "MAKER", "9")(0))
-    End Sub
-
-    <Fact>
     Public Sub CustomerTypeEvent_LaysOutTheMemberFields()
         Assert.Contains("CBOEducation", CustomerTypeEvent())
     End Sub

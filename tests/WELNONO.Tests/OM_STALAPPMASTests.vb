@@ -33,11 +33,6 @@ Public Class OM_STALAPPMASTests
     End Sub
 
     <Fact>
-    Public Sub Modify_UnknownSerialNumberAnswersStatus0()
-        Assert.Equal("0", Save("MC", "MAKER", "9")(0))
-    End Sub
-
-    <Fact>
     Public Sub Approve_ShowsTheApprovalText()
         Save("NC", "MAKER")
         Assert.Equal(New WELNONOFRW.FRW.TTDeveloper.StrManip().FNReadResource("P003"), TestDb.Field(Save("A", "CHECKER")(1), "MSGTEXT"))
