@@ -194,7 +194,7 @@ Namespace OM_StationeryMaster
                 Dim strProduct, strStatPrdId, strUnAuthPrdId, strBusnsDt, strUsrId As String
 
                 ' The Finally block commits while this flag is "-1" and rolls back otherwise. It
-                ' is set to "-1" here and not changed elsewhere in this method.
+                ' is set to "-1" here and only an exception sets it to "0".
                 StrCommitFld = "-1"
                 FnAssgnEvToStr(strXml, ColnEntVar, ds)
                 objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsRtn, strerrmsg, _ScrXmlSchema)
