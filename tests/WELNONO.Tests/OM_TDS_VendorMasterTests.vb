@@ -42,15 +42,9 @@ Public Class OM_TDS_VendorMasterTests
         TestDb.Fresh()
         Save("NC", "U1", Vendor("V1"))
         Dim arrRet() As String = Save("NC", "U1", Vendor("V1", "Other"))
+        Assert.Equal("0", arrRet(0))
         Assert.Contains("Already Exists", arrRet(1))
         Assert.Equal("Acme", CStr(TestDb.Query("SELECT VendorName FROM INT_tTDSVendorMst").Rows(0)(0)))
-    End Sub
-
-    <Fact>
-    Public Sub NewVendorThatExistsAnswersStatus0()
-        TestDb.Fresh()
-        Save("NC", "U1", Vendor("V1"))
-        Assert.Equal("0", Save("NC", "U1", Vendor("V1", "Other"))(0))
     End Sub
 
     <Fact>
@@ -216,13 +210,9 @@ Public Class OM_TDS_VendorMasterTests
         Save("NC", "U1", Vendor("V1"))
         Assert.Equal("P002", TestDb.MsgIds(New Screen().FnDeleteFrmDB(TestDb.Request("D", "U1", Vendor("V1")))(1)))
         Assert.Equal(0, TestDb.Query("SELECT * FROM INT_tTDSVendorMst").Rows.Count + TestDb.Query("SELECT * FROM FRW_tUnAuth").Rows.Count)
-        Assert.Contains("Not Exists", New Screen().FnDeleteFrmDB(TestDb.Request("D", "U1", Vendor("V1")))(1))
-    End Sub
-
-    <Fact>
-    Public Sub DeleteOfAnUnknownVendorAnswersStatus0()
-        TestDb.Fresh()
-        Assert.Equal("0", New Screen().FnDeleteFrmDB(TestDb.Request("D", "U1", Vendor("V404")))(0))
+        Dim arrRet() As String = New Screen().FnDeleteFrmDB(TestDb.Request("D", "U1", Vendor("V1")))
+        Assert.Equal("0", arrRet(0))
+        Assert.Contains("Not Exists", arrRet(1))
     End Sub
 
     <Fact>
