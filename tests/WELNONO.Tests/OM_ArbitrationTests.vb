@@ -154,15 +154,10 @@ Public Class OM_ArbitrationTests
 
     <Fact>
     Public Sub Approve_FailingAfterAnApprovalOnTheSameScreen_Answers0AndKeepsQueue()
-        TestDb.Fresh()
-        Save("1")
-        Save("2")
-        Dim objScreen As Object = NewScreen()
-        Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("2")), "False")
-        Assert.Equal("-1", arrRet(0))
+        Dim objScreen As Object = ScreenAfterAnApproval()
         NewScreen().FnSetToDB(TestDb.Request("R", "checker", Screen("1")), "False")
         NewScreen().FnSetToDB(TestDb.Request("MC", "maker", Screen("1", "BroName=Ravi Kumar")), "False")
-        arrRet = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("1")), "False")
+        Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("1")), "False")
         Assert.Equal("0", arrRet(0))
         Assert.EndsWith("E014", TestDb.MsgIds(arrRet(1)))
         Assert.Equal("U", CStr(TestDb.Query("SELECT STATUS FROM FRW_tUnAuth WHERE SCRMNVAL = '1'").Rows(0)(0)))
@@ -170,15 +165,20 @@ Public Class OM_ArbitrationTests
 
     <Fact>
     Public Sub Approve_ByMakerAfterAnApprovalOnTheSameScreen_Answers0()
+        Dim arrRet() As String = ScreenAfterAnApproval().FnSetToDB(TestDb.Request("A", "maker", Screen("1")), "False")
+        Assert.Equal("0", arrRet(0))
+    End Sub
+
+    ''' <summary>A screen object that has just approved case 2, with case 1 still pending.</summary>
+    Private Function ScreenAfterAnApproval() As Object
         TestDb.Fresh()
         Save("1")
         Save("2")
         Dim objScreen As Object = NewScreen()
         Dim arrRet() As String = objScreen.FnSetToDB(TestDb.Request("A", "checker", Screen("2")), "False")
         Assert.Equal("-1", arrRet(0))
-        arrRet = objScreen.FnSetToDB(TestDb.Request("A", "maker", Screen("1")), "False")
-        Assert.Equal("0", arrRet(0))
-    End Sub
+        Return objScreen
+    End Function
 
     <Fact>
     Public Sub Reject_RejectsCaseAndClearsQueue()
