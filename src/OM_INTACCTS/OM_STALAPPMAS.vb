@@ -323,7 +323,9 @@ Partial Public Class OM_STALAPPMAS
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P014", "Process", objTDll.FNReadResource("P003", strlang, "MSG"))
                     objtxn.FuncCommitTransaction(strUnqID)
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Tmp, "Process", ObjTmp.FNReadResource(Tmp, strlang, "MSG"))
+                If Tmp <> "" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, Tmp, "Process", ObjTmp.FNReadResource(Tmp, strlang, "MSG"))
+                End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Me.dsRtn, strerrmsg)
                 Return StrRet
             End If

@@ -194,7 +194,7 @@ Public MustInherit Class CreditRegisterTests
     <Fact>
     Public Sub Approve_ByAnotherUserApprovesTheRecord()
         Save("NC", "MAKER")
-        Assert.StartsWith(arrExpect(2), TestDb.MsgIds(Save("A", "CHECKER")(1)))
+        Assert.Equal(arrExpect(2), TestDb.MsgIds(Save("A", "CHECKER")(1)))
         Assert.Equal("Y", Stored("Approve"))
     End Sub
 
