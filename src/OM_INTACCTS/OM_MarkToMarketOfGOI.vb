@@ -403,7 +403,7 @@ Public Class OM_MarkToMarketOfGOI
                     strLclRet = objdal.ApproveMarkToMarketGOI(strUnqID, strScrMnVal, strName)
                     If strLclRet(0) = "-1" Then
 
-                        StrRet(0) = "0"
+                        strLclRet(0) = "0"
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Error", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                         objtxn.FuncRollbackTransaction(strUnqID)
                     Else

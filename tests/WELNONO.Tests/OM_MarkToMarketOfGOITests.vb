@@ -79,6 +79,16 @@ Public Class OM_MarkToMarketOfGOITests
     End Sub
 
     <Fact>
+    Public Sub Approve_OfAModifiedRejectedValuation_IsRefusedWithE001()
+        TestDb.Fresh()
+        Saved("GS2030")
+        Call New OM_MarkToMarketOfGOI().FnSetToDB(Req("R", "U2", "GS2030"), "False")
+        Call New OM_MarkToMarketOfGOI().FnSetToDB(Req("MC", "U1", "GS2030", "99.10"), "False")
+        Dim arrRet() As String = New OM_MarkToMarketOfGOI().FnSetToDB(Req("A", "U2", "GS2030"), "False")
+        Assert.Equal("0 E001", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+    End Sub
+
+    <Fact>
     Public Sub Reject_MarksTheValuationRejected()
         TestDb.Fresh()
         Saved("GS2030")
