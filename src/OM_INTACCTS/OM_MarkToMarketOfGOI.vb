@@ -621,6 +621,7 @@ Public Class OM_MarkToMarketOfGOI
                 strName = dsRtn.Tables("TBLCONTROL").Rows(0)("Name")
                 stSelectwhere = objdal.FnWherApprViewMarketInvestGOI(strUnqID, strName)
                 If stSelectwhere = "-1" Then
+                    strLclRet(0) = "-1"
                     StrRet = objdal.FuncINV_sMarkToMarketVIEW(strUnqID, strName)
                     dsAdd = objTDll.FnXMLToDS(StrRet(1), "")
                     dsRtn.Tables(0).Rows(0)("CurMrktPrice") = dsAdd.Tables("table").Rows(0)("CurMrktPrice")

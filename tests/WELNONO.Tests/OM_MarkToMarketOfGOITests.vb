@@ -132,6 +132,16 @@ Public Class OM_MarkToMarketOfGOITests
     End Sub
 
     <Fact>
+    Public Sub FetchForView_AfterARefusedApproval_FillsTheValuation()
+        TestDb.Fresh()
+        Saved("GS2030")
+        Dim objOM As Object = New OM_MarkToMarketOfGOI()
+        objOM.FnSetToDB(Req("A", "U1", "GS2030"), "False")
+        Dim arrRet() As String = objOM.FnFetchFrmDB(Req("V", "U1", "GS2030"))
+        Assert.Equal("-1", arrRet(0))
+    End Sub
+
+    <Fact>
     Public Sub FetchPending_ReturnsTheQueuedScreen()
         TestDb.Fresh()
         Saved("GS2030")
