@@ -71,11 +71,14 @@ Public Class OM_MarkToMarketOfGOITests
     End Sub
 
     <Fact>
-    Public Sub Approve_ByTheMaker_IsRefusedWithP014()
+    Public Sub Approve_ByTheMaker_IsRefusedWithP014_AndAViewOnTheSameScreenStillFillsTheValuation()
         TestDb.Fresh()
         Saved("GS2030")
-        Dim arrRet() As String = New OM_MarkToMarketOfGOI().FnSetToDB(Req("A", "U1", "GS2030"), "False")
+        Dim objOM As Object = New OM_MarkToMarketOfGOI()
+        Dim arrRet() As String = objOM.FnSetToDB(Req("A", "U1", "GS2030"), "False")
         Assert.Equal("0 P014", arrRet(0) & " " & TestDb.MsgIds(arrRet(1)))
+        arrRet = objOM.FnFetchFrmDB(Req("V", "U1", "GS2030"))
+        Assert.Equal("-1", arrRet(0))
     End Sub
 
     <Fact>
@@ -129,16 +132,6 @@ Public Class OM_MarkToMarketOfGOITests
         Dim arrRet() As String = New OM_MarkToMarketOfGOI().FnFetchFrmDB(Req("V", "U1", "GS2030"))
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("98.50", TestDb.Field(arrRet(1), "CurMrktPrice"))
-    End Sub
-
-    <Fact>
-    Public Sub FetchForView_AfterARefusedApproval_FillsTheValuation()
-        TestDb.Fresh()
-        Saved("GS2030")
-        Dim objOM As Object = New OM_MarkToMarketOfGOI()
-        objOM.FnSetToDB(Req("A", "U1", "GS2030"), "False")
-        Dim arrRet() As String = objOM.FnFetchFrmDB(Req("V", "U1", "GS2030"))
-        Assert.Equal("-1", arrRet(0))
     End Sub
 
     <Fact>
